@@ -1,0 +1,54 @@
+Public Class SelectedLink
+  Private m_iMouseMoveAmount As Integer
+  Public m_iUpKey As Keys
+  Public m_iDownKey As Keys
+  Public m_iLeftKey As Keys
+  Public m_iRightKey As Keys
+  Public m_iEnterKey As Keys
+
+  Public Sub New()
+    MyBase.New()
+    InitializeComponent()
+  End Sub
+
+  Private Sub SelectedLink_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Me.Cursor = Cursors.Cross
+    ' Centres the ring on the pointer; with an 80-pixel width, Left becomes X minus 40.
+    Me.Left = Cursor.Position.X - (Me.Width / 2)
+    Me.Top = Cursor.Position.Y - (Me.Height / 2)
+    m_iMouseMoveAmount = 6
+    Width = 48
+    Me.Invalidate()
+  End Sub
+
+  Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+    ' create an ellipse and display
+    Dim rectBorder As RectangleF
+    Dim gr As Graphics
+    Dim fntArrow As Font
+    Dim grpPath As New System.Drawing.Drawing2D.GraphicsPath
+    Dim rgn As System.Drawing.Region
+    Dim pUp As PointF() = New PointF(3) {}
+    Dim pDown As PointF() = New PointF(3) {}
+
+    ' Create ellipse.
+    grpPath.AddEllipse(Me.ClientRectangle)
+    ' Set form region to ellipse.
+    rgn = New System.Drawing.Region(grpPath)
+    ' Clipping the form to the ellipse, with the Fuchsia back colour matching TransparencyKey,
+    ' leaves only the drawn rings visible.
+    Me.Region = rgn
+    rectBorder = New System.Drawing.RectangleF(0, 0, Me.Width, Me.Height)
+    fntArrow = New Font(Me.Font.FontFamily, 55, FontStyle.Bold)
+    ' Draw to a graphics object
+    gr = Me.CreateGraphics
+    gr.DrawEllipse(New Pen(Color.LimeGreen, 10), rectBorder)
+    ' The blue ring sits 6 pixels inside the green one; at 48 by 32 it spans 36 by 20.
+    gr.DrawEllipse(New Pen(Color.Blue, 3), RectangleF.Inflate(rectBorder, -6, -6))
+    fntArrow.Dispose()
+    gr.Dispose()
+    grpPath.Dispose()
+    rgn.Dispose()
+  End Sub
+
+End Class

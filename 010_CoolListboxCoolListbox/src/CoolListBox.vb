@@ -265,12 +265,12 @@ Public Class CoolListBox
                     ' The arrows sit at fixed bands 60 and 30 pixels from the right edge, and
                     ' OnMouseDown hit-tests the same bands.
                     If m_iItemCurrentlyHighlighted = 1 Then ' Show scroll down button
-                        oGraphics.DrawImage(Drawing.Image.FromFile("images\scroll-down.png"), Me.Width - 30, 0, 27, m_iStatusHeight)
+                        oGraphics.DrawImage(Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-down.png")), Me.Width - 30, 0, 27, m_iStatusHeight)
                     ElseIf m_iItemCurrentlyHighlighted = m_oItemStrings.Count Then ' Show scroll up button
-                        oGraphics.DrawImage(Drawing.Image.FromFile("images\scroll-up.png"), Me.Width - 60, 0, 27, m_iStatusHeight)
+                        oGraphics.DrawImage(Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-up.png")), Me.Width - 60, 0, 27, m_iStatusHeight)
                     Else ' Show both
-                        oGraphics.DrawImage(Drawing.Image.FromFile("images\scroll-up.png"), Me.Width - 60, 0, 27, m_iStatusHeight)
-                        oGraphics.DrawImage(Drawing.Image.FromFile("images\scroll-down.png"), Me.Width - 30, 0, 27, m_iStatusHeight)
+                        oGraphics.DrawImage(Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-up.png")), Me.Width - 60, 0, 27, m_iStatusHeight)
+                        oGraphics.DrawImage(Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-down.png")), Me.Width - 30, 0, 27, m_iStatusHeight)
 
                     End If
                 End If
@@ -454,7 +454,7 @@ Public Class CoolListBox
 
                 m_iPreviousIndex = m_iItemCurrentlyHighlighted - 1
                 If m_iItemCurrentlyHighlighted = 1 Then Exit Sub
-                If m_oItemStrings.Count < m_iItemsShown Or m_iItemStart < m_iItemsShown Then
+                If m_oItemStrings.Count < m_iItemsShown Or m_iItemStart <= m_iItemsShown Then
                     m_iItemCurrentlyHighlighted = 1
                     m_iItemStart = 1
                     Me.Invalidate()
@@ -481,13 +481,12 @@ Public Class CoolListBox
             m_iPreviousIndex = m_iItemCurrentlyHighlighted - 1
             ' Turns the click height into a 1-based row on the visible page, and a click in the
             ' gap below a row counts as that row. Example: status 25, item height 40, separator 3,
-            ' Y 120 gives 95 \ 43 + 1 = 3.
-            iSelectedIndex = (e.Y - m_iStatusHeight) \ (m_iItemHeight + m_iItemSeparator) + 1
+            ' Y 120 gives 95 \ 43 + 1 = 3. Adding the page start turns the row into a 1-based
+            ' item number, so row 3 with start 6 is item 8.
+            iSelectedIndex = (e.Y - m_iStatusHeight) \ (m_iItemHeight + m_iItemSeparator) + m_iItemStart
 
             If iSelectedIndex <> iPreviousSelectedIndex Then
-                ' Adds the page start to turn the row into a 1-based item number, so row 3 with
-                ' start 6 is item 8.
-                m_iItemCurrentlyHighlighted = iSelectedIndex + m_iItemStart - 1
+                m_iItemCurrentlyHighlighted = iSelectedIndex
                 Me.Invalidate()
             End If
 
@@ -497,10 +496,10 @@ Public Class CoolListBox
         ElseIf e.Y > m_iStatusHeight And e.Clicks = 2 Then
 
             iPreviousSelectedIndex = m_iItemCurrentlyHighlighted
-            iSelectedIndex = (e.Y - m_iStatusHeight) \ (m_iItemHeight + m_iItemSeparator) + 1
+            iSelectedIndex = (e.Y - m_iStatusHeight) \ (m_iItemHeight + m_iItemSeparator) + m_iItemStart
 
             If iSelectedIndex <> iPreviousSelectedIndex Then
-                m_iItemCurrentlyHighlighted = iSelectedIndex + m_iItemStart - 1
+                m_iItemCurrentlyHighlighted = iSelectedIndex
                 Me.Invalidate()
             End If
 

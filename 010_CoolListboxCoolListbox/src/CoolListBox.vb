@@ -333,6 +333,13 @@ Public Class CoolListBox
             Me.Invalidate()
         End If
     End Sub
+    ''' <summary>
+    ''' No key is an input key, so the arrows reach ProcessDialogKey as in any window that doesn't ask
+    ''' for them (ListControl claims them under Mono).
+    ''' </summary>
+    Protected Overrides Function IsInputKey(ByVal keyData As System.Windows.Forms.Keys) As Boolean
+        Return False
+    End Function
     Protected Overrides Function ProcessDialogKey(ByVal keyData As System.Windows.Forms.Keys) As Boolean
         ' Masking with 255 drops the Shift, Ctrl and Alt bits, so a modified key still matches the
         ' configured key.

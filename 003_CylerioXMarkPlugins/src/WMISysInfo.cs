@@ -277,9 +277,9 @@ namespace Cylerio.XMark.Plugins
             managementNamedValueCollection.Add("IncludeClassOrigin", true);
             ObjectGetOptions options = new ObjectGetOptions(managementNamedValueCollection, new TimeSpan(0, 0, 0, 30), true);
             EnumerationOptions enumOptions = new EnumerationOptions();
-            enumOptions.UseAmendedQualifiers = true;
             try
             {
+                enumOptions.UseAmendedQualifiers = true;
                 mc = new ManagementClass(className, options);
                 if (mc != null)
                 {

@@ -42,7 +42,6 @@ namespace Cylerio.NETXP.Controls
 			{
 				// No range check is made here; the underlying list throws for a bad index.
 				List[index] = value;
-				RaiseChanged();
 			}
 		}
 
@@ -60,6 +59,7 @@ namespace Cylerio.NETXP.Controls
 		protected override void OnClear()
 		{
 			base.OnClear();
+			foreach (RebarBand band in this) band.Changed -= new EventHandler(item_Changed);
 		}
 
 		/// <summary>
@@ -79,6 +79,7 @@ namespace Cylerio.NETXP.Controls
 		protected override void OnInsertComplete(int index, object value)
 		{
 			base.OnInsertComplete(index, value);
+			((RebarBand) value).Changed += new EventHandler(item_Changed);
 			RaiseChanged();
 		}
 
@@ -88,6 +89,7 @@ namespace Cylerio.NETXP.Controls
 		protected override void OnRemoveComplete(int index, object value)
 		{
 			base.OnRemoveComplete(index, value);
+			((RebarBand) value).Changed -= new EventHandler(item_Changed);
 			RaiseChanged();
 		}
 
@@ -97,6 +99,8 @@ namespace Cylerio.NETXP.Controls
 		protected override void OnSetComplete(int index, object oldValue, object newValue)
 		{
 			base.OnSetComplete(index, oldValue, newValue);
+			((RebarBand) oldValue).Changed -= new EventHandler(item_Changed);
+			((RebarBand) newValue).Changed += new EventHandler(item_Changed);
 			RaiseChanged();
 		}
 
@@ -115,7 +119,6 @@ namespace Cylerio.NETXP.Controls
 		public int Add(RebarBand item)
 		{
 			int val = List.Add(item);
-			RaiseChanged();
 			return val;
 		}
 
@@ -137,7 +140,6 @@ namespace Cylerio.NETXP.Controls
 		public void Insert(int index, RebarBand item)
 		{
 			List.Insert(index, item);
-			RaiseChanged();
 		}
 
 		/// <summary>
@@ -151,7 +153,6 @@ namespace Cylerio.NETXP.Controls
 			RebarBand band = (RebarBand) List[index];
 
 			Remove(band);
-			RaiseChanged();
 		}
 
 		/// <summary>
@@ -164,7 +165,6 @@ namespace Cylerio.NETXP.Controls
 			if (!List.Contains(item)) return;
 
 			List.Remove(item);
-			RaiseChanged();
 		}
 
 		/// <summary>

@@ -115,7 +115,7 @@ namespace Cylerio.NETXP.Controls
 			{
 				// Hotlight and Selected are tested separately. When both flags are set, the pushed
 				// frame is drawn over the raised one.
-				if ((itemState & DrawItemState.Hotlight) != 0)
+				if ((itemState & DrawItemState.HotLight) != 0)
 					ControlPaint.DrawButton(g, chevRect, ButtonState.Normal);
 				if ((itemState & DrawItemState.Selected) != 0)
 					ControlPaint.DrawButton(g, chevRect, ButtonState.Pushed);
@@ -156,6 +156,9 @@ namespace Cylerio.NETXP.Controls
 			
 			public void DrawBackgroundBitmap(Graphics g, Rectangle rect)
 			{
+				// LinearGradientBrush throws on zero width or height, as in DrawBandBackground.
+				if (rect.Width <= 0 || rect.Height <= 0) return;
+
 				// Angle 0 runs the gradient left to right across the whole strip, again anchored
 				// at 0,0 rather than at rect's location.
 				LinearGradientBrush brush = new LinearGradientBrush(new Rectangle(0,0,rect.Width,rect.Height),
@@ -291,7 +294,7 @@ namespace Cylerio.NETXP.Controls
 
 				// The border is drawn one pixel smaller than the fill, because DrawRectangle
 				// covers width+1 pixels.
-				if ((itemState & DrawItemState.Hotlight) != 0)
+				if ((itemState & DrawItemState.HotLight) != 0)
 				{
 					LinearGradientBrush b1 = new LinearGradientBrush(r,
 						ColorTable.Dynamic.ToolbarButtonHoverGradientStart, 
@@ -425,7 +428,7 @@ namespace Cylerio.NETXP.Controls
 			{
 				Rectangle r = chevRect;
 
-				if ((itemState & DrawItemState.Hotlight) != 0)
+				if ((itemState & DrawItemState.HotLight) != 0)
 				{
 					// The flat look uses only the gradient end colour as a solid fill, so hover
 					// and pressed states carry no gradient.

@@ -28,7 +28,7 @@ namespace RenbeTra
 			txtMain.Text = Default;
 			this.Text = Title;
 			// Point.Empty and Size.Empty mean "not given", so (0,0) cannot be requested.
-			if (location!=System.Drawing.Point.Empty) this.Location = location;
+			if (location!=System.Drawing.Point.Empty) {this.StartPosition = FormStartPosition.Manual; this.Location = location;}
 			if (size!=System.Drawing.Size.Empty) this.Size = size;
 			else AutoSize();
 		}

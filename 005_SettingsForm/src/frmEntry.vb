@@ -54,6 +54,7 @@ Public Class frmEntry
     Private m_bCAPSLock As Boolean
     Private m_oRectangle As Rectangle
     Private m_oPreviousCollection As ComboBox.ObjectCollection
+    Private m_bIsPasswordEntry As Boolean
 
 
 #Region " Declares "
@@ -102,7 +103,7 @@ Public Class frmEntry
                         mRow = mRow + 1
                         If mRow = 5 Then
                             mRow = 0
-                        ElseIf (mRow = 2 Or mRow = 3) And mColumn > 13 Then
+                        ElseIf (mRow = 2 Or mRow = 3) And mColumn > 12 Then
                             mColumn = 12
                         ElseIf mRow = 4 And mColumn > 3 Then
                             mColumn = 3
@@ -458,9 +459,8 @@ Public Class frmEntry
                     m_iPreviousValueIndex = m_iPreviousValueIndex - 1
                     GoToPreviousEntriesAtIndex()
                 End If
-            Else
-                Exit Sub
             End If
+            Exit Sub
         End If
         Select Case mRow
             Case 0
@@ -890,7 +890,7 @@ Public Class frmEntry
     ''' width must be stored before ShowDialog because frmEntry_Load reads them. LoadCharacters runs
     ''' first so both arrays exist before any key event.
     ''' </summary>
-    Public Sub GetTextFromUser(ByRef szInitString As String, ByVal szTitle As String, ByVal oPoint As Point, ByVal iWidth As Integer, ByVal oPreviousItems As ComboBox.ObjectCollection, ByVal lHandle As System.IntPtr)
+    Public Sub GetTextFromUser(ByRef szInitString As String, ByVal szTitle As String, ByVal oPoint As Point, ByVal iWidth As Integer, ByVal oPreviousItems As ComboBox.ObjectCollection, ByVal lHandle As System.IntPtr, Optional ByVal bIsPasswordEntry As Boolean = False)
 
         lblEntry.Text = szInitString
         lblTitle.Text = szTitle
@@ -899,11 +899,22 @@ Public Class frmEntry
         m_iWidth = iWidth
         m_oPreviousCollection = oPreviousItems
         m_lWindHandle = lHandle
+        m_bIsPasswordEntry = bIsPasswordEntry
         LoadCharacters()
         ShowDialog()
         ' Runs once the dialog is hidden or closed. It picks up lblEntry as edited, including any
         ' CR LF from Enter.
         szInitString = lblEntry.Text
+    End Sub
+
+    ''' <summary>
+    ''' A password entry keeps its text in lblEntry but shows one * per character.
+    ''' </summary>
+    Private Sub lblEntry_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles lblEntry.Paint
+        If m_bIsPasswordEntry Then
+            e.Graphics.Clear(lblEntry.BackColor)
+            TextRenderer.DrawText(e.Graphics, New String("*"c, Len(lblEntry.Text)), lblEntry.Font, lblEntry.ClientRectangle, lblEntry.ForeColor, TextFormatFlags.VerticalCenter)
+        End If
     End Sub
 
     ''' <summary>
@@ -954,7 +965,9 @@ Public Class frmEntry
             m_iNavigatingPrevious = 0
         End If
 
-        If (m_iNavigatingPrevious > 0) Then
+        ' szText is the key being left, so it is read from the cursor column, not from the history
+        ' mode just set above.
+        If mColumn = 14 Then
             szText = "NavigateEntries"
         Else
             If mRow = 2 And mColumn = 0 Then szText = "CAPS"
@@ -972,9 +985,7 @@ Public Class frmEntry
 
 
         ' Maps the clicked label back to a grid cell by its text, taking the first match in row
-        ' order. A label whose text is in no cell leaves both loops at their end values, row 5 and
-        ' column 14. The history-column code below then runs, and HandleKeyPress matches no row
-        ' case.
+        ' order. Only the arrows are in no cell.
         For iRowPointer = 0 To UBound(mTextEntryArray, 1)
 
             For iColumnPointer = 0 To UBound(mTextEntryArray, 2)
@@ -988,13 +999,16 @@ Public Class frmEntry
 
         Next
 
-        ' lblOK is placed at row 4, column 3 directly rather than by its text.
+        ' lblOK is placed at row 4, column 3 directly rather than by its text. An arrow selects the
+        ' history column and keeps the row, so the remote keys can leave it again.
         If sender Is lblOK Then
             mColumn = 3
             mRow = 4
-        Else
+        ElseIf bDone Then
             mRow = iRowPointer
             mColumn = iColumnPointer
+        Else
+            mColumn = 14
         End If
 
         If mColumn = 14 Then

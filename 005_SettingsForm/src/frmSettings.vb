@@ -29,6 +29,8 @@ Public Class frmSettings
         Button
         NumberComboBox
         Label
+        NUDIncrementer = NumberComboBox
+        GroupList = Combobox
     End Enum
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -341,6 +343,8 @@ Public Class frmSettings
             oLabel.BackColor = Color.Black
             oLabel.ForeColor = Color.Turquoise
             Me.Controls.Add(oLabel)
+            m_oPageCollection.Item(m_iPageIndex).Add(oLabel)
+            m_ControlCollection.Add(ControlType.Label)
             m_iYLocation += 42
             m_iTabIndex += 1
             oHamedia.Font = Me.Font
@@ -362,6 +366,7 @@ Public Class frmSettings
             oHamedia.m_ScreenSize = m_oRectangle
             oHamedia.UpdateTextbox()
             Me.Controls.Add(oHamedia)
+            m_oPageCollection.Item(m_iPageIndex).Add(oHamedia)
             m_ControlCollection.Add(iType)
 
             m_iYLocation += (iHeight + 30)
@@ -434,6 +439,8 @@ Public Class frmSettings
                 End If
             End If
         Next x
+        ' Caption labels and plain Label fields took slots above but gave no value.
+        ReDim Preserve szReturnValues(i - 4)
         Return szReturnValues
     End Function
 

@@ -35,7 +35,8 @@ Public Class haMediaButton
     Public m_iUpKey As Keys
     Public m_iDownKey As Keys
     Private m_szApplicationRootPath As String
-  Private m_TextLabel As String
+  ' Mono's window creation takes no Nothing for the text, and the designer sets none.
+  Private m_TextLabel As String = ""
   Private m_bSelected As Boolean
   Private m_bNumberItemType As Boolean
   Private m_oSelectedImage

@@ -1,0 +1,230 @@
+Imports System.Linq
+Imports System.Reflection
+Imports SettingsForm
+
+Public Class SettingsFormTests
+
+    Private Shared Sub Press(ByVal oControl As Control, ByVal key As Keys)
+        oControl.GetType().GetMethod("ProcessDialogKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oControl, New Object() {key})
+    End Sub
+
+    Private Shared Sub Click(ByVal oControl As Control)
+        GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oControl, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+    End Sub
+
+    ' The remote keys on frmEntry, one letter each: Left, Right, Up, Down, Enter.
+    Private Shared Sub Type(ByVal oEntry As Form, ByVal szKeys As String)
+        For Each c As Char In szKeys
+            Dim key As Keys = {Keys.Left, Keys.Right, Keys.Up, Keys.Down, Keys.Enter}("LRUDE".IndexOf(c))
+            GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oEntry, New Object() {New KeyEventArgs(key)})
+        Next
+    End Sub
+
+    ' Runs oSteps once the modal form is on screen, then hides it, which ends ShowDialog. A failing
+    ' step is thrown again by the returned check.
+    Private Shared Function WhenShown(ByVal oForm As Form, ByVal oSteps As Action) As Action
+        Dim oError As Exception = Nothing
+        AddHandler oForm.Shown, Sub()
+                                    Try
+                                        oSteps()
+                                    Catch ex As Exception
+                                        oError = ex
+                                    End Try
+                                    oForm.Hide()
+                                End Sub
+        Return Sub()
+                   If oError IsNot Nothing Then Throw New Exception("step failed", oError)
+               End Sub
+    End Function
+
+    Private Shared Function NewSettings() As frmSettings
+        Dim oForm As New frmSettings
+        oForm.m_iEnterKey = Keys.Enter
+        oForm.m_iLeftKey = Keys.Left
+        oForm.m_iRightKey = Keys.Right
+        oForm.m_iUpKey = Keys.Up
+        oForm.m_iDownKey = Keys.Down
+        oForm.SetSize(New Rectangle(0, 0, 640, 480))
+        Return oForm
+    End Function
+
+    Private Shared Function NewEntry() As frmEntry
+        Dim oEntry As New frmEntry
+        oEntry.m_iEnterKey = Keys.Enter
+        oEntry.m_iLeftKey = Keys.Left
+        oEntry.m_iRightKey = Keys.Right
+        oEntry.m_iUpKey = Keys.Up
+        oEntry.m_iDownKey = Keys.Down
+        Return oEntry
+    End Function
+
+    Private Shared Function History() As ComboBox.ObjectCollection
+        Dim oBox As New ComboBox
+        oBox.Items.Add("www.one.org")
+        oBox.Items.Add("www.two.org")
+        Return oBox.Items
+    End Function
+
+    <Fact>
+    Public Sub SettingsReturnOneValuePerFieldAndTheKeysMoveBetweenFieldsAndPages()
+        Dim oForm = NewSettings()
+        oForm.AddControl(frmSettings.ControlType.Textbox, {"Home page:", "www.example.org"})
+        oForm.AddControl(frmSettings.ControlType.Checkbox, {"Splash Screen?", "True"})
+        oForm.AddControl(frmSettings.ControlType.NUDIncrementer, {"Font size:", "3", "0", "7"})
+        oForm.AddControl(frmSettings.ControlType.Label, {"Remote keys on the next page", "1", "0"})
+        oForm.AddPage("Keys")
+        oForm.AddControl(frmSettings.ControlType.GroupList, {"Up", "0", "UP", "DOWN"})
+        Dim oFocused As Control = Nothing
+        Dim bTextboxShown, bGroupShown As Boolean
+        Dim oCheck = WhenShown(oForm, Sub()
+                                          Dim oBox = oForm.Controls.OfType(Of haMediaCheckbox)().Single()
+                                          oBox.Focus()
+                                          Press(oBox, Keys.Enter)
+                                          Press(oBox, Keys.Down)
+                                          oFocused = oForm.ActiveControl
+                                          Press(oFocused, Keys.Enter)
+                                          Press(oForm.Controls.OfType(Of SettingsForm.haMediaButton)().Single(Function(b) b.Text = "Keys"), Keys.Enter)
+                                          bTextboxShown = oForm.Controls.OfType(Of haMediaTextbox)().Single().Visible
+                                          Dim oGroup = oForm.Controls.OfType(Of haMediaComboBox)().Last()
+                                          bGroupShown = oGroup.Visible
+                                          Press(oGroup, Keys.Enter)
+                                          Press(oForm.Controls("btnOK"), Keys.Enter)
+                                      End Sub)
+        Dim szValues = oForm.ShowDialogToUser("Settings")
+        oCheck()
+        Assert.Equal(New String() {"www.example.org", "False", "4", "DOWN"}, szValues)
+        Assert.IsType(Of haMediaComboBox)(oFocused)
+        Assert.False(bTextboxShown)
+        Assert.True(bGroupShown)
+    End Sub
+
+    <Fact>
+    Public Sub CancelReturnsNoValues()
+        Dim oForm = NewSettings()
+        oForm.AddControl(frmSettings.ControlType.Checkbox, {"Splash Screen?", "True"})
+        Dim oCheck = WhenShown(oForm, Sub() Press(oForm.Controls("btnCancel"), Keys.Enter))
+        Dim szValues = oForm.ShowDialogToUser("Settings")
+        oCheck()
+        Assert.Empty(szValues)
+    End Sub
+
+    <Fact>
+    Public Sub TextboxEditsItsTextOnTheKeyboardAtTheBottomOfTheScreen()
+        Dim oForm = NewSettings()
+        oForm.AddControl(frmSettings.ControlType.Textbox, {"Home page:", "abc"})
+        Dim oKeyboard As Rectangle
+        Dim oTimer As New Timer With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim oEntry = Application.OpenForms.OfType(Of frmEntry)().FirstOrDefault(Function(f) f.Visible)
+                                    If oEntry Is Nothing Then Exit Sub
+                                    oTimer.Stop()
+                                    oKeyboard = oEntry.Bounds
+                                    Type(oEntry, "UEDE")
+                                End Sub
+        Dim oCheck = WhenShown(oForm, Sub()
+                                          oTimer.Start()
+                                          Press(oForm.Controls.OfType(Of haMediaTextbox)().Single(), Keys.Enter)
+                                          Press(oForm.Controls("btnOK"), Keys.Enter)
+                                      End Sub)
+        Dim szValues = oForm.ShowDialogToUser("Settings")
+        oCheck()
+        Assert.Equal(New String() {"abcv"}, szValues)
+        Assert.Equal(New Rectangle(0, 480 - 272, 640, 272), oKeyboard)
+    End Sub
+
+    <Fact>
+    Public Sub KeyboardTypesTheKeysUnderTheCursorAndReturnsTheTextOnOK()
+        Dim oEntry = NewEntry()
+        Dim oBounds As Rectangle
+        Dim szSeen As New List(Of String)
+        Dim oCheck = WhenShown(oEntry, Sub()
+                                           oBounds = oEntry.Bounds
+                                           ' Shift, Z, www., CAPS, A, A, CAPS, Space, Backspace
+                                           Type(oEntry, "LLLEUERRRRRRRRRREULLLLLLLLLLEREELEDDRREUUUURRRRRRRRRRRE")
+                                           szSeen.Add(oEntry.Controls("lblEntry").Text)
+                                           ' the history arrows, down then up
+                                           Type(oEntry, "RE")
+                                           szSeen.Add(oEntry.Controls("lblEntry").Text)
+                                           Type(oEntry, "UE")
+                                           szSeen.Add(oEntry.Controls("lblEntry").Text)
+                                           ' Erase, x, OK
+                                           Type(oEntry, "DDLLE")
+                                           szSeen.Add(oEntry.Controls("lblEntry").Text)
+                                           Type(oEntry, "UEDRRE")
+                                       End Sub)
+        Dim szText As String = "ab"
+        oEntry.GetTextFromUser(szText, "Address:", New Point(10, 200), 700, History(), IntPtr.Zero)
+        oCheck()
+        Assert.Equal(New Rectangle(10, 200, 700, 272), oBounds)
+        Assert.Equal(New String() {"abZwww.AA", "www.two.org", "www.one.org", ""}, szSeen)
+        Assert.Equal("x", szText)
+    End Sub
+
+    <Fact>
+    Public Sub DownFromTheLastKeyOfRowOneLandsOnEnter()
+        Dim oEntry = NewEntry()
+        Dim oCheck = WhenShown(oEntry, Sub() Type(oEntry, "UUURRRRRRRRRRDE"))
+        Dim szText As String = "ab"
+        oEntry.GetTextFromUser(szText, "", New Point(0, 0), 640, History(), IntPtr.Zero)
+        oCheck()
+        Assert.Equal("ab" & vbCrLf, szText)
+    End Sub
+
+    <Fact>
+    Public Sub KeysAndClicksKeepWorkingAfterAClickOnAHistoryArrow()
+        Dim oEntry = NewEntry()
+        Dim oCheck = WhenShown(oEntry, Sub()
+                                           Click(oEntry.Controls("lblDown"))
+                                           Click(oEntry.Controls("Label29"))
+                                           Click(oEntry.Controls("lblUp"))
+                                           Type(oEntry, "RRRE")
+                                       End Sub)
+        Dim szText As String = ""
+        oEntry.GetTextFromUser(szText, "", New Point(0, 0), 640, History(), IntPtr.Zero)
+        oCheck()
+        Assert.Equal("www.one.orgc", szText)
+    End Sub
+
+    <Fact>
+    Public Sub PasswordEntryShowsOnlyStarsAndReturnsTheRealText()
+        Dim oEntry = NewEntry()
+        Dim szShown As New List(Of String)
+        Dim oCheck = WhenShown(oEntry, Sub()
+                                           Dim oLabel = oEntry.Controls("lblEntry")
+                                           For Each szTyped In {"ab", "xy"}
+                                               oLabel.Text = szTyped
+                                               Dim oBitmap As New Bitmap(oLabel.Width, oLabel.Height)
+                                               oLabel.DrawToBitmap(oBitmap, New Rectangle(0, 0, oLabel.Width, oLabel.Height))
+                                               Dim oStream As New IO.MemoryStream
+                                               oBitmap.Save(oStream, Imaging.ImageFormat.Png)
+                                               szShown.Add(Convert.ToBase64String(oStream.ToArray()))
+                                           Next
+                                           Type(oEntry, "UEDE")
+                                       End Sub)
+        Dim szText As String = "secret"
+        oEntry.GetTextFromUser(szText, "", New Point(0, 0), 640, History(), IntPtr.Zero, True)
+        oCheck()
+        Assert.Equal(szShown(0), szShown(1))
+        Assert.Equal("xyv", szText)
+    End Sub
+
+    <Fact>
+    Public Sub ComboBoxStepsWithEnterOnPlusAndMinusAndRaisesItemClicked()
+        Dim oBox As New haMediaComboBox
+        oBox.m_iEnterKey = Keys.Enter
+        oBox.m_iRightKey = Keys.Right
+        oBox.m_iLeftKey = Keys.Left
+        For Each szItem In {"a", "b", "c"}
+            oBox.Items.Add(szItem)
+        Next
+        Dim iClicked As New List(Of Integer)
+        AddHandler oBox.ItemClicked, Sub(s, i) iClicked.Add(i)
+        ' "+" to b, Right to "-", back to a, then "+" up to c where the highlight turns to "-"
+        For Each key In {Keys.Enter, Keys.Right, Keys.Enter, Keys.Enter, Keys.Enter, Keys.Enter}
+            Press(oBox, key)
+        Next
+        Assert.Equal(New Integer() {2, 1, 2, 3, 2}, iClicked)
+        Assert.Equal(1, oBox.SelectedIndex)
+    End Sub
+
+End Class

@@ -156,7 +156,8 @@ namespace Cylerio.XMark.Diag
 		/// </summary>
 		protected override void Dispose( bool disposing )
 		{
-			plugins.FreePlugins();
+			if (disposing && plugins != null)
+				plugins.FreePlugins();
 
 			base.Dispose( disposing );
 		}

@@ -122,7 +122,6 @@ namespace Cylerio.XMark
 			// 
 			// grpWizards: the plug-ins' group links
 			// 
-			this.grpWizards.Anchor = System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left | System.Windows.Forms.AnchorStyles.Right;
 			this.grpWizards.Location = new System.Drawing.Point(216, 12);
 			this.grpWizards.Size = new System.Drawing.Size(360, 104);
 			this.grpWizards.Text = "Wizards";

@@ -7,9 +7,7 @@ Imports MSWEBDVDLib
 ''' frmMain started as the program starts it: its Load reads the command line (set through Mono's
 ''' runtime), the keys from ../zaldeTo.cfg beside the build, and the disc from DV/VIDEO_TS in the
 ''' working folder (chapters of 10 and 20 seconds in title 1, one of 5 seconds in title 2).
-''' Tests that read or move zaldeTo.cfg share this collection.
 ''' </summary>
-<Collection("zaldeTo.cfg")>
 Public Class ZaldeToDVDTests
     Implements IDisposable
 

@@ -45,6 +45,38 @@ namespace Cylerio.XMark.Host
 		public static string XMarkPath = null;
 		public static ServiceSettings settings = new ServiceSettings();
 
+		[STAThread]
+		public static void Main()
+		{
+			Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory);
+			sw = new StreamWriter("XMHost.lock");
+			sw.AutoFlush = true;
+			File.Delete("Kill");
+			string settingsFile = Path.Combine("Data", "ServiceSettings.xml");
+			if (File.Exists(settingsFile))
+				settings = (ServiceSettings)Utility.Deserialize(settingsFile, typeof(ServiceSettings));
+			tn = new TaskbarNotifier();
+
+			contextMenu1.MenuItems.Add("Start service", new EventHandler(menuItem1_Click));
+			contextMenu1.MenuItems.Add("Stop service", new EventHandler(menuItem2_Click));
+			ni = new NotifyIcon();
+			ni.Icon = System.Drawing.SystemIcons.Application;
+			ni.Text = "XMark";
+			ni.ContextMenu = contextMenu1;
+			ni.DoubleClick += new EventHandler(ni_DoubleClick);
+			ni.Visible = true;
+
+			Application.AddMessageFilter(new MsgFilter());
+			timer = new System.Windows.Forms.Timer();
+			timer.Interval = 1000;
+			timer.Tick += new EventHandler(timer_Tick);
+			timer.Start();
+			Application.Run();
+
+			sw.Close();
+			File.Delete("XMHost.lock");
+		}
+
 		private static void timer_Tick(object sender, EventArgs e)
 		{
 			if(process != null)

@@ -1,0 +1,204 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Reflection;
+using System.Runtime.Remoting;
+using System.Threading;
+using System.Windows.Forms;
+using System.Xml.Serialization;
+using Cylerio.Encryption;
+using Cylerio.NETXP.Utility;
+using Cylerio.XMark.Engine;
+using Cylerio.XMark.Plugins;
+using Cylerio.XMark.Services;
+using Xunit;
+
+namespace CSTests
+{
+    // XMHost runs here, in its own folder (the tests' one, which holds Service.exe and
+    // Password.xml too); the service it starts listens on TCP 7072, which must be free.
+    public class ServiceTests
+    {
+        static readonly Type Startup = Type.GetType("Cylerio.XMark.Host.Startup, XMHost");
+
+        static object Field(string name) => Startup.GetField(name).GetValue(null);
+
+        static void Handler(string name) =>
+            Startup.GetMethod(name, BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { null, EventArgs.Empty });
+
+        // Runs the host's Main as a fresh start; step(n) runs every 200 ms inside its message
+        // loop. A failing step stops the host as its Stop item does and is thrown afterwards.
+        static void RunHost(Action<int> step)
+        {
+            Startup.GetField("killed").SetValue(null, false);
+            Startup.GetField("settings").SetValue(null, new ServiceSettings());
+            Exception error = null;
+            int n = 0;
+            System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer();
+            timer.Interval = 200;
+            timer.Tick += delegate
+            {
+                try
+                {
+                    if (n == 150)
+                        throw new TimeoutException("XMHost did not stop");
+                    step(n++);
+                }
+                catch (Exception e)
+                {
+                    error = error ?? e;
+                    File.CreateText("Kill").Close();
+                    if (n++ > 160)
+                        Application.Exit();
+                }
+            };
+            timer.Start();
+            Startup.GetMethod("Main").Invoke(null, null);
+            timer.Dispose();
+            if (error != null)
+                throw new Exception(error.Message, error);
+        }
+
+        static PluginManager Reach(string kind, string password)
+        {
+            PluginManager manager = (PluginManager)Activator.GetObject(typeof(PluginManager),
+                "tcp://127.0.0.1:7072/XMark/Plugins/Server/" + kind + "/" + Service.AlphaEncode(password));
+            for (int i = 0; ; i++)
+            {
+                try
+                {
+                    manager.Initialize();
+                    return manager;
+                }
+                catch (Exception e) when (!(e is RemotingException) && i < 50)
+                {
+                    Thread.Sleep(200);
+                }
+            }
+        }
+
+        // Starts the service through the host's handler, runs use on it, then stops it with the
+        // host's Stop item; the service and the host end.
+        static void RunService(string startHandler, Action use)
+        {
+            TcpListener listener = new TcpListener(IPAddress.Loopback, 7072);
+            try
+            {
+                listener.Start();
+            }
+            catch (SocketException)
+            {
+                Assert.Fail("TCP port 7072 is in use (another X-Mark service?); the service tests need it free.");
+            }
+            listener.Stop();
+            Process service = null;
+            try
+            {
+                RunHost(n =>
+                {
+                    if (n == 0)
+                    {
+                        Handler(startHandler);
+                        service = (Process)Field("process");
+                    }
+                    else if (n == 1)
+                    {
+                        use();
+                        Handler("menuItem2_Click");
+                    }
+                });
+                Assert.True(service.WaitForExit(10000));
+                Assert.False(File.Exists("Kill"));
+                Assert.False(File.Exists("XMHost.lock"));
+                Assert.False(((NotifyIcon)Field("ni")).Visible);
+                Assert.Equal("The XMark service has stopped.", typeof(TaskbarNotifier).GetField("text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(Field("tn")));
+            }
+            finally
+            {
+                if (service != null && !service.WaitForExit(5000))
+                    service.Kill();
+            }
+        }
+
+        [Fact]
+        public void HostStartsAndWritesItsHeartbeatEachTick()
+        {
+            Directory.CreateDirectory(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"));
+            ServiceSettings quiet = new ServiceSettings();
+            quiet.ShowNotifications = false;
+            string settings = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "ServiceSettings.xml");
+            Utility.Serialize(quiet, settings, false);
+            File.CreateText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Kill")).Close();
+            string beats = null;
+            try
+            {
+                RunHost(n =>
+                {
+                    if (n == 12)
+                    {
+                        using (StreamReader r = new StreamReader(new FileStream("XMHost.lock", FileMode.Open, FileAccess.Read, FileShare.ReadWrite)))
+                            beats = r.ReadToEnd();
+                        File.CreateText("Kill").Close();
+                    }
+                });
+            }
+            finally
+            {
+                File.Delete(settings);
+            }
+            Assert.StartsWith("XMHOST" + Environment.NewLine + "XMHOST" + Environment.NewLine, beats);
+            Assert.False(File.Exists("XMHost.lock"));
+            Assert.False(File.Exists("Kill"));
+            Assert.False(((TaskbarNotifier)Field("tn")).Visible);
+        }
+
+        [Fact]
+        public void StartServiceFromTheMenuReachesTheTunePluginsAndStopEndsIt()
+        {
+            string folder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, PluginsTests.PluginFolder("Remote"));
+            RunService("menuItem1_Click", () =>
+            {
+                PluginManager manager = Reach("Tune", "xmark");
+                manager.LoadPlugins(folder, true);
+                PluginInfo info;
+                ((IPlugin)Assert.Single(manager.Plugins)).GetPluginInfo(out info);
+                Assert.Equal("Tiny", info.Name);
+                // A second start while the service runs does nothing.
+                Process service = (Process)Field("process");
+                Handler("ni_DoubleClick");
+                Assert.Same(service, Field("process"));
+            });
+        }
+
+        [Fact]
+        public void AWrongPasswordDoesNotReachThePlugins()
+        {
+            RunService("ni_DoubleClick", () =>
+            {
+                Reach("Tests", "xmark");
+                Assert.Throws<RemotingException>(() => Reach("Tests", "XMark"));
+                Assert.Throws<RemotingException>(() => Reach("Tune", "xmar"));
+            });
+        }
+
+        [Fact]
+        public void AlphaEncodeWritesEachCharacterAsFourLetters()
+        {
+            Assert.Equal("aahiaagiaaejaaeh", Service.AlphaEncode("xhIG"));
+            Assert.Equal("pppp", Service.AlphaEncode("\uffff"));
+            Assert.Equal("", Service.AlphaEncode(""));
+        }
+
+        [Fact]
+        public void TheShippedPasswordDecryptsToTheDefault()
+        {
+            string text;
+            using (StreamReader r = new StreamReader(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Password.xml")))
+                text = (string)new XmlSerializer(typeof(string)).Deserialize(r);
+            Assert.Equal("xmark", new BlowfishSimple("BLOWFISH_KEY_PLACEHOLDER").Decrypt(text));
+            Assert.ThrowsAny<Exception>(() => new BlowfishSimple("another key").Decrypt(text));
+        }
+    }
+}

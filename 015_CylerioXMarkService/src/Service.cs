@@ -38,10 +38,11 @@ namespace Cylerio.XMark.Services
 			inStream.Close();
 			password = AlphaEncode(new BlowfishSimple("BLOWFISH_KEY_PLACEHOLDER").Decrypt(password));
 
-			TcpChannel channel = new TcpChannel(7072);
-			ChannelServices.RegisterChannel(channel, false);
+			// Published before the port opens, so that no client finds the port without them.
 			RemotingServices.Marshal(new PluginManager(), "XMark/Plugins/Server/Tune/" + password);
 			RemotingServices.Marshal(new PluginManager(), "XMark/Plugins/Server/Tests/" + password);
+			TcpChannel channel = new TcpChannel(7072);
+			ChannelServices.RegisterChannel(channel, false);
 
 			// The host deletes Kill soon after it sees it, so its creation is watched as well.
 			ManualResetEvent killed = new ManualResetEvent(false);

@@ -16,13 +16,13 @@ namespace CSTests
     public class PluginsTests
     {
         // A folder below the program's folder holding the tiny plug-in, built from source.
-        internal static string PluginFolder(string name)
+        static string PluginFolder(string name)
         {
             string folder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PluginsTests", name);
             Directory.CreateDirectory(folder);
             CompilerParameters options = new CompilerParameters(new[] { "System.dll", typeof(IPlugin).Assembly.Location }, Path.Combine(folder, name + ".dll"));
             CompilerResults results = new CSharpCodeProvider().CompileAssemblyFromSource(options,
-                "using Cylerio.XMark.Plugins; public class NotAPlugin {} public class Tiny : System.MarshalByRefObject, IPlugin, System.IDisposable { public static int Disposed; PluginInfo info;" +
+                "using Cylerio.XMark.Plugins; public class NotAPlugin {} public class Tiny : IPlugin, System.IDisposable { public static int Disposed; PluginInfo info;" +
                 " public object Settings { get; set; } public void SaveSettings() {} public void LoadSettings() {} public void Dispose() { Disposed++; }" +
                 " public void SetPluginInfo(PluginInfo i) { info = i; } public void GetPluginInfo(out PluginInfo i) { i = info; } }");
             Assert.Empty(results.Errors);

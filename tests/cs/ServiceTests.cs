@@ -1,7 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
-using System.Net;
+using System.Linq;
 using System.Net.Sockets;
 using System.Reflection;
 using System.Runtime.Remoting;
@@ -42,7 +42,7 @@ namespace CSTests
             {
                 try
                 {
-                    if (n == 150)
+                    if (n > 150)
                         throw new TimeoutException("XMHost did not stop");
                     step(n++);
                 }
@@ -65,17 +65,20 @@ namespace CSTests
         {
             PluginManager manager = (PluginManager)Activator.GetObject(typeof(PluginManager),
                 "tcp://127.0.0.1:7072/XMark/Plugins/Server/" + kind + "/" + Service.AlphaEncode(password));
-            for (int i = 0; ; i++)
+            manager.Initialize();
+            return manager;
+        }
+
+        static bool Open()
+        {
+            try
             {
-                try
-                {
-                    manager.Initialize();
-                    return manager;
-                }
-                catch (Exception e) when (!(e is RemotingException) && i < 50)
-                {
-                    Thread.Sleep(200);
-                }
+                new TcpClient("127.0.0.1", 7072).Close();
+                return true;
+            }
+            catch (SocketException)
+            {
+                return false;
             }
         }
 
@@ -83,16 +86,7 @@ namespace CSTests
         // host's Stop item; the service and the host end.
         static void RunService(string startHandler, Action use)
         {
-            TcpListener listener = new TcpListener(IPAddress.Loopback, 7072);
-            try
-            {
-                listener.Start();
-            }
-            catch (SocketException)
-            {
-                Assert.Fail("TCP port 7072 is in use (another X-Mark service?); the service tests need it free.");
-            }
-            listener.Stop();
+            Assert.False(Open(), "TCP port 7072 is in use (another X-Mark service?); the service tests need it free.");
             Process service = null;
             try
             {
@@ -105,6 +99,13 @@ namespace CSTests
                     }
                     else if (n == 1)
                     {
+                        // The service publishes its managers before it opens the port.
+                        for (int i = 0; !Open(); i++)
+                        {
+                            if (i == 50)
+                                throw new TimeoutException("The service did not open TCP port 7072.");
+                            Thread.Sleep(200);
+                        }
                         use();
                         Handler("menuItem2_Click");
                     }
@@ -155,16 +156,15 @@ namespace CSTests
         }
 
         [Fact]
-        public void StartServiceFromTheMenuReachesTheTunePluginsAndStopEndsIt()
+        public void StartServiceFromTheMenuReachesTheTweaksAndStopEndsIt()
         {
-            string folder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, PluginsTests.PluginFolder("Remote"));
+            string tweaks = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../bin/XMark/Plugins/Server/Tune"));
             RunService("menuItem1_Click", () =>
             {
                 PluginManager manager = Reach("Tune", "xmark");
-                manager.LoadPlugins(folder, true);
-                PluginInfo info;
-                ((IPlugin)Assert.Single(manager.Plugins)).GetPluginInfo(out info);
-                Assert.Equal("Tiny", info.Name);
+                manager.LoadPlugins(tweaks, true);
+                Assert.Equal(6, manager.Plugins.Count);
+                Assert.Contains(manager.Plugins.Cast<ITuneUp>(), t => t.Name == "Startup and Shutdown");
                 // A second start while the service runs does nothing.
                 Process service = (Process)Field("process");
                 Handler("ni_DoubleClick");

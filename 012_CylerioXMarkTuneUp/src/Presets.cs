@@ -465,9 +465,9 @@ namespace Cylerio.XMark.TuneUp
 			foreach(string file in files)
 			{
 				// Every file except the preset's own descriptor holds one tune-up's settings. The
-				// match is case-insensitive and includes the leading backslash, so a file such as
+				// match is case-insensitive and on the whole file name, so a file such as
 				// "MyPreset.xml" still counts as a tune-up.
-				if(!file.ToLower().EndsWith(@"\preset.xml"))
+				if(!Path.GetFileName(file).ToLower().Equals("preset.xml"))
 				{
 					locations += "» ";
 					// Only the last extension is stripped, and the remaining dots separate the
@@ -503,7 +503,7 @@ namespace Cylerio.XMark.TuneUp
 				string[] files = Directory.GetFiles(path);
 				foreach(string file in files)
 				{
-					if(!file.ToLower().EndsWith(@"\preset.xml"))
+					if(!Path.GetFileName(file).ToLower().Equals("preset.xml"))
 					{
 						try
 						{

@@ -879,6 +879,14 @@ namespace Cylerio.XMark.TuneUp
 			string readStr;
 			readStr = inStream.ReadToEnd();			
 			tune.DeserializeConfig(readStr);
+			try
+			{
+				propertyGrid1.SelectedObject = null;
+				propertyGrid1.SelectedObject = (treeView1.SelectedNode.Tag as Cylerio.XMark.Plugins.ITuneUp).Configuration;
+			}
+			catch (System.Exception)
+			{
+			}
 		}
 
 		private void BackupData(Cylerio.XMark.Plugins.ITuneUp tune, System.DateTime date)
@@ -1122,6 +1130,11 @@ namespace Cylerio.XMark.TuneUp
 				pd.Date = System.DateTime.Now;
 			
 				string pre_name = pd.Name;
+				if (pre_name.Length == 0)
+				{
+					Cylerio.NETXP.Utility.Msg.Notify(this, Application.ProductName, "An invalid name was entered for the preset name. The name should not be empty.");
+					return;
+				}
 				foreach (System.Char c in System.IO.Path.InvalidPathChars)
 				{
 					if (pre_name.IndexOf(c.ToString()) > -1)
@@ -1390,7 +1403,8 @@ namespace Cylerio.XMark.TuneUp
 								{
 									sys.Categories[l].Tweaks[j].Properties[i] = new Cylerio.XMark.TuneUp.XML.Property();
 									sys.Categories[l].Tweaks[j].Properties[i].Name = pro.Name;
-									sys.Categories[l].Tweaks[j].Properties[i].Value = pro.GetValue((tun.Tag as Cylerio.XMark.Plugins.ITuneUp).Configuration, null).ToString();
+									// Through the getter: Mono's PropertyInfo.GetValue does not reach through a remoting proxy.
+									sys.Categories[l].Tweaks[j].Properties[i].Value = pro.GetGetMethod().Invoke((tun.Tag as Cylerio.XMark.Plugins.ITuneUp).Configuration, null).ToString();
 									i++;
 								}
 								catch (System.Exception)

@@ -69,7 +69,7 @@ namespace CSTests
             return manager;
         }
 
-        static bool Open()
+        internal static bool Open()
         {
             try
             {

@@ -265,7 +265,9 @@ namespace CSTests
                 text = true;
                 Click(s, "xpLink4_LinkClicked");
                 Assert.EndsWith("Report.txt", ((mshtml.HTMLDocument)browser.Document).url);
-                Assert.StartsWith("SYSTEM TUNE-UP FOR " + Dns.GetHostName().ToUpper(), File.ReadAllText(Path.Combine(Home, "Reports/Tune/Report.txt")));
+                string report = File.ReadAllText(Path.Combine(Home, "Reports/Tune/Report.txt"));
+                Assert.StartsWith("SYSTEM TUNE-UP FOR " + Dns.GetHostName().ToUpper(), report);
+                Assert.Contains(" ClassicShell" + new string(' ', 18) + "False", report);
                 Click(s, "xpLink4_LinkClicked");
                 Click(s, "xpLink4_LinkClicked");
                 object none = null;

@@ -241,7 +241,7 @@ Public Class frmMain
         ' link state.
         m_oTextArea = Nothing
         m_szCurrentPage = m_Doc.url
-        mAcceleration = 1
+        m_iAccelerationMax = 1
         m_iTopOffset = 0
         m_iLinkIndex = 1
         m_bLinkClicked = False
@@ -709,7 +709,7 @@ Public Class frmMain
                     End If
 
                 Case m_iRefreshKey
-                    WebBrowser.Refresh()
+                    BrowserRefresh()
                     HandleKeypress = True
                 Case m_iScrollUp 'scroll up the whole page
                     ' A page scroll equals the window height, set in InitializeSettings.
@@ -1355,19 +1355,19 @@ Public Class frmMain
         If oAppSettings.ChildNodes.Count > 0 Then
             ' The RemoteButton whose Code equals the stored name supplies its Key attribute as the
             ' key code. For example, a stored "UP" selects RemoteButton[@Code='UP'].
-            m_iForwardKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szForward & "']").Attributes.Item("Key").Value, Integer)
-            m_iScrollDown = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szScrollDown & "']").Attributes.Item("Key").Value, Integer)
-            m_iScrollUp = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szScrollUp & "']").Attributes.Item("Key").Value, Integer)
-            m_iRefreshKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szRefresh & "']").Attributes.Item("Key").Value, Integer)
-            m_iExitKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szMenu & "']").Attributes.Item("Key").Value, Integer)
-            m_iBackKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szBack & "']").Attributes.Item("Key").Value, Integer)
-            m_iDownKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szDown & "']").Attributes.Item("Key").Value, Integer)
-            m_iEnterKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szEnter & "']").Attributes.Item("Key").Value, Integer)
-            m_iUpKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szUp & "']").Attributes.Item("Key").Value, Integer)
-            m_iLeftKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szLeft & "']").Attributes.Item("Key").Value, Integer)
-            m_iRightKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szRight & "']").Attributes.Item("Key").Value, Integer)
-            m_iCloseKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szClose & "']").Attributes.Item("Key").Value, Integer)
-            m_iToggleNavigationKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szToggleNavigation & "']").Attributes.Item("Key").Value, Integer)
+            m_iForwardKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szForward & "']").Attributes("Key").Value, Integer)
+            m_iScrollDown = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szScrollDown & "']").Attributes("Key").Value, Integer)
+            m_iScrollUp = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szScrollUp & "']").Attributes("Key").Value, Integer)
+            m_iRefreshKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szRefresh & "']").Attributes("Key").Value, Integer)
+            m_iExitKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szMenu & "']").Attributes("Key").Value, Integer)
+            m_iBackKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szBack & "']").Attributes("Key").Value, Integer)
+            m_iDownKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szDown & "']").Attributes("Key").Value, Integer)
+            m_iEnterKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szEnter & "']").Attributes("Key").Value, Integer)
+            m_iUpKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szUp & "']").Attributes("Key").Value, Integer)
+            m_iLeftKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szLeft & "']").Attributes("Key").Value, Integer)
+            m_iRightKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szRight & "']").Attributes("Key").Value, Integer)
+            m_iCloseKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szClose & "']").Attributes("Key").Value, Integer)
+            m_iToggleNavigationKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szToggleNavigation & "']").Attributes("Key").Value, Integer)
 
             ' Desktop 2 or higher fills that whole screen; desktop 2 is AllScreens(1). Desktop 1,
             ' or a number past the screens present, uses the Display position and size instead.
@@ -1380,10 +1380,10 @@ Public Class frmMain
                 m_oRectangle.Width = Me.Width
                 m_oRectangle.Height = Me.Height
             Else
-                Me.Left = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes.Item("X").Value, Integer)
-                Me.Top = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes.Item("Y").Value, Integer)
-                iScreenHeight = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes.Item("Height").Value, Integer)
-                iScreenWidth = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes.Item("Width").Value, Integer)
+                Me.Left = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes("X").Value, Integer)
+                Me.Top = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes("Y").Value, Integer)
+                iScreenHeight = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes("Height").Value, Integer)
+                iScreenWidth = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes("Width").Value, Integer)
                 ' A Height or Width of 0 in the configuration means the primary screen's height or
                 ' width.
                 If iScreenHeight = 0 Then
@@ -1448,7 +1448,7 @@ Public Class frmMain
             If iFeedCount > 0 Then
                 ReDim rgRSSFeeds(iFeedCount - 1, 1)
                 For iCount2 = 0 To iFeedCount - 1
-                    rgRSSFeeds(iCount2, 0) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).Attributes.Item("name").Value
+                    rgRSSFeeds(iCount2, 0) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).Attributes("name").Value
                     rgRSSFeeds(iCount2, 1) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).InnerXml
                 Next
                 m_szRSSFeeds = rgRSSFeeds

@@ -28,12 +28,14 @@ namespace mshtml
 		internal HTMLDocument(AxSHDocVw.AxWebBrowser host, string html, string url, string mimeType)
 		{
 			this.host = host; _url = url; _mimeType = mimeType; window.host = host;
-			// Like IE, a page without a body gets one around its content.
+			// No html is a document still loading, without a body. Like IE, a page without a body
+			// gets one around its content.
+			if (html == null) return;
 			if (html.IndexOf("<body", StringComparison.OrdinalIgnoreCase) < 0) html = "<body>" + html + "</body>";
 			doc.LoadHtml(html);
 		}
 
-		public IHTMLElement body { get { return Wrap(doc.DocumentNode.Descendants("body").First()); } }
+		public IHTMLElement body { get { return Wrap(doc.DocumentNode.Descendants("body").FirstOrDefault()); } }
 		public HTMLElementCollection all { get { return new HTMLElementCollection(this, doc.DocumentNode.Descendants().Where(n => n.NodeType == HtmlNodeType.Element)); } }
 		public HTMLElementCollection anchors { get { return new HTMLElementCollection(this, doc.DocumentNode.Descendants("a").Where(n => n.Attributes["name"] != null || n.Attributes["id"] != null)); } }
 		public HTMLWindow2 parentWindow { get { return window; } }

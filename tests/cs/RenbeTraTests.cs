@@ -113,6 +113,7 @@ public class RenbeTraTests
 			form.Show();
 			Field<TextBox>(form, "txtAddress").Text = page;
 			Field<Button>(form, "btnGoTo").PerformClick();
+			Application.DoEvents(); // a shown browser loads from the message loop, as IE does
 			Assert.Equal("Done", Field<Label>(form, "lblStatus").Text);
 			Assert.Equal(new Uri(page).AbsoluteUri, Field<TextBox>(form, "txtAddress").Text);
 			Assert.Equal(Field<Panel>(form, "pnlProgressBox").ClientSize.Width, Field<Panel>(form, "pnlProgress").Width);

@@ -456,6 +456,10 @@ Public Class frmMain
                     End If
 
                     TopMost = False
+                    ' Under Mono a dialog ended by Hide leaves this form disabled and without the
+                    ' focus.
+                    Me.Enabled = True
+                    Me.Focus()
                     If iReturnValue = 5 Then
                         Application.Exit()
                         Me.Close()
@@ -468,6 +472,8 @@ Public Class frmMain
                         TopMost = m_bAlwaysOnTop
                         iReturnValue = m_oFavoriteList.ShowMenuToUser(oInputs, New Point(m_oRectangle.Left, m_oRectangle.Top + XLabel1.Height), True, m_iDesktop, m_szRSSFeeds)
                         TopMost = False
+                        Me.Enabled = True
+                        Me.Focus()
                         ' The chosen row is read at iReturnValue + 1. Column 1 of that row holds
                         ' "Cancel", a feed URL prefixed with "{RSSFeed}", or the path of a .url
                         ' file.
@@ -509,13 +515,13 @@ Public Class frmMain
                         End If
                         m_Doc.focus()
                     ElseIf iReturnValue = 2 Then
-                        ' A new keyboard is built each time and placed across the bottom 232
+                        ' A new keyboard is built each time and placed across the bottom 272
                         ' pixels of the screen area. On a 1080-pixel-high area starting at 0, its
-                        ' top is at 848.
+                        ' top is at 808.
                         m_oOnScreenKeyboard = New frmEntry
                         m_oOnScreenKeyboard.Left = m_oRectangle.Left
                         m_oOnScreenKeyboard.Width = m_oRectangle.Width
-                        m_oOnScreenKeyboard.Height = 232
+                        m_oOnScreenKeyboard.Height = 272
 
                         m_oOnScreenKeyboard.TopMost = m_bAlwaysOnTop
 
@@ -536,7 +542,7 @@ Public Class frmMain
                         End Try
                         ' szEntry starts empty. If it is still empty after the call, nothing is
                         ' loaded and nothing is added to the history.
-                        m_oOnScreenKeyboard.GetTextFromUser(szEntry, "Enter in the internet address you would like:", New Point(m_oRectangle.Left, m_oRectangle.Top + m_oRectangle.Height - 232), m_oRectangle.Width, txtURLEntry.Items, IntPtr.Zero, False)
+                        m_oOnScreenKeyboard.GetTextFromUser(szEntry, "Enter in the internet address you would like:", New Point(m_oRectangle.Left, m_oRectangle.Top + m_oRectangle.Height - 272), m_oRectangle.Width, txtURLEntry.Items, IntPtr.Zero, False)
                         TopMost = False
                         If szEntry <> "" Then
                             WebBrowser.Navigate(szEntry, False)
@@ -1847,7 +1853,7 @@ Public Class frmMain
                         m_oOnScreenKeyboard = New frmEntry
                         m_oOnScreenKeyboard.Left = m_oRectangle.Left
                         m_oOnScreenKeyboard.Width = m_oRectangle.Width
-                        m_oOnScreenKeyboard.Height = 232
+                        m_oOnScreenKeyboard.Height = 272
                         m_oOnScreenKeyboard.TopMost = m_bAlwaysOnTop
 
                         m_oOnScreenKeyboard.m_iDownKey = m_iDownKey
@@ -1859,7 +1865,7 @@ Public Class frmMain
                         TopMost = m_bAlwaysOnTop
                         ' The window holding the focus at the time of the click is passed to the
                         ' keyboard.
-                        m_oOnScreenKeyboard.GetTextFromUser(szReturnValue, "", New Point(m_oRectangle.Left, m_oRectangle.Top + m_oRectangle.Height - 232), m_oRectangle.Width, txtURLEntry.Items, GetFocus(), bIsPasswordEntry)
+                        m_oOnScreenKeyboard.GetTextFromUser(szReturnValue, "", New Point(m_oRectangle.Left, m_oRectangle.Top + m_oRectangle.Height - 272), m_oRectangle.Width, txtURLEntry.Items, GetFocus(), bIsPasswordEntry)
                         TopMost = False
                     Catch
                         TopMost = False

@@ -33,6 +33,7 @@ namespace mshtml
 			if (html == null) return;
 			if (html.IndexOf("<body", StringComparison.OrdinalIgnoreCase) < 0) html = "<body>" + html + "</body>";
 			doc.LoadHtml(html);
+			Scripts.Run(this);
 		}
 
 		public IHTMLElement body { get { return Wrap(doc.DocumentNode.Descendants("body").FirstOrDefault()); } }

@@ -48,7 +48,7 @@ Public Class SelectedLink
     fntArrow.Dispose()
     gr.Dispose()
     grpPath.Dispose()
-    rgn.Dispose()
+    ' rgn is not disposed: it is the form's Region now, which clips its later paints.
   End Sub
 
 End Class

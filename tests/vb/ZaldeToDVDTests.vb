@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Runtime.InteropServices
 Imports AxMSWEBDVDLib
 Imports MSWEBDVDLib
 
@@ -10,10 +9,6 @@ Imports MSWEBDVDLib
 ''' </summary>
 Public Class ZaldeToDVDTests
     Implements IDisposable
-
-    <DllImport("__Internal")>
-    Private Shared Function mono_runtime_set_main_args(ByVal argc As Integer, <MarshalAs(UnmanagedType.LPArray, ArraySubType:=UnmanagedType.LPStr)> ByVal argv As String()) As Integer
-    End Function
 
     Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
     Private ReadOnly m_Forms As New List(Of Form)
@@ -34,8 +29,7 @@ Public Class ZaldeToDVDTests
     End Sub
 
     Private Function Start(ByVal szCommand As String) As Form
-        Dim szArgs As String() = ("zaldeToDVD.exe " & szCommand).Trim().Split(" "c)
-        mono_runtime_set_main_args(szArgs.Length, szArgs)
+        SetCommandLine("zaldeToDVD.exe " & szCommand)
         Dim f As New zaldeTo_DVD.frmMain()
         m_Forms.Add(f)
         f.Show()

@@ -544,6 +544,7 @@ Public Class frmMain
                         ' loaded and nothing is added to the history.
                         m_oOnScreenKeyboard.GetTextFromUser(szEntry, "Enter in the internet address you would like:", New Point(m_oRectangle.Left, m_oRectangle.Top + m_oRectangle.Height - 272), m_oRectangle.Width, txtURLEntry.Items, IntPtr.Zero, False)
                         TopMost = False
+                        Me.Enabled = True
                         If szEntry <> "" Then
                             WebBrowser.Navigate(szEntry, False)
                             XLabel1.Text = "Loading - (" & szEntry & ") ..."

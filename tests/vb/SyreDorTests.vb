@@ -250,6 +250,7 @@ Public Class SyreDorTests
                                      End Sub)
             Assert.Equal("Typed", Title(f, "Typed"))
         Next
+        Assert.True(f.Enabled)
         Assert.Equal(f.Bounds.Bottom - 272, oEntry.Top)
         Assert.Equal(New Object() {szAddress}, CType(Field(f, "_txtURLEntry"), ComboBox).Items.Cast(Of Object)().ToArray())
     End Sub

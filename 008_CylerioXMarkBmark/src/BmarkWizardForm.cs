@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using System.Runtime.InteropServices;
 using Cylerio.NETXP.Utility;
 using Cylerio.NETXP.Controls;
-using Cylerio.NETXP.Controls.Schema;
 
 namespace Cylerio.XMark.Bmark
 {

@@ -7,8 +7,8 @@ namespace Cylerio.NETXP.Controls
 	/// <summary>
 	/// A wizard form: a title panel (product logo, page title, wizard logo) above the pages of
 	/// <see cref="WizardPages"/>, and a lower panel with Back, Next, OK and Cancel. Back and Next
-	/// move between the pages; on the last page OK (Finish) takes Next's place. OK closes the form
-	/// with DialogResult.OK, Cancel with DialogResult.Cancel.
+	/// move between the pages; on the last page OK (Finish) takes Next's place, enabled as Next is.
+	/// OK closes the form with DialogResult.OK, Cancel with DialogResult.Cancel.
 	/// </summary>
 	public class Wizard : Form
 	{
@@ -80,6 +80,7 @@ namespace Cylerio.NETXP.Controls
 			LowerPanel.Dock = DockStyle.Bottom;
 			BackButton.Click += new EventHandler(BackButton_Click);
 			NextButton.Click += new EventHandler(NextButton_Click);
+			NextButton.EnabledChanged += delegate { OKBtn.Enabled = NextButton.Enabled; };
 			OKBtn.DialogResult = DialogResult.OK;
 			CancelBtn.DialogResult = DialogResult.Cancel;
 			CancelButton = CancelBtn;

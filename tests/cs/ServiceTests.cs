@@ -84,7 +84,7 @@ namespace CSTests
 
         // Starts the service through the host's handler, runs use on it, then stops it with the
         // host's Stop item; the service and the host end.
-        static void RunService(string startHandler, Action use)
+        internal static void RunService(string startHandler, Action use)
         {
             Assert.False(Open(), "TCP port 7072 is in use (another X-Mark service?); the service tests need it free.");
             Process service = null;

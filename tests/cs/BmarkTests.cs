@@ -10,7 +10,7 @@ using System.Windows.Forms;
 using Cylerio.NETXP.Controls;
 using Cylerio.XMark;
 using Cylerio.XMark.Bmark;
-using Cylerio.XMark.Tests;
+using Cylerio.XMark.Processor;
 using Xunit;
 using static CSTests.XMarkTests;
 
@@ -40,7 +40,7 @@ namespace CSTests
         {
             string dir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Plugins/Server/Tests");
             Directory.CreateDirectory(dir);
-            File.Copy(typeof(IntegerMath).Assembly.Location, Path.Combine(dir, "Cylerio.XMark.Tests.dll"), true);
+            File.Copy(typeof(IntegerMath).Assembly.Location, Path.Combine(dir, "Cylerio.XMark.Processor.dll"), true);
             ServiceTests.RunService("ni_DoubleClick", use);
         }
 

@@ -2,7 +2,7 @@ using System;
 using System.Diagnostics;
 using Cylerio.XMark.Plugins;
 
-namespace Cylerio.XMark.Tests
+namespace Cylerio.XMark.Processor
 {
 	/// <summary>
 	/// Processor test: integer arithmetic in a loop for the given number of seconds, in the

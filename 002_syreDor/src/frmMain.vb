@@ -241,7 +241,7 @@ Public Class frmMain
         ' link state.
         m_oTextArea = Nothing
         m_szCurrentPage = m_Doc.url
-        mAcceleration = 1
+        m_iAccelerationMax = 1
         m_iTopOffset = 0
         m_iLinkIndex = 1
         m_bLinkClicked = False
@@ -456,6 +456,10 @@ Public Class frmMain
                     End If
 
                     TopMost = False
+                    ' Under Mono a dialog ended by Hide leaves this form disabled and without the
+                    ' focus.
+                    Me.Enabled = True
+                    Me.Focus()
                     If iReturnValue = 5 Then
                         Application.Exit()
                         Me.Close()
@@ -468,6 +472,8 @@ Public Class frmMain
                         TopMost = m_bAlwaysOnTop
                         iReturnValue = m_oFavoriteList.ShowMenuToUser(oInputs, New Point(m_oRectangle.Left, m_oRectangle.Top + XLabel1.Height), True, m_iDesktop, m_szRSSFeeds)
                         TopMost = False
+                        Me.Enabled = True
+                        Me.Focus()
                         ' The chosen row is read at iReturnValue + 1. Column 1 of that row holds
                         ' "Cancel", a feed URL prefixed with "{RSSFeed}", or the path of a .url
                         ' file.
@@ -509,13 +515,13 @@ Public Class frmMain
                         End If
                         m_Doc.focus()
                     ElseIf iReturnValue = 2 Then
-                        ' A new keyboard is built each time and placed across the bottom 232
+                        ' A new keyboard is built each time and placed across the bottom 272
                         ' pixels of the screen area. On a 1080-pixel-high area starting at 0, its
-                        ' top is at 848.
+                        ' top is at 808.
                         m_oOnScreenKeyboard = New frmEntry
                         m_oOnScreenKeyboard.Left = m_oRectangle.Left
                         m_oOnScreenKeyboard.Width = m_oRectangle.Width
-                        m_oOnScreenKeyboard.Height = 232
+                        m_oOnScreenKeyboard.Height = 272
 
                         m_oOnScreenKeyboard.TopMost = m_bAlwaysOnTop
 
@@ -536,8 +542,9 @@ Public Class frmMain
                         End Try
                         ' szEntry starts empty. If it is still empty after the call, nothing is
                         ' loaded and nothing is added to the history.
-                        m_oOnScreenKeyboard.GetTextFromUser(szEntry, "Enter in the internet address you would like:", New Point(m_oRectangle.Left, m_oRectangle.Top + m_oRectangle.Height - 232), m_oRectangle.Width, txtURLEntry.Items, IntPtr.Zero, False)
+                        m_oOnScreenKeyboard.GetTextFromUser(szEntry, "Enter in the internet address you would like:", New Point(m_oRectangle.Left, m_oRectangle.Top + m_oRectangle.Height - 272), m_oRectangle.Width, txtURLEntry.Items, IntPtr.Zero, False)
                         TopMost = False
+                        Me.Enabled = True
                         If szEntry <> "" Then
                             WebBrowser.Navigate(szEntry, False)
                             XLabel1.Text = "Loading - (" & szEntry & ") ..."
@@ -709,7 +716,7 @@ Public Class frmMain
                     End If
 
                 Case m_iRefreshKey
-                    WebBrowser.Refresh()
+                    BrowserRefresh()
                     HandleKeypress = True
                 Case m_iScrollUp 'scroll up the whole page
                     ' A page scroll equals the window height, set in InitializeSettings.
@@ -1355,19 +1362,19 @@ Public Class frmMain
         If oAppSettings.ChildNodes.Count > 0 Then
             ' The RemoteButton whose Code equals the stored name supplies its Key attribute as the
             ' key code. For example, a stored "UP" selects RemoteButton[@Code='UP'].
-            m_iForwardKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szForward & "']").Attributes.Item("Key").Value, Integer)
-            m_iScrollDown = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szScrollDown & "']").Attributes.Item("Key").Value, Integer)
-            m_iScrollUp = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szScrollUp & "']").Attributes.Item("Key").Value, Integer)
-            m_iRefreshKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szRefresh & "']").Attributes.Item("Key").Value, Integer)
-            m_iExitKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szMenu & "']").Attributes.Item("Key").Value, Integer)
-            m_iBackKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szBack & "']").Attributes.Item("Key").Value, Integer)
-            m_iDownKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szDown & "']").Attributes.Item("Key").Value, Integer)
-            m_iEnterKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szEnter & "']").Attributes.Item("Key").Value, Integer)
-            m_iUpKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szUp & "']").Attributes.Item("Key").Value, Integer)
-            m_iLeftKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szLeft & "']").Attributes.Item("Key").Value, Integer)
-            m_iRightKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szRight & "']").Attributes.Item("Key").Value, Integer)
-            m_iCloseKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szClose & "']").Attributes.Item("Key").Value, Integer)
-            m_iToggleNavigationKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szToggleNavigation & "']").Attributes.Item("Key").Value, Integer)
+            m_iForwardKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szForward & "']").Attributes("Key").Value, Integer)
+            m_iScrollDown = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szScrollDown & "']").Attributes("Key").Value, Integer)
+            m_iScrollUp = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szScrollUp & "']").Attributes("Key").Value, Integer)
+            m_iRefreshKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szRefresh & "']").Attributes("Key").Value, Integer)
+            m_iExitKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szMenu & "']").Attributes("Key").Value, Integer)
+            m_iBackKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szBack & "']").Attributes("Key").Value, Integer)
+            m_iDownKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szDown & "']").Attributes("Key").Value, Integer)
+            m_iEnterKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szEnter & "']").Attributes("Key").Value, Integer)
+            m_iUpKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szUp & "']").Attributes("Key").Value, Integer)
+            m_iLeftKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szLeft & "']").Attributes("Key").Value, Integer)
+            m_iRightKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szRight & "']").Attributes("Key").Value, Integer)
+            m_iCloseKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szClose & "']").Attributes("Key").Value, Integer)
+            m_iToggleNavigationKey = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='" & m_szToggleNavigation & "']").Attributes("Key").Value, Integer)
 
             ' Desktop 2 or higher fills that whole screen; desktop 2 is AllScreens(1). Desktop 1,
             ' or a number past the screens present, uses the Display position and size instead.
@@ -1380,10 +1387,10 @@ Public Class frmMain
                 m_oRectangle.Width = Me.Width
                 m_oRectangle.Height = Me.Height
             Else
-                Me.Left = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes.Item("X").Value, Integer)
-                Me.Top = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes.Item("Y").Value, Integer)
-                iScreenHeight = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes.Item("Height").Value, Integer)
-                iScreenWidth = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes.Item("Width").Value, Integer)
+                Me.Left = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes("X").Value, Integer)
+                Me.Top = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes("Y").Value, Integer)
+                iScreenHeight = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes("Height").Value, Integer)
+                iScreenWidth = CType(oAppSettings.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("Display").Attributes("Width").Value, Integer)
                 ' A Height or Width of 0 in the configuration means the primary screen's height or
                 ' width.
                 If iScreenHeight = 0 Then
@@ -1448,7 +1455,7 @@ Public Class frmMain
             If iFeedCount > 0 Then
                 ReDim rgRSSFeeds(iFeedCount - 1, 1)
                 For iCount2 = 0 To iFeedCount - 1
-                    rgRSSFeeds(iCount2, 0) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).Attributes.Item("name").Value
+                    rgRSSFeeds(iCount2, 0) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).Attributes("name").Value
                     rgRSSFeeds(iCount2, 1) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).InnerXml
                 Next
                 m_szRSSFeeds = rgRSSFeeds
@@ -1847,7 +1854,7 @@ Public Class frmMain
                         m_oOnScreenKeyboard = New frmEntry
                         m_oOnScreenKeyboard.Left = m_oRectangle.Left
                         m_oOnScreenKeyboard.Width = m_oRectangle.Width
-                        m_oOnScreenKeyboard.Height = 232
+                        m_oOnScreenKeyboard.Height = 272
                         m_oOnScreenKeyboard.TopMost = m_bAlwaysOnTop
 
                         m_oOnScreenKeyboard.m_iDownKey = m_iDownKey
@@ -1859,7 +1866,7 @@ Public Class frmMain
                         TopMost = m_bAlwaysOnTop
                         ' The window holding the focus at the time of the click is passed to the
                         ' keyboard.
-                        m_oOnScreenKeyboard.GetTextFromUser(szReturnValue, "", New Point(m_oRectangle.Left, m_oRectangle.Top + m_oRectangle.Height - 232), m_oRectangle.Width, txtURLEntry.Items, GetFocus(), bIsPasswordEntry)
+                        m_oOnScreenKeyboard.GetTextFromUser(szReturnValue, "", New Point(m_oRectangle.Left, m_oRectangle.Top + m_oRectangle.Height - 272), m_oRectangle.Width, txtURLEntry.Items, GetFocus(), bIsPasswordEntry)
                         TopMost = False
                     Catch
                         TopMost = False

@@ -456,10 +456,6 @@ Public Class frmMain
                     End If
 
                     TopMost = False
-                    ' Under Mono a dialog ended by Hide leaves this form disabled and without the
-                    ' focus.
-                    Me.Enabled = True
-                    Me.Focus()
                     If iReturnValue = 5 Then
                         Application.Exit()
                         Me.Close()
@@ -472,8 +468,6 @@ Public Class frmMain
                         TopMost = m_bAlwaysOnTop
                         iReturnValue = m_oFavoriteList.ShowMenuToUser(oInputs, New Point(m_oRectangle.Left, m_oRectangle.Top + XLabel1.Height), True, m_iDesktop, m_szRSSFeeds)
                         TopMost = False
-                        Me.Enabled = True
-                        Me.Focus()
                         ' The chosen row is read at iReturnValue + 1. Column 1 of that row holds
                         ' "Cancel", a feed URL prefixed with "{RSSFeed}", or the path of a .url
                         ' file.
@@ -544,7 +538,6 @@ Public Class frmMain
                         ' loaded and nothing is added to the history.
                         m_oOnScreenKeyboard.GetTextFromUser(szEntry, "Enter in the internet address you would like:", New Point(m_oRectangle.Left, m_oRectangle.Top + m_oRectangle.Height - 272), m_oRectangle.Width, txtURLEntry.Items, IntPtr.Zero, False)
                         TopMost = False
-                        Me.Enabled = True
                         If szEntry <> "" Then
                             WebBrowser.Navigate(szEntry, False)
                             XLabel1.Text = "Loading - (" & szEntry & ") ..."

@@ -562,10 +562,10 @@ Public Class frmEntry
                     Case 2 ' Space
                         lblEntry.Text = lblEntry.Text & " "
                         SendKeysToApp(Keys.Space)
-                    ' Hide ends the modal ShowDialog, so GetTextFromUser resumes and copies
-                    ' lblEntry back to its caller.
+                    ' Setting DialogResult ends the modal ShowDialog, so GetTextFromUser resumes
+                    ' and copies lblEntry back to its caller.
                     Case 3 ' OK
-                        Me.Hide()
+                        Me.DialogResult = DialogResult.OK
                         Exit Sub
                 End Select
         End Select

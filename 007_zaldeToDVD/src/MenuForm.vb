@@ -180,8 +180,8 @@ Public Class MenuForm
     Private m_iItemHeight As Integer
 
     Private Sub lstList_ItemClicked(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstList.ItemClicked
-        ' Hiding ends the modal ShowDialog loop without disposing the form, so
+        ' Setting DialogResult ends the modal ShowDialog loop without disposing the form, so
         ' lstList.SelectedIndex can still be read afterwards.
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 End Class

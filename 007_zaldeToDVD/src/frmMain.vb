@@ -676,9 +676,6 @@ Partial Public Class frmMain
         ' It sits 102 pixels above the bottom of the primary screen, even when /desktop chose
         ' another screen.
         iReturn = m_Popup.ShowMenuToUser(New String() {"Resume playing DVD", "Go to Root menu", "Go to Title Menu", "Exit DVD player"}, New Point(CType(Me.Width / 2 - 100, Integer), Screen.PrimaryScreen.Bounds.Height - 102))
-        ' Under Mono a dialog ended by Hide leaves this form disabled and without the focus.
-        Me.Enabled = True
-        Me.Focus()
 
         ' The indexes follow the order of the strings above. Any other return value leaves
         ' playback as it is.

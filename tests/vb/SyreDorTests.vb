@@ -98,7 +98,7 @@ Public Class SyreDorTests
         Return CType(Field(Field(Field(f, "_WebBrowser"), "webMain"), "scroll"), Point)
     End Function
 
-    ' Runs job; each modal form it opens is handed to the next answer, then hidden if still shown.
+    ' Runs job; each modal form it opens is handed to the next answer, then ended as the menu and the keyboard end themselves.
     Private Shared Sub Answer(ByVal job As Action, ByVal ParamArray answers As Action(Of Form)())
         Dim i As Integer
         Dim oError As Exception = Nothing
@@ -107,12 +107,13 @@ Public Class SyreDorTests
                                     For Each o As Form In Application.OpenForms
                                         If o.Visible AndAlso o.Modal AndAlso i < answers.Length Then
                                             i += 1
+                                            o.DialogResult = DialogResult.None
                                             Try
                                                 answers(i - 1)(o)
                                             Catch ex As Exception
                                                 oError = ex
                                             End Try
-                                            If o.Visible Then o.Hide()
+                                            If o.Visible AndAlso o.DialogResult = DialogResult.None Then o.DialogResult = DialogResult.OK
                                             Exit For
                                         End If
                                     Next
@@ -137,7 +138,10 @@ Public Class SyreDorTests
 
     ' Chooses the row of the popup list whose text is szRow.
     Private Shared Function Pick(ByVal szRow As String) As Action(Of Form)
-        Return Sub(oMenu) CType(Field(oMenu, "_lstList"), CoolListbox.CoolListbox.CoolListBox).SelectedIndex = Rows(oMenu).IndexOf(szRow)
+        Return Sub(oMenu)
+                   CType(Field(oMenu, "_lstList"), CoolListbox.CoolListbox.CoolListBox).SelectedIndex = Rows(oMenu).IndexOf(szRow)
+                   Run(oMenu, "lstList_ItemClicked", oMenu, EventArgs.Empty)
+               End Sub
     End Function
 
     ' The popup menu (menu key) and its item szItem, then the answers of what it opens.

@@ -156,9 +156,8 @@ public class RenbeTraTests
 		web.GoForward();
 		Assert.Equal(new[] {"two", "one", "two", "one", "one", "two"}, titles);
 
-		string dir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
-		Environment.SetEnvironmentVariable("HOME", dir);
-		Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", dir);
+		// TweaksTests moves the registry stores of this process to a temporary folder.
+		System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(CSTests.TweaksTests).TypeHandle);
 		using (RegistryKey k = Registry.CurrentUser.CreateSubKey(@"Software\Microsoft\Internet Explorer\Main")) k.SetValue("Start Page", home);
 		web.GoHome();
 		Assert.Equal("home", web.document.title);

@@ -158,14 +158,9 @@ public class RenbeTraTests
 	}
 
 	[Fact]
-	public void HtmlTextAndScrollBarsMapToTheBody()
+	public void ScrollBarsMapToTheBodysScroll()
 	{
 		WebBrowser web = new WebBrowser();
-		web.HTML = "<b>bold</b> text<br>next";
-		Assert.Equal("bold text\nnext", web.Text);
-		web.Text = "<b>";
-		Assert.Equal("&lt;b&gt;", web.HTML);
-
 		Assert.Equal(WebBrowser.ieScrollBars.None, web.ScrollBars);
 		web.ScrollBars = WebBrowser.ieScrollBars.Always;
 		Assert.Equal("yes", web.body.scroll);

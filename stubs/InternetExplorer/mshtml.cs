@@ -84,8 +84,8 @@ namespace mshtml
 
 		/// <summary>
 		/// A click sets window.event and calls the DispId(0) method of each onclick handler from the
-		/// element up to the document; then a link is followed unless a handler set returnValue to
-		/// false. Closing the browser in a handler ends the click.
+		/// element up to the document; then a link is followed. Closing the browser in a handler ends
+		/// the click.
 		/// </summary>
 		internal void Click(HTMLElement el)
 		{
@@ -98,7 +98,7 @@ namespace mshtml
 			}
 			Invoke(onclick);
 			window.@event = null;
-			if (host.IsDisposed || false.Equals(ev.returnValue)) return;
+			if (host.IsDisposed) return;
 			HtmlNode a = el.node.AncestorsAndSelf("a").FirstOrDefault(x => x.Attributes["href"] != null);
 			if (a != null) host.FollowLink((string)Wrap(a).getAttribute("href"), a.GetAttributeValue("target", ""));
 		}
@@ -159,14 +159,9 @@ namespace mshtml
 		private readonly List<HtmlNode> nodes;
 		internal HTMLElementCollection(HTMLDocument document, IEnumerable<HtmlNode> nodes) { this.document = document; this.nodes = nodes.ToList(); }
 
-		/// <summary>By id or name (the index-th of several, else the first), or by position; null when none.</summary>
+		/// <summary>The first element with this id or name; null when none.</summary>
 		public object item(object name, object index = null)
-		{
-			string s = name as string;
-			List<HtmlNode> l = s == null ? nodes : nodes.Where(n => n.GetAttributeValue("id", null) == s || n.GetAttributeValue("name", null) == s).ToList();
-			int i = s == null ? Convert.ToInt32(name) : index is int ? (int)index : 0;
-			return i >= 0 && i < l.Count ? document.Wrap(l[i]) : null;
-		}
+		{return document.Wrap(nodes.FirstOrDefault(n => n.GetAttributeValue("id", null) == (string)name || n.GetAttributeValue("name", null) == (string)name));}
 	}
 
 	public interface IHTMLElement

@@ -78,7 +78,7 @@ Partial Public Class frmEntry
 
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.
-    'Die Tasten liegen in den Zeilen 0 bis 4 wie mTextEntryArray; LoadCharacters setzt die Zeichen.
+    'The keys lie in rows 0 to 4 as in mTextEntryArray; LoadCharacters sets their characters.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.SuspendLayout()
         Me.lblTitle = NewKey("lblTitle", "", 0, -1, 640)
@@ -88,7 +88,7 @@ Partial Public Class frmEntry
         Me.lblEntry.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         Me.lblEntry.BackColor = System.Drawing.Color.FromArgb(33, 63, 125)
         '
-        'Zeile 0: ` 1 2 3 4 5 6 7 8 9 0 - = Backspace
+        'Row 0: ` 1 2 3 4 5 6 7 8 9 0 - = Backspace
         '
         Me.Label1 = NewKey("Label1", "", 2, 0, 38)
         Me.Label31 = NewKey("Label31", "", 42, 0, 38)
@@ -105,7 +105,7 @@ Partial Public Class frmEntry
         Me.Label2 = NewKey("Label2", "", 482, 0, 38)
         Me.lblDelete = NewKey("lblDelete", "Backspace", 522, 0, 78)
         '
-        'Zeile 1: Tab q w e r t y u i o p [ ] \
+        'Row 1: Tab q w e r t y u i o p [ ] \
         '
         Me.Label3 = NewKey("Label3", "Tab", 2, 1, 58)
         Me.Label20 = NewKey("Label20", "", 62, 1, 38)
@@ -122,7 +122,7 @@ Partial Public Class frmEntry
         Me.Label41 = NewKey("Label41", "", 502, 1, 38)
         Me.Label42 = NewKey("Label42", "", 542, 1, 38)
         '
-        'Zeile 2: CAPS a s d f g h j k l ; ' Enter
+        'Row 2: CAPS a s d f g h j k l ; ' Enter
         '
         Me.lblCAPS = NewKey("lblCAPS", "CAPS", 2, 2, 78)
         Me.Label4 = NewKey("Label4", "", 82, 2, 38)
@@ -138,7 +138,7 @@ Partial Public Class frmEntry
         Me.lblTick = NewKey("lblTick", "", 482, 2, 38)
         Me.Label44 = NewKey("Label44", "Enter", 522, 2, 78)
         '
-        'Zeile 3: z x c v b n m , . / www. .com .net
+        'Row 3: z x c v b n m , . / www. .com .net
         '
         Me.Label29 = NewKey("Label29", "", 2, 3, 38)
         Me.Label27 = NewKey("Label27", "", 42, 3, 38)
@@ -154,7 +154,7 @@ Partial Public Class frmEntry
         Me.lblComSuffix = NewKey("lblComSuffix", "", 468, 3, 64)
         Me.lblNetSuffix = NewKey("lblNetSuffix", "", 534, 3, 64)
         '
-        'Zeile 4: Shift Erase Space OK, Spalte 14: die Pfeile durch die vorigen Eintraege
+        'Row 4: Shift Erase Space OK; column 14: the arrows through the previous entries
         '
         Me.lblShift = NewKey("lblShift", "Shift", 2, 4, 98)
         Me.lblClear = NewKey("lblClear", "Erase", 102, 4, 98)
@@ -180,7 +180,7 @@ Partial Public Class frmEntry
 
     End Sub
 
-    'Eine Taste: weiss auf schwarz mit Rahmen; Zeile -1 sind Titel und Eintrag, ohne Rahmen.
+    'A key: white on black with a border; row -1 holds the title and the entry, without a border.
     Private Function NewKey(ByVal szName As String, ByVal szText As String, ByVal iX As Integer, ByVal iRow As Integer, ByVal iWidth As Integer) As System.Windows.Forms.Label
         Dim oLabel As New System.Windows.Forms.Label
         oLabel.Name = szName

@@ -38,7 +38,7 @@ Public Class haMediaCheckbox
         Dim oStringFormat As New StringFormat
         oStringFormat.LineAlignment = StringAlignment.Center
 
-        ' ausgewaehlt: blauer Hintergrund wie das Feld der haMediaComboBox
+        ' Selected: a blue background like haMediaComboBox's field
         If m_bSelected Then e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(33, 63, 125)), ClientRectangle)
         e.Graphics.DrawRectangle(New Pen(Color.White, 2), oBox)
         If m_bChecked Then

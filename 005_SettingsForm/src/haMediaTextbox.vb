@@ -34,7 +34,7 @@ Public Class haMediaTextbox
         oStringFormat.Trimming = StringTrimming.EllipsisCharacter
 
         e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(33, 63, 125)), ClientRectangle)
-        ' ausgewaehlt: Rahmen in der Farbe der gewaehlten Taste auf frmEntry
+        ' Selected: a frame in the colour of frmEntry's selected key
         If m_bSelected Then e.Graphics.DrawRectangle(New Pen(Color.DodgerBlue, 4), 2, 2, Width - 4, Height - 4)
         e.Graphics.DrawString(Text, Font, New SolidBrush(Color.White), New RectangleF(4, 0, Width - 8, Height), oStringFormat)
     End Sub

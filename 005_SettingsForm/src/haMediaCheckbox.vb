@@ -62,9 +62,9 @@ Public Class haMediaCheckbox
         Dim keyCode As Integer = keyData And 255
 
         If keyCode = m_iLeftKey Or keyCode = m_iUpKey Then
-            CType(ParentForm, Control).SelectNextControl(Me, False, True, False, True)
+            ParentForm.SelectNextControl(Me, False, True, False, True)
         ElseIf keyCode = m_iRightKey Or keyCode = m_iDownKey Then
-            CType(ParentForm, Control).SelectNextControl(Me, True, True, False, True)
+            ParentForm.SelectNextControl(Me, True, True, False, True)
         ElseIf keyCode = m_iEnterKey Then
             m_bChecked = Not m_bChecked
             Invalidate()

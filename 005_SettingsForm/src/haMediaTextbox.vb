@@ -74,9 +74,9 @@ Public Class haMediaTextbox
         Dim keyCode As Integer = keyData And 255
 
         If keyCode = LeftKey Or keyCode = UpKey Then
-            CType(ParentForm, Control).SelectNextControl(Me, False, True, False, True)
+            ParentForm.SelectNextControl(Me, False, True, False, True)
         ElseIf keyCode = RightKey Or keyCode = DownKey Then
-            CType(ParentForm, Control).SelectNextControl(Me, True, True, False, True)
+            ParentForm.SelectNextControl(Me, True, True, False, True)
         ElseIf keyCode = EnterKey Then
             EditText()
         End If

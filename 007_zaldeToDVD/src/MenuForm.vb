@@ -70,7 +70,7 @@ Public Class MenuForm
         lstList.Width = Me.Width - 4
         'Check the popup location on the X axis for the width of the window
         If myLocation.X + Me.Width > m_oScreen.Right Then
-            ' Shift the menu left so its right edge meets the primary screen's edge; e.g. screen
+            ' Shift the menu left so its right edge meets the screen's edge; e.g. screen
             ' width 1920, form width 292 and X 1800 give Left 1628.
             Me.Left = m_oScreen.Right - Me.Width
         Else

@@ -1,6 +1,3 @@
-Imports System.Reflection
-
-
 Public Class CoolListBoxTests
 
     Private Shared Function NewList(ByVal iCount As Integer, ByVal iShown As Integer) As CoolListbox.CoolListbox.CoolListBox
@@ -19,15 +16,15 @@ Public Class CoolListBoxTests
     End Function
 
     Private Shared Sub Press(ByVal oList As Control, ByVal key As Keys)
-        oList.GetType().GetMethod("ProcessDialogKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oList, New Object() {key})
+        Run(oList, "ProcessDialogKey", key)
     End Sub
 
     Private Shared Sub KeyDown(ByVal oList As Control, ByVal key As Keys)
-        oList.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oList, New Object() {New KeyEventArgs(key)})
+        Run(oList, "OnKeyDown", New KeyEventArgs(key))
     End Sub
 
     Private Shared Sub Click(ByVal oList As Control, ByVal y As Integer)
-        oList.GetType().GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oList, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 50, y, 0)})
+        Run(oList, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 50, y, 0))
     End Sub
 
     <Fact>

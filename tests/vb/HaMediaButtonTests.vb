@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 Public Class HaMediaButtonTests
 
     <Fact>
@@ -9,7 +7,7 @@ Public Class HaMediaButtonTests
         oButton.Text = "Play"
         Dim szClicked As String = Nothing
         AddHandler oButton.ItemClicked, Sub(s, e) szClicked = e
-        oButton.GetType().GetMethod("ProcessDialogKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oButton, New Object() {Keys.Enter})
+        Run(oButton, "ProcessDialogKey", Keys.Enter)
         Assert.Equal("Play", szClicked)
     End Sub
 

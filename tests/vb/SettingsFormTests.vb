@@ -1,41 +1,23 @@
 Imports System.Linq
-Imports System.Reflection
 Imports SettingsForm
 
 Public Class SettingsFormTests
 
     Private Shared Sub Press(ByVal oControl As Control, ByVal key As Keys)
-        oControl.GetType().GetMethod("ProcessDialogKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oControl, New Object() {key})
+        Run(oControl, "ProcessDialogKey", key)
     End Sub
 
     Private Shared Sub Click(ByVal oControl As Control)
-        GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oControl, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+        Run(oControl, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
     End Sub
 
     ' The remote keys on frmEntry, one letter each: Left, Right, Up, Down, Enter.
     Private Shared Sub Type(ByVal oEntry As Form, ByVal szKeys As String)
         For Each c As Char In szKeys
             Dim key As Keys = {Keys.Left, Keys.Right, Keys.Up, Keys.Down, Keys.Enter}("LRUDE".IndexOf(c))
-            GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oEntry, New Object() {New KeyEventArgs(key)})
+            Run(oEntry, "OnKeyDown", New KeyEventArgs(key))
         Next
     End Sub
-
-    ' Runs oSteps once the modal form is on screen, then hides it, which ends ShowDialog. A failing
-    ' step is thrown again by the returned check.
-    Private Shared Function WhenShown(ByVal oForm As Form, ByVal oSteps As Action) As Action
-        Dim oError As Exception = Nothing
-        AddHandler oForm.Shown, Sub()
-                                    Try
-                                        oSteps()
-                                    Catch ex As Exception
-                                        oError = ex
-                                    End Try
-                                    oForm.Hide()
-                                End Sub
-        Return Sub()
-                   If oError IsNot Nothing Then Throw New Exception("step failed", oError)
-               End Sub
-    End Function
 
     Private Shared Function NewSettings() As frmSettings
         Dim oForm As New frmSettings
@@ -76,22 +58,22 @@ Public Class SettingsFormTests
         oForm.AddControl(frmSettings.ControlType.GroupList, {"Up", "0", "UP", "DOWN"})
         Dim oFocused As Control = Nothing
         Dim bTextboxShown, bGroupShown As Boolean
-        Dim oCheck = WhenShown(oForm, Sub()
-                                          Dim oBox = oForm.Controls.OfType(Of haMediaCheckbox)().Single()
-                                          oBox.Focus()
-                                          Press(oBox, Keys.Enter)
-                                          Press(oBox, Keys.Down)
-                                          oFocused = oForm.ActiveControl
-                                          Press(oFocused, Keys.Enter)
-                                          Press(oForm.Controls.OfType(Of SettingsForm.haMediaButton)().Single(Function(b) b.Text = "Keys"), Keys.Enter)
-                                          bTextboxShown = oForm.Controls.OfType(Of haMediaTextbox)().Single().Visible
-                                          Dim oGroup = oForm.Controls.OfType(Of haMediaComboBox)().Last()
-                                          bGroupShown = oGroup.Visible
-                                          Press(oGroup, Keys.Enter)
-                                          Press(oForm.Controls("btnOK"), Keys.Enter)
-                                      End Sub)
-        Dim szValues = oForm.ShowDialogToUser("Settings")
-        oCheck()
+        Dim szValues As String() = Nothing
+        Answer(Sub() szValues = oForm.ShowDialogToUser("Settings"),
+               Sub(o)
+                   Dim oBox = oForm.Controls.OfType(Of haMediaCheckbox)().Single()
+                   oBox.Focus()
+                   Press(oBox, Keys.Enter)
+                   Press(oBox, Keys.Down)
+                   oFocused = oForm.ActiveControl
+                   Press(oFocused, Keys.Enter)
+                   Press(oForm.Controls.OfType(Of SettingsForm.haMediaButton)().Single(Function(b) b.Text = "Keys"), Keys.Enter)
+                   bTextboxShown = oForm.Controls.OfType(Of haMediaTextbox)().Single().Visible
+                   Dim oGroup = oForm.Controls.OfType(Of haMediaComboBox)().Last()
+                   bGroupShown = oGroup.Visible
+                   Press(oGroup, Keys.Enter)
+                   Press(oForm.Controls("btnOK"), Keys.Enter)
+               End Sub)
         Assert.Equal(New String() {"www.example.org", "False", "4", "DOWN"}, szValues)
         Assert.IsType(Of haMediaComboBox)(oFocused)
         Assert.False(bTextboxShown)
@@ -102,9 +84,8 @@ Public Class SettingsFormTests
     Public Sub CancelReturnsNoValues()
         Dim oForm = NewSettings()
         oForm.AddControl(frmSettings.ControlType.Checkbox, {"Splash Screen?", "True"})
-        Dim oCheck = WhenShown(oForm, Sub() Press(oForm.Controls("btnCancel"), Keys.Enter))
-        Dim szValues = oForm.ShowDialogToUser("Settings")
-        oCheck()
+        Dim szValues As String() = Nothing
+        Answer(Sub() szValues = oForm.ShowDialogToUser("Settings"), Sub(o) Press(oForm.Controls("btnCancel"), Keys.Enter))
         Assert.Empty(szValues)
     End Sub
 
@@ -113,21 +94,16 @@ Public Class SettingsFormTests
         Dim oForm = NewSettings()
         oForm.AddControl(frmSettings.ControlType.Textbox, {"Home page:", "abc"})
         Dim oKeyboard As Rectangle
-        Dim oTimer As New Timer With {.Interval = 100}
-        AddHandler oTimer.Tick, Sub()
-                                    Dim oEntry = Application.OpenForms.OfType(Of frmEntry)().FirstOrDefault(Function(f) f.Visible)
-                                    If oEntry Is Nothing Then Exit Sub
-                                    oTimer.Stop()
-                                    oKeyboard = oEntry.Bounds
-                                    Type(oEntry, "UEDE")
-                                End Sub
-        Dim oCheck = WhenShown(oForm, Sub()
-                                          oTimer.Start()
-                                          Press(oForm.Controls.OfType(Of haMediaTextbox)().Single(), Keys.Enter)
-                                          Press(oForm.Controls("btnOK"), Keys.Enter)
-                                      End Sub)
-        Dim szValues = oForm.ShowDialogToUser("Settings")
-        oCheck()
+        Dim szValues As String() = Nothing
+        Answer(Sub() szValues = oForm.ShowDialogToUser("Settings"),
+               Sub(o)
+                   Answer(Sub() Press(oForm.Controls.OfType(Of haMediaTextbox)().Single(), Keys.Enter),
+                          Sub(oEntry)
+                              oKeyboard = oEntry.Bounds
+                              Type(oEntry, "UEDE")
+                          End Sub)
+                   Press(oForm.Controls("btnOK"), Keys.Enter)
+               End Sub)
         Assert.Equal(New String() {"abcv"}, szValues)
         Assert.Equal(New Rectangle(0, 480 - 272, 640, 272), oKeyboard)
     End Sub
@@ -137,24 +113,23 @@ Public Class SettingsFormTests
         Dim oEntry = NewEntry()
         Dim oBounds As Rectangle
         Dim szSeen As New List(Of String)
-        Dim oCheck = WhenShown(oEntry, Sub()
-                                           oBounds = oEntry.Bounds
-                                           ' Shift, Z, www., CAPS, A, A, CAPS, Space, Backspace
-                                           Type(oEntry, "LLLEUERRRRRRRRRREULLLLLLLLLLEREELEDDRREUUUURRRRRRRRRRRE")
-                                           szSeen.Add(oEntry.Controls("lblEntry").Text)
-                                           ' the history arrows, down then up
-                                           Type(oEntry, "RE")
-                                           szSeen.Add(oEntry.Controls("lblEntry").Text)
-                                           Type(oEntry, "UE")
-                                           szSeen.Add(oEntry.Controls("lblEntry").Text)
-                                           ' Erase, x, OK
-                                           Type(oEntry, "DDLLE")
-                                           szSeen.Add(oEntry.Controls("lblEntry").Text)
-                                           Type(oEntry, "UEDRRE")
-                                       End Sub)
         Dim szText As String = "ab"
-        oEntry.GetTextFromUser(szText, "Address:", New Point(10, 200), 700, History(), IntPtr.Zero)
-        oCheck()
+        Answer(Sub() oEntry.GetTextFromUser(szText, "Address:", New Point(10, 200), 700, History(), IntPtr.Zero),
+               Sub(o)
+                   oBounds = oEntry.Bounds
+                   ' Shift, Z, www., CAPS, A, A, CAPS, Space, Backspace
+                   Type(oEntry, "LLLEUERRRRRRRRRREULLLLLLLLLLEREELEDDRREUUUURRRRRRRRRRRE")
+                   szSeen.Add(oEntry.Controls("lblEntry").Text)
+                   ' the history arrows, down then up
+                   Type(oEntry, "RE")
+                   szSeen.Add(oEntry.Controls("lblEntry").Text)
+                   Type(oEntry, "UE")
+                   szSeen.Add(oEntry.Controls("lblEntry").Text)
+                   ' Erase, x, OK
+                   Type(oEntry, "DDLLE")
+                   szSeen.Add(oEntry.Controls("lblEntry").Text)
+                   Type(oEntry, "UEDRRE")
+               End Sub)
         Assert.Equal(New Rectangle(10, 200, 700, 272), oBounds)
         Assert.Equal(New String() {"abZwww.AA", "www.two.org", "www.one.org", ""}, szSeen)
         Assert.Equal("x", szText)
@@ -163,25 +138,22 @@ Public Class SettingsFormTests
     <Fact>
     Public Sub DownFromTheLastKeyOfRowOneLandsOnEnter()
         Dim oEntry = NewEntry()
-        Dim oCheck = WhenShown(oEntry, Sub() Type(oEntry, "UUURRRRRRRRRRDE"))
         Dim szText As String = "ab"
-        oEntry.GetTextFromUser(szText, "", New Point(0, 0), 640, History(), IntPtr.Zero)
-        oCheck()
+        Answer(Sub() oEntry.GetTextFromUser(szText, "", New Point(0, 0), 640, History(), IntPtr.Zero), Sub(o) Type(oEntry, "UUURRRRRRRRRRDE"))
         Assert.Equal("ab" & vbCrLf, szText)
     End Sub
 
     <Fact>
     Public Sub KeysAndClicksKeepWorkingAfterAClickOnAHistoryArrow()
         Dim oEntry = NewEntry()
-        Dim oCheck = WhenShown(oEntry, Sub()
-                                           Click(oEntry.Controls("lblDown"))
-                                           Click(oEntry.Controls("Label29"))
-                                           Click(oEntry.Controls("lblUp"))
-                                           Type(oEntry, "RRRE")
-                                       End Sub)
         Dim szText As String = ""
-        oEntry.GetTextFromUser(szText, "", New Point(0, 0), 640, History(), IntPtr.Zero)
-        oCheck()
+        Answer(Sub() oEntry.GetTextFromUser(szText, "", New Point(0, 0), 640, History(), IntPtr.Zero),
+               Sub(o)
+                   Click(oEntry.Controls("lblDown"))
+                   Click(oEntry.Controls("Label29"))
+                   Click(oEntry.Controls("lblUp"))
+                   Type(oEntry, "RRRE")
+               End Sub)
         Assert.Equal("www.one.orgc", szText)
     End Sub
 
@@ -189,21 +161,20 @@ Public Class SettingsFormTests
     Public Sub PasswordEntryShowsOnlyStarsAndReturnsTheRealText()
         Dim oEntry = NewEntry()
         Dim szShown As New List(Of String)
-        Dim oCheck = WhenShown(oEntry, Sub()
-                                           Dim oLabel = oEntry.Controls("lblEntry")
-                                           For Each szTyped In {"ab", "xy"}
-                                               oLabel.Text = szTyped
-                                               Dim oBitmap As New Bitmap(oLabel.Width, oLabel.Height)
-                                               oLabel.DrawToBitmap(oBitmap, New Rectangle(0, 0, oLabel.Width, oLabel.Height))
-                                               Dim oStream As New IO.MemoryStream
-                                               oBitmap.Save(oStream, Imaging.ImageFormat.Png)
-                                               szShown.Add(Convert.ToBase64String(oStream.ToArray()))
-                                           Next
-                                           Type(oEntry, "UEDE")
-                                       End Sub)
         Dim szText As String = "secret"
-        oEntry.GetTextFromUser(szText, "", New Point(0, 0), 640, History(), IntPtr.Zero, True)
-        oCheck()
+        Answer(Sub() oEntry.GetTextFromUser(szText, "", New Point(0, 0), 640, History(), IntPtr.Zero, True),
+               Sub(o)
+                   Dim oLabel = oEntry.Controls("lblEntry")
+                   For Each szTyped In {"ab", "xy"}
+                       oLabel.Text = szTyped
+                       Dim oBitmap As New Bitmap(oLabel.Width, oLabel.Height)
+                       oLabel.DrawToBitmap(oBitmap, New Rectangle(0, 0, oLabel.Width, oLabel.Height))
+                       Dim oStream As New IO.MemoryStream
+                       oBitmap.Save(oStream, Imaging.ImageFormat.Png)
+                       szShown.Add(Convert.ToBase64String(oStream.ToArray()))
+                   Next
+                   Type(oEntry, "UEDE")
+               End Sub)
         Assert.Equal(szShown(0), szShown(1))
         Assert.Equal("xyv", szText)
     End Sub

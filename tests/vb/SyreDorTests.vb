@@ -13,7 +13,6 @@ Imports Microsoft.Win32
 Public Class SyreDorTests
     Implements IDisposable
 
-    Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
     Private Shared ReadOnly Dir As String = Path.GetDirectoryName(GetType(syreDor.frmMain).Assembly.Location)
     Private ReadOnly m_Saved As New Dictionary(Of String, Byte())
     Private ReadOnly m_Forms As New List(Of Form)
@@ -56,28 +55,8 @@ Public Class SyreDorTests
     End Function
 
     Private Function Start(ByVal szCommand As String) As Form
-        SetCommandLine("syreDor.exe " & szCommand)
-        Dim f As New syreDor.frmMain()
-        m_Forms.Add(f)
-        f.Show()
-        Return f
+        Return StartForm(Of syreDor.frmMain)("syreDor.exe " & szCommand, m_Forms)
     End Function
-
-    Private Shared Function Field(ByVal o As Object, ByVal szName As String) As Object
-        Return o.GetType().GetField(szName, Flags).GetValue(o)
-    End Function
-
-    Private Shared Function Run(ByVal o As Object, ByVal szName As String, ByVal ParamArray args As Object()) As Object
-        Return o.GetType().GetMethod(szName, Flags).Invoke(o, args)
-    End Function
-
-    Private Shared Sub Pump(ByVal iMilliseconds As Integer, Optional ByVal until As Func(Of Boolean) = Nothing)
-        Dim tEnd As Date = Now.AddMilliseconds(iMilliseconds)
-        Do
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop While Now < tEnd AndAlso (until Is Nothing OrElse Not until())
-    End Sub
 
     Private Shared Function Doc(ByVal f As Form) As mshtml.HTMLDocument
         Return CType(Field(f, "m_Doc"), mshtml.HTMLDocument)
@@ -97,36 +76,6 @@ Public Class SyreDorTests
     Private Shared Function Scroll(ByVal f As Form) As Point
         Return CType(Field(Field(Field(f, "_WebBrowser"), "webMain"), "scroll"), Point)
     End Function
-
-    ' Runs job; each modal form it opens is handed to the next answer, then ended as the menu and the keyboard end themselves.
-    Private Shared Sub Answer(ByVal job As Action, ByVal ParamArray answers As Action(Of Form)())
-        Dim i As Integer
-        Dim oError As Exception = Nothing
-        Dim oTimer As New Timer With {.Interval = 50}
-        AddHandler oTimer.Tick, Sub()
-                                    For Each o As Form In Application.OpenForms
-                                        If o.Visible AndAlso o.Modal AndAlso i < answers.Length Then
-                                            i += 1
-                                            o.DialogResult = DialogResult.None
-                                            Try
-                                                answers(i - 1)(o)
-                                            Catch ex As Exception
-                                                oError = ex
-                                            End Try
-                                            If o.Visible AndAlso o.DialogResult = DialogResult.None Then o.DialogResult = DialogResult.OK
-                                            Exit For
-                                        End If
-                                    Next
-                                End Sub
-        oTimer.Start()
-        Try
-            job()
-        Finally
-            oTimer.Dispose()
-        End Try
-        If oError IsNot Nothing Then Throw New Exception("answer failed", oError)
-        Assert.Equal(answers.Length, i)
-    End Sub
 
     Private Shared Function Rows(ByVal oMenu As Form) As List(Of String)
         Dim szRows As New List(Of String)

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports AxMSWEBDVDLib
 Imports MSWEBDVDLib
 
@@ -10,7 +9,6 @@ Imports MSWEBDVDLib
 Public Class ZaldeToDVDTests
     Implements IDisposable
 
-    Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
     Private ReadOnly m_Forms As New List(Of Form)
 
     Public Sub New()
@@ -29,24 +27,12 @@ Public Class ZaldeToDVDTests
     End Sub
 
     Private Function Start(ByVal szCommand As String) As Form
-        SetCommandLine("zaldeToDVD.exe " & szCommand)
-        Dim f As New zaldeTo_DVD.frmMain()
-        m_Forms.Add(f)
-        f.Show()
-        Return f
+        Return StartForm(Of zaldeTo_DVD.frmMain)("zaldeToDVD.exe " & szCommand, m_Forms)
     End Function
-
-    Private Shared Function Field(ByVal o As Object, ByVal szName As String) As Object
-        Return o.GetType().GetField(szName, Flags).GetValue(o)
-    End Function
-
-    Private Shared Sub Handler(ByVal f As Form, ByVal szName As String, ByVal e As Object)
-        f.GetType().GetMethod(szName, Flags).Invoke(f, New Object() {f, e})
-    End Sub
 
     Private Shared Sub Press(ByVal f As Form, ByVal ParamArray keys As Keys())
         For Each key As Keys In keys
-            Handler(f, "frmMain_KeyUp", New KeyEventArgs(key))
+            Run(f, "frmMain_KeyUp", f, New KeyEventArgs(key))
         Next
     End Sub
 
@@ -54,42 +40,23 @@ Public Class ZaldeToDVDTests
         Return CType(Field(f, "_DVDPlayer"), AxMSWebDVD)
     End Function
 
-    Private Shared Sub Pump(ByVal iMilliseconds As Integer, Optional ByVal until As Func(Of Boolean) = Nothing)
-        Dim tEnd As Date = Now.AddMilliseconds(iMilliseconds)
-        While Now < tEnd AndAlso (until Is Nothing OrElse Not until())
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        End While
-    End Sub
-
     ' Ticks Timer2 as its timer would, until it stops itself.
     Private Shared Sub Slide(ByVal f As Form)
         For i As Integer = 1 To 100
             If Not CType(Field(f, "_Timer2"), Timer).Enabled Then Return
-            Handler(f, "Timer2_Tick", EventArgs.Empty)
+            Run(f, "Timer2_Tick", f, EventArgs.Empty)
         Next
     End Sub
 
     ' Picks item iItem of the popup menu once open() has shown it: Down iItem times, then Enter, as
     ' the message loop hands the keys to the list.
     Private Shared Sub Choose(ByVal f As Form, ByVal iItem As Integer, ByVal open As Action)
-        Dim oPopup As Form = CType(Field(f, "m_Popup"), Form)
-        Dim oList As Control = CType(Field(oPopup, "_lstList"), Control)
-        Dim oTimer As New Timer With {.Interval = 50}
-        Dim bSent As Boolean
-        AddHandler oTimer.Tick, Sub()
-                                    If Not oPopup.Visible Then Return
-                                    If bSent Then oPopup.Hide() : Return ' the keys didn't close it
-                                    bSent = True
-                                    For i As Integer = 0 To iItem
-                                        Dim oMessage As Message = Message.Create(oList.Handle, &H100, New IntPtr(If(i < iItem, Keys.Down, Keys.Enter)), IntPtr.Zero)
-                                        oList.PreProcessMessage(oMessage)
-                                    Next
-                                End Sub
-        oTimer.Start()
-        open()
-        oTimer.Dispose()
-        Assert.True(bSent)
+        Answer(open, Sub(oPopup)
+                         Dim oList As Control = CType(Field(oPopup, "_lstList"), Control)
+                         For i As Integer = 0 To iItem
+                             oList.PreProcessMessage(Message.Create(oList.Handle, &H100, New IntPtr(If(i < iItem, Keys.Down, Keys.Enter)), IntPtr.Zero))
+                         Next
+                     End Sub)
     End Sub
 
     <Fact>
@@ -97,7 +64,7 @@ Public Class ZaldeToDVDTests
         Dim f As Form = Start("/drive=DV/")
         Assert.Equal(DVDFilterState.dvdState_Running, Player(f).PlayState)
         Pump(3000, Function() Player(f).CurrentTime <> "00:00:00" And CStr(Field(f, "m_szTitle")).EndsWith("Chapter 1"))
-        Handler(f, "Timer1_Tick", EventArgs.Empty)
+        Run(f, "Timer1_Tick", f, EventArgs.Empty)
         Assert.EndsWith(" - Chapter 1", CStr(Field(f, "m_szTitle")))
         Assert.Equal("00:00:01 : (00:00:30)", Field(f, "m_szTime"))
         Assert.False(CType(Field(f, "_DVDButtons"), Control).Visible)
@@ -161,15 +128,15 @@ Public Class ZaldeToDVDTests
     Public Sub BarsSlideAwayAfterTheFadeDelayAndComeBackOnMouseMove()
         Dim f As Form = Start("/drive=DV/")
         Dim pnlStatus As Control = CType(Field(f, "_pnlStatus"), Control)
-        Handler(f, "TimerFade_Tick", EventArgs.Empty)
+        Run(f, "TimerFade_Tick", f, EventArgs.Empty)
         Slide(f)
         Assert.True(pnlStatus.Bottom <= 0)
         Assert.False(Player(f).Enabled)
 
         Cursor.Position = New Point(100, 100)
         Dim eMove As New MouseEventArgs(MouseButtons.None, 0, 100, 100, 0)
-        Handler(f, "frmMain_MouseMove", eMove)
-        Handler(f, "frmMain_MouseMove", eMove)
+        Run(f, "frmMain_MouseMove", f, eMove)
+        Run(f, "frmMain_MouseMove", f, eMove)
         Slide(f)
         Assert.Equal(0, pnlStatus.Top)
         Assert.True(Player(f).Enabled)
@@ -185,12 +152,12 @@ Public Class ZaldeToDVDTests
         Dim szStatus As New List(Of String)
         For Each szCommand As String In New String() {"Pause", "Play", "FastForward", "Rewind", "NextChapter", "PreviousChapter", "Stop"}
             ' Play ends at GetVolumeInformationA (the drive's label), which can't run here.
-            Record.Exception(Sub() Handler(f, "DVDButtons_FSCommand", New AxShockwaveFlashObjects._IShockwaveFlashEvents_FSCommandEvent(szCommand, "")))
+            Record.Exception(Sub() Run(f, "DVDButtons_FSCommand", f, New AxShockwaveFlashObjects._IShockwaveFlashEvents_FSCommandEvent(szCommand, "")))
             szStatus.Add(CStr(Field(f, "m_szStatusString")))
         Next
         Assert.Equal(New String() {"Pause", "Play", "FFW: 2x", "REW: 4x", "Next", "Previous", "Stop"}, szStatus)
 
-        Choose(f, 1, Sub() Handler(f, "DVDButtons_FSCommand", New AxShockwaveFlashObjects._IShockwaveFlashEvents_FSCommandEvent("Menu", "")))
+        Choose(f, 1, Sub() Run(f, "DVDButtons_FSCommand", f, New AxShockwaveFlashObjects._IShockwaveFlashEvents_FSCommandEvent("Menu", "")))
         Assert.Equal(DVDFilterState.dvdState_Running, Player(f).PlayState)
     End Sub
 
@@ -228,12 +195,12 @@ Public Class ZaldeToDVDTests
     Public Sub TimeAndProgressFollowThePlayerAndStayWithoutADisc()
         Dim f As Form = Start("/drive=DV/")
         Press(f, Keys.N, Keys.Pause)
-        Handler(f, "Timer1_Tick", EventArgs.Empty)
+        Run(f, "Timer1_Tick", f, EventArgs.Empty)
         Assert.Equal("00:00:10 : (00:00:30)", Field(f, "m_szTime"))
         Assert.Equal(33, Field(f, "m_iPercent"))
 
         f = Start("")
-        Handler(f, "Timer1_Tick", EventArgs.Empty)
+        Run(f, "Timer1_Tick", f, EventArgs.Empty)
         Assert.Equal("", Field(f, "m_szTime"))
         Assert.Equal(0, Field(f, "m_iPercent"))
     End Sub

@@ -38,7 +38,7 @@ Public Class haMediaCheckbox
         Dim oStringFormat As New StringFormat
         oStringFormat.LineAlignment = StringAlignment.Center
 
-        ' ausgewaehlt: blauer Hintergrund wie das Feld der haMediaComboBox
+        ' Selected: a blue background like haMediaComboBox's field
         If m_bSelected Then e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(33, 63, 125)), ClientRectangle)
         e.Graphics.DrawRectangle(New Pen(Color.White, 2), oBox)
         If m_bChecked Then
@@ -62,9 +62,9 @@ Public Class haMediaCheckbox
         Dim keyCode As Integer = keyData And 255
 
         If keyCode = m_iLeftKey Or keyCode = m_iUpKey Then
-            CType(ParentForm, Control).SelectNextControl(Me, False, True, False, True)
+            ParentForm.SelectNextControl(Me, False, True, False, True)
         ElseIf keyCode = m_iRightKey Or keyCode = m_iDownKey Then
-            CType(ParentForm, Control).SelectNextControl(Me, True, True, False, True)
+            ParentForm.SelectNextControl(Me, True, True, False, True)
         ElseIf keyCode = m_iEnterKey Then
             m_bChecked = Not m_bChecked
             Invalidate()

@@ -34,7 +34,7 @@ Public Class haMediaTextbox
         oStringFormat.Trimming = StringTrimming.EllipsisCharacter
 
         e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(33, 63, 125)), ClientRectangle)
-        ' ausgewaehlt: Rahmen in der Farbe der gewaehlten Taste auf frmEntry
+        ' Selected: a frame in the colour of frmEntry's selected key
         If m_bSelected Then e.Graphics.DrawRectangle(New Pen(Color.DodgerBlue, 4), 2, 2, Width - 4, Height - 4)
         e.Graphics.DrawString(Text, Font, New SolidBrush(Color.White), New RectangleF(4, 0, Width - 8, Height), oStringFormat)
     End Sub
@@ -74,9 +74,9 @@ Public Class haMediaTextbox
         Dim keyCode As Integer = keyData And 255
 
         If keyCode = LeftKey Or keyCode = UpKey Then
-            CType(ParentForm, Control).SelectNextControl(Me, False, True, False, True)
+            ParentForm.SelectNextControl(Me, False, True, False, True)
         ElseIf keyCode = RightKey Or keyCode = DownKey Then
-            CType(ParentForm, Control).SelectNextControl(Me, True, True, False, True)
+            ParentForm.SelectNextControl(Me, True, True, False, True)
         ElseIf keyCode = EnterKey Then
             EditText()
         End If

@@ -161,13 +161,23 @@ namespace Cylerio.XMark.Bmark
 			sys = Read("SysCfg.xml");
 			tests = Read("TestCfg.xml");
 			foreach (DataRow dr in sys.Tables[0].Rows)
-			{
-				ListViewItem i = new ListViewItem(new string[] { dr["Address"].ToString(), "" });
-				i.Checked = (bool)dr["Checked"];
-				i.Tag = dr;
-				listView1.Items.Add(i);
-				ShowTests(i);
-			}
+				AddItem(dr);
+		}
+
+		private void AddItem(DataRow dr)
+		{
+			ListViewItem i = new ListViewItem(new string[] { dr["Address"].ToString(), "" });
+			i.Checked = (bool)dr["Checked"];
+			i.Tag = dr;
+			listView1.Items.Add(i);
+			ShowTests(i);
+		}
+
+		private void RemoveTests(string address)
+		{
+			foreach (DataRow t in tests.Tables[0].Select())
+				if (t["System"].ToString() == address)
+					tests.Tables[0].Rows.Remove(t);
 		}
 
 		/// <summary>
@@ -249,7 +259,7 @@ namespace Cylerio.XMark.Bmark
 		private void listView1_ItemChecked(object sender, System.Windows.Forms.ItemCheckedEventArgs e)
 		{
 			DataRow dr = (DataRow)e.Item.Tag;
-			if (dr != null && (bool)dr["Checked"] != e.Item.Checked)
+			if ((bool)dr["Checked"] != e.Item.Checked)
 			{
 				dr["Checked"] = e.Item.Checked;
 				Save();
@@ -266,9 +276,7 @@ namespace Cylerio.XMark.Bmark
 			f.Init(address, dr["Password"].ToString(), (string[])cache[address], Selected(address));
 			if (f.ShowDialog(this) != DialogResult.OK)
 				return false;
-			foreach (DataRow t in tests.Tables[0].Select())
-				if (t["System"].ToString() == address)
-					tests.Tables[0].Rows.Remove(t);
+			RemoveTests(address);
 			dr["Address"] = f.Address;
 			dr["Password"] = f.Password;
 			foreach (string path in f.Tests)
@@ -286,11 +294,7 @@ namespace Cylerio.XMark.Bmark
 			{
 				sys.Tables[0].Rows.Add(dr);
 				Save();
-				ListViewItem i = new ListViewItem(new string[] { dr["Address"].ToString(), "" });
-				i.Checked = true;
-				i.Tag = dr;
-				listView1.Items.Add(i);
-				ShowTests(i);
+				AddItem(dr);
 			}
 		}
 
@@ -299,9 +303,7 @@ namespace Cylerio.XMark.Bmark
 			if (listView1.SelectedItems.Count == 0)
 				return;
 			ListViewItem i = listView1.SelectedItems[0];
-			foreach (DataRow t in tests.Tables[0].Select())
-				if (t["System"].ToString() == i.Text)
-					tests.Tables[0].Rows.Remove(t);
+			RemoveTests(i.Text);
 			sys.Tables[0].Rows.Remove((DataRow)i.Tag);
 			listView1.Items.Remove(i);
 			Save();

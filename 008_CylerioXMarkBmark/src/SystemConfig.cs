@@ -58,7 +58,6 @@ namespace Cylerio.XMark.Bmark
 			this.Controls.AddRange(new System.Windows.Forms.Control[] { this.label1, this.txtAddress, this.label2, this.txtPassword, this.label3, this.btnList, this.lstTests });
 			this.Name = "SystemConfig";
 			this.Text = "Configure System";
-			this.Load += new System.EventHandler(this.SystemConfig_Load);
 			this.ResumeLayout(false);
 		}
 		#endregion
@@ -106,12 +105,6 @@ namespace Cylerio.XMark.Bmark
 				lstTests.CheckedItems.CopyTo(paths, 0);
 				return paths;
 			}
-		}
-
-		private void SystemConfig_Load(object sender, System.EventArgs e)
-		{
-			if (lstTests.Items.Count == 0 && Address.Length > 0)
-				btnList_Click(this, EventArgs.Empty);
 		}
 
 		/// <summary>

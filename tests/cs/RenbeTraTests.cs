@@ -10,35 +10,12 @@ using Microsoft.Win32;
 using RenbeTra;
 using WebBrowser = RenbeTra.WebBrowser;
 using Xunit;
+using static CSTests.XMarkTests;
 
 public class RenbeTraTests
 {
 	private static T Field<T>(object o, string name)
 	{return (T)o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);}
-
-	/// <summary>
-	/// Runs job while a timer on this thread hands each dialog it opens to answer once; message
-	/// boxes are closed and their text returned.
-	/// </summary>
-	private static List<string> Answering(Action<Form> answer, Action job)
-	{
-		List<string> said = new List<string>();
-		HashSet<Form> seen = new HashSet<Form>();
-		Timer t = new Timer();
-		t.Interval = 50;
-		t.Tick += delegate
-		{
-			foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => !f.InvokeRequired && f.Visible && seen.Add(f)).ToList())
-			{
-				FieldInfo text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
-				if (text != null) { said.Add((string)text.GetValue(f)); f.Close(); }
-				else answer(f);
-			}
-		};
-		t.Start();
-		try { job(); } finally { t.Dispose(); }
-		return said;
-	}
 
 	private static string Page(string text)
 	{

@@ -56,7 +56,6 @@ namespace Cylerio.XMark.Plugins
     {
         string Name { get; }
         string Category { get; }
-        string Description { get; }
         bool IsSupported { get; }
         TuneUpErrorCollection TuneUpErrors { get; }
         object Configuration { get; }

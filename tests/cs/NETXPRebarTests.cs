@@ -14,7 +14,7 @@ public class NETXPRebarTests
 		return band;
 	}
 
-	private static void Call(Control c, string method, EventArgs e)
+	internal static void Call(Control c, string method, EventArgs e)
 	{
 		c.GetType().GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(c, new object[] { e });
 	}

@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Drawing.Design;
 using System.IO;
-using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using System.Windows.Forms.Design;
@@ -70,11 +69,6 @@ namespace CSTests
 			}
 		}
 
-		private static void Mouse(Control c, string name, int x, int y)
-		{
-			c.GetType().GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(c, new object[] { new MouseEventArgs(MouseButtons.Left, 1, x, y, 0) });
-		}
-
 		/// <summary>
 		/// Shows the form modally and clicks; a form that the clicks left open ends with Abort.
 		/// </summary>
@@ -128,9 +122,8 @@ namespace CSTests
 				XPLink target = (XPLink)second.Controls[2];
 				// A point on the drawn text, which starts after the 20-pixel image.
 				int x = 20 + TextRenderer.MeasureText(target.Text, target.Font).Width * 3 / 4;
-				Mouse(target, "OnMouseMove", x, 8);
-				Mouse(target, "OnMouseDown", x, 8);
-				Mouse(target, "OnMouseUp", x, 8);
+				foreach (string handler in new[] { "OnMouseMove", "OnMouseDown", "OnMouseUp" })
+					NETXPRebarTests.Call(target, handler, new MouseEventArgs(MouseButtons.Left, 1, x, 8, 0));
 				Assert.Equal("Link 11", clicked);
 			}
 		}

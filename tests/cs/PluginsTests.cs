@@ -192,31 +192,23 @@ namespace CSTests
             settings.ProxyPort = 3128;
             int asked = 0;
             bool ok = false;
-            Timer timer = new Timer();
-            timer.Interval = 50;
-            timer.Tick += (s, e) =>
+            XMarkTests.Answering(f =>
             {
-                foreach (Form f in Application.OpenForms)
-                {
-                    Authenticate dialog = f as Authenticate;
-                    if (dialog != null && dialog.Visible)
-                    {
-                        asked++;
-                        dialog.ProxyUser.Text = "user";
-                        dialog.ProxyPassword.Text = "secret";
-                        dialog.ProxyDomain.Text = "dom";
-                        ((Button)(ok ? dialog.AcceptButton : dialog.CancelButton)).PerformClick();
-                        return;
-                    }
-                }
-            };
-            timer.Start();
-            WebUtility.InitializeProxySettings(settings);
-            Assert.False(ProxyCfg.UseProxy);
-            ok = true;
-            WebUtility.InitializeProxySettings(settings);
-            WebUtility.InitializeProxySettings(settings);
-            timer.Stop();
+                Authenticate dialog = f as Authenticate;
+                if (dialog == null) return;
+                asked++;
+                dialog.ProxyUser.Text = "user";
+                dialog.ProxyPassword.Text = "secret";
+                dialog.ProxyDomain.Text = "dom";
+                ((Button)(ok ? dialog.AcceptButton : dialog.CancelButton)).PerformClick();
+            }, () =>
+            {
+                WebUtility.InitializeProxySettings(settings);
+                Assert.False(ProxyCfg.UseProxy);
+                ok = true;
+                WebUtility.InitializeProxySettings(settings);
+                WebUtility.InitializeProxySettings(settings);
+            });
             Assert.Equal(2, asked);
             Assert.True(ProxyCfg.UseProxy);
             Assert.Equal("proxy.test:3128 user secret dom", ProxyCfg.Server + ":" + ProxyCfg.Port + " " + ProxyCfg.User + " " + ProxyCfg.Password + " " + ProxyCfg.Domain);

@@ -56,6 +56,7 @@ namespace Cylerio.XMark.Plugins
     {
         string Name { get; }
         string Category { get; }
+        string Description { get; }
         bool IsSupported { get; }
         TuneUpErrorCollection TuneUpErrors { get; }
         object Configuration { get; }

@@ -14,5 +14,6 @@ namespace Cylerio.NETXP.Controls
 		void DrawGripper(Graphics g, Rectangle gripRect, bool vertical);
 		void DrawChevron(Graphics g, Rectangle chevRect, DrawItemState itemState, bool vertical);
 		void GetColorScheme(out Color btnHighlight, out Color btnShadow);
+		bool UsesXPStyles();
 	}
 }

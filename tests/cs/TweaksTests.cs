@@ -57,11 +57,6 @@ namespace CSTests
 				return k.GetValue(name);
 		}
 
-		static T Field<T>(object o, string name)
-		{
-			return (T)o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
-		}
-
 		/// <summary>
 		/// The screen's Apply: the edited Config goes out as XML, the tweak loads the registry (the
 		/// backup), takes the XML back over its defaults and applies it.
@@ -445,11 +440,11 @@ namespace CSTests
 			Grid grid = new Grid();
 			grid.Show = delegate(Control form)
 			{
-				ListView view = Field<ListView>(form, "listView1");
-				Field<Button>(form, "xpButton1").PerformClick();
+				ListView view = XMarkTests.Field<ListView>(form, "listView1");
+				XMarkTests.Field<Button>(form, "xpButton1").PerformClick();
 				view.Items[0].Selected = true;
-				Assert.Same(view.Items[0].Tag, Field<PropertyGrid>(form, "propertyGrid1").SelectedObject);
-				Field<Button>(form, "xpButton2").PerformClick();
+				Assert.Same(view.Items[0].Tag, XMarkTests.Field<PropertyGrid>(form, "propertyGrid1").SelectedObject);
+				XMarkTests.Field<Button>(form, "xpButton2").PerformClick();
 				view.Items[0].Selected = true;
 				Startup.StartupProgram two = (Startup.StartupProgram)view.Items[0].Tag;
 				two.Enabled = false;
@@ -464,7 +459,7 @@ namespace CSTests
 			Assert.Equal("One, System, One.exe, Enabled · Two, System, Two.exe, Enabled", list.ToString());
 			grid.Show = delegate(Control form)
 			{
-				Field<Button>(form, "xpButton1").PerformClick();
+				XMarkTests.Field<Button>(form, "xpButton1").PerformClick();
 				((Dialog)form).CancelBtn.PerformClick();
 			};
 			Assert.Same(list, editor.EditValue(grid, grid, list));

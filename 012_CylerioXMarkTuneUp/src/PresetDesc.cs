@@ -6,7 +6,6 @@ namespace Cylerio.XMark.TuneUp
 	/// A preset's Preset.xml: its name (also its folder's under Tune\Presets), description and
 	/// the date it was saved.
 	/// </summary>
-	[Serializable]
 	public class PresetDesc
 	{
 		public string Name;

@@ -10,7 +10,7 @@ namespace Cylerio.XMark.TuneUp
 	internal class ReportOptions : Cylerio.NETXP.Utility.Dialog
 	{
 		public System.Windows.Forms.RadioButton radioButton1;
-		public System.Windows.Forms.RadioButton radioButton2;
+		private System.Windows.Forms.RadioButton radioButton2;
 
 		public ReportOptions()
 		{

@@ -249,7 +249,6 @@ namespace CSTests
             bool text = false;
             List<string> said = Screen(f =>
             {
-                ((ReportOptions)f).radioButton2.Checked = text;
                 ((ReportOptions)f).radioButton1.Checked = !text;
                 f.DialogResult = DialogResult.OK;
             }, s =>

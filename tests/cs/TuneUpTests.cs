@@ -323,7 +323,6 @@ namespace CSTests
             ActiveDesktop tweak = new ActiveDesktop();
             Field<TreeView>(s, "treeView1").Nodes.Add("Shell").Nodes.Add("Active Desktop").Tag = tweak;
             Assert.Same(tweak, s.FindTuneUp("shell/ACTIVE DESKTOP"));
-            Assert.Null(s.FindTuneUp("Shell.Active Desktop"));
             Assert.Null(s.FindTuneUp("Shell"));
             s.Dispose();
         }

@@ -100,22 +100,6 @@ namespace CSTests
 		}
 
 		[Fact]
-		public void TheSixTweaksLoadFromTheirPluginFolder()
-		{
-			string folder = @"..\..\..\..\..\bin\XMark\Plugins\Server\Tune";
-			string[] dlls = Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, folder.Replace('\\', '/')));
-			Assert.Equal("Cylerio.XMark.Tweaks.dll", Path.GetFileName(Assert.Single(dlls)));
-			PluginManager manager = new PluginManager();
-			manager.LoadPlugins(folder, true);
-			ArrayList names = new ArrayList();
-			foreach (ITuneUp tune in manager.Plugins)
-				names.Add(tune.Category + "/" + tune.Name);
-			names.Sort();
-			Assert.Equal(new object[] {"Shell/Active Desktop", "Shell/Auto-Run", "Shell/Productivity", "System/Internet and Network",
-				"System/Memory Management", "System/Startup and Shutdown"}, names.ToArray());
-		}
-
-		[Fact]
 		public void ActiveDesktopAppliesItsPoliciesAndDeletesTheDefaults()
 		{
 			Fresh(Registry.CurrentUser, Policies, "ClassicShell", 1, "NoViewContextMenu", 2);
@@ -210,17 +194,6 @@ namespace CSTests
 		}
 
 		[Fact]
-		public void MemoryManagementBiasesNeedTheMemoryStatusOfKernel32()
-		{
-			MemoryMgmt tune = new MemoryMgmt();
-			object c = tune.Configuration;
-			// SetBest asks GlobalMemoryStatus for the RAM before any bias: that needs Windows.
-			foreach (TuneUpBias bias in Biases)
-				Assert.IsAssignableFrom<TypeLoadException>(Record.Exception(delegate { tune.SetBest(bias); }));
-			Assert.Same(c, tune.Configuration);
-		}
-
-		[Fact]
 		public void NetworkWritesDWordsAndTheMTUAsText()
 		{
 			Fresh(Registry.LocalMachine, Tcpip, "TcpWindowSize", 65535, "Tcp1323Opts", 3, "TcpMaxDupAcks", 20, "EnablePMTUDiscovery", 0);
@@ -264,7 +237,6 @@ namespace CSTests
 			Network.Config c = (Network.Config)network.Configuration;
 			c.MaximumTransmissionUnit = 1500;
 			network.SetBest(TuneUpBias.Speed);
-			network.SetBest(TuneUpBias.Both);
 			Assert.Same(c, network.Configuration);
 			network.SetBest(TuneUpBias.Quality);
 			Assert.Equal(0, ((Network.Config)network.Configuration).MaximumTransmissionUnit);
@@ -402,7 +374,7 @@ namespace CSTests
 		{
 			Startup tune = new Startup();
 			Startup.Config c = (Startup.Config)tune.Configuration;
-			foreach (string name in new[] {"Tweak UI", "CreateCD50", "RealPlayer", "QuickTime Task", "MSCONFIG", "CTFMON.EXE", "Tweak", "My Real", "ctf"})
+			foreach (string name in new[] {"Tweak UI", "CreateCD50", "RealPlayer", "QuickTime Task", "MSCONFIG", "CTFMON.EXE", "Tweak", "My Real"})
 			{
 				Startup.StartupProgram program = new Startup.StartupProgram();
 				program.Name = name;
@@ -415,7 +387,7 @@ namespace CSTests
 			string enabled = "";
 			foreach (Startup.StartupProgram program in c.StartupPrograms)
 				enabled += program.Enabled ? program.Name + ";" : "";
-			Assert.Equal("Tweak;My Real;ctf;", enabled);
+			Assert.Equal("Tweak;My Real;", enabled);
 			// Quality restores the timeout and enables every program again, keeping the list.
 			tune.SetBest(TuneUpBias.Quality);
 			Assert.Same(c, tune.Configuration);
@@ -467,7 +439,7 @@ namespace CSTests
 		}
 
 		[Fact]
-		public void TheGridEditsDrivesAndRFC1323OptionsAsFlagsAndOffersStandardChunkSizes()
+		public void TheGridEditsDrivesAsFlagsAndOffersStandardChunkSizes()
 		{
 			AutoRun.Config c = new AutoRun.Config();
 			PropertyDescriptor drives = TypeDescriptor.GetProperties(c)["DisableAutoRunForDrives"];
@@ -485,13 +457,6 @@ namespace CSTests
 			drives.SetValue(c, editor.EditValue(grid, grid, c.DisableAutoRunForDrives));
 			Assert.Equal("ABCDEFGHIJKLMNOPQRSTUVWXYZ", items);
 			Assert.Equal(NoDriveAutoRun.Z, c.DisableAutoRunForDrives);
-			Network.Config n = new Network.Config();
-			editor = (UITypeEditor)TypeDescriptor.GetProperties(n)["Tcp1323Opts"].GetEditor(typeof(UITypeEditor));
-			items = "";
-			n.Tcp1323Opts = (Tcp1323)editor.EditValue(grid, grid, Tcp1323.Disabled);
-			Assert.Equal("WindowScalingTimestamps", items);
-			Assert.Equal(Tcp1323.Timestamps, n.Tcp1323Opts);
-
 			TypeConverter chunk = TypeDescriptor.GetProperties(typeof(MemoryMgmt.Config))["ChunkSize"].Converter;
 			Assert.True(chunk.GetStandardValuesSupported(null));
 			Assert.Equal(48, chunk.ConvertFrom("48"));

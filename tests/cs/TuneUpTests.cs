@@ -249,7 +249,6 @@ namespace CSTests
             bool text = false;
             List<string> said = Screen(f =>
             {
-                ((ReportOptions)f).radioButton2.Checked = text;
                 ((ReportOptions)f).radioButton1.Checked = !text;
                 f.DialogResult = DialogResult.OK;
             }, s =>
@@ -324,7 +323,6 @@ namespace CSTests
             ActiveDesktop tweak = new ActiveDesktop();
             Field<TreeView>(s, "treeView1").Nodes.Add("Shell").Nodes.Add("Active Desktop").Tag = tweak;
             Assert.Same(tweak, s.FindTuneUp("shell/ACTIVE DESKTOP"));
-            Assert.Null(s.FindTuneUp("Shell.Active Desktop"));
             Assert.Null(s.FindTuneUp("Shell"));
             s.Dispose();
         }

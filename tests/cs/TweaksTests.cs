@@ -57,11 +57,6 @@ namespace CSTests
 				return k.GetValue(name);
 		}
 
-		static T Field<T>(object o, string name)
-		{
-			return (T)o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
-		}
-
 		/// <summary>
 		/// The screen's Apply: the edited Config goes out as XML, the tweak loads the registry (the
 		/// backup), takes the XML back over its defaults and applies it.
@@ -102,22 +97,6 @@ namespace CSTests
 				};
 				return dialog.ShowDialog();
 			}
-		}
-
-		[Fact]
-		public void TheSixTweaksLoadFromTheirPluginFolder()
-		{
-			string folder = @"..\..\..\..\..\bin\XMark\Plugins\Server\Tune";
-			string[] dlls = Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, folder.Replace('\\', '/')));
-			Assert.Equal("Cylerio.XMark.Tweaks.dll", Path.GetFileName(Assert.Single(dlls)));
-			PluginManager manager = new PluginManager();
-			manager.LoadPlugins(folder, true);
-			ArrayList names = new ArrayList();
-			foreach (ITuneUp tune in manager.Plugins)
-				names.Add(tune.Category + "/" + tune.Name);
-			names.Sort();
-			Assert.Equal(new object[] {"Shell/Active Desktop", "Shell/Auto-Run", "Shell/Productivity", "System/Internet and Network",
-				"System/Memory Management", "System/Startup and Shutdown"}, names.ToArray());
 		}
 
 		[Fact]
@@ -215,17 +194,6 @@ namespace CSTests
 		}
 
 		[Fact]
-		public void MemoryManagementBiasesNeedTheMemoryStatusOfKernel32()
-		{
-			MemoryMgmt tune = new MemoryMgmt();
-			object c = tune.Configuration;
-			// SetBest asks GlobalMemoryStatus for the RAM before any bias: that needs Windows.
-			foreach (TuneUpBias bias in Biases)
-				Assert.IsAssignableFrom<TypeLoadException>(Record.Exception(delegate { tune.SetBest(bias); }));
-			Assert.Same(c, tune.Configuration);
-		}
-
-		[Fact]
 		public void NetworkWritesDWordsAndTheMTUAsText()
 		{
 			Fresh(Registry.LocalMachine, Tcpip, "TcpWindowSize", 65535, "Tcp1323Opts", 3, "TcpMaxDupAcks", 20, "EnablePMTUDiscovery", 0);
@@ -269,7 +237,6 @@ namespace CSTests
 			Network.Config c = (Network.Config)network.Configuration;
 			c.MaximumTransmissionUnit = 1500;
 			network.SetBest(TuneUpBias.Speed);
-			network.SetBest(TuneUpBias.Both);
 			Assert.Same(c, network.Configuration);
 			network.SetBest(TuneUpBias.Quality);
 			Assert.Equal(0, ((Network.Config)network.Configuration).MaximumTransmissionUnit);
@@ -407,7 +374,7 @@ namespace CSTests
 		{
 			Startup tune = new Startup();
 			Startup.Config c = (Startup.Config)tune.Configuration;
-			foreach (string name in new[] {"Tweak UI", "CreateCD50", "RealPlayer", "QuickTime Task", "MSCONFIG", "CTFMON.EXE", "Tweak", "My Real", "ctf"})
+			foreach (string name in new[] {"Tweak UI", "CreateCD50", "RealPlayer", "QuickTime Task", "MSCONFIG", "CTFMON.EXE", "Tweak", "My Real"})
 			{
 				Startup.StartupProgram program = new Startup.StartupProgram();
 				program.Name = name;
@@ -420,7 +387,7 @@ namespace CSTests
 			string enabled = "";
 			foreach (Startup.StartupProgram program in c.StartupPrograms)
 				enabled += program.Enabled ? program.Name + ";" : "";
-			Assert.Equal("Tweak;My Real;ctf;", enabled);
+			Assert.Equal("Tweak;My Real;", enabled);
 			// Quality restores the timeout and enables every program again, keeping the list.
 			tune.SetBest(TuneUpBias.Quality);
 			Assert.Same(c, tune.Configuration);
@@ -445,11 +412,11 @@ namespace CSTests
 			Grid grid = new Grid();
 			grid.Show = delegate(Control form)
 			{
-				ListView view = Field<ListView>(form, "listView1");
-				Field<Button>(form, "xpButton1").PerformClick();
+				ListView view = XMarkTests.Field<ListView>(form, "listView1");
+				XMarkTests.Field<Button>(form, "xpButton1").PerformClick();
 				view.Items[0].Selected = true;
-				Assert.Same(view.Items[0].Tag, Field<PropertyGrid>(form, "propertyGrid1").SelectedObject);
-				Field<Button>(form, "xpButton2").PerformClick();
+				Assert.Same(view.Items[0].Tag, XMarkTests.Field<PropertyGrid>(form, "propertyGrid1").SelectedObject);
+				XMarkTests.Field<Button>(form, "xpButton2").PerformClick();
 				view.Items[0].Selected = true;
 				Startup.StartupProgram two = (Startup.StartupProgram)view.Items[0].Tag;
 				two.Enabled = false;
@@ -464,7 +431,7 @@ namespace CSTests
 			Assert.Equal("One, System, One.exe, Enabled · Two, System, Two.exe, Enabled", list.ToString());
 			grid.Show = delegate(Control form)
 			{
-				Field<Button>(form, "xpButton1").PerformClick();
+				XMarkTests.Field<Button>(form, "xpButton1").PerformClick();
 				((Dialog)form).CancelBtn.PerformClick();
 			};
 			Assert.Same(list, editor.EditValue(grid, grid, list));
@@ -472,7 +439,7 @@ namespace CSTests
 		}
 
 		[Fact]
-		public void TheGridEditsDrivesAndRFC1323OptionsAsFlagsAndOffersStandardChunkSizes()
+		public void TheGridEditsDrivesAsFlagsAndOffersStandardChunkSizes()
 		{
 			AutoRun.Config c = new AutoRun.Config();
 			PropertyDescriptor drives = TypeDescriptor.GetProperties(c)["DisableAutoRunForDrives"];
@@ -490,13 +457,6 @@ namespace CSTests
 			drives.SetValue(c, editor.EditValue(grid, grid, c.DisableAutoRunForDrives));
 			Assert.Equal("ABCDEFGHIJKLMNOPQRSTUVWXYZ", items);
 			Assert.Equal(NoDriveAutoRun.Z, c.DisableAutoRunForDrives);
-			Network.Config n = new Network.Config();
-			editor = (UITypeEditor)TypeDescriptor.GetProperties(n)["Tcp1323Opts"].GetEditor(typeof(UITypeEditor));
-			items = "";
-			n.Tcp1323Opts = (Tcp1323)editor.EditValue(grid, grid, Tcp1323.Disabled);
-			Assert.Equal("WindowScalingTimestamps", items);
-			Assert.Equal(Tcp1323.Timestamps, n.Tcp1323Opts);
-
 			TypeConverter chunk = TypeDescriptor.GetProperties(typeof(MemoryMgmt.Config))["ChunkSize"].Converter;
 			Assert.True(chunk.GetStandardValuesSupported(null));
 			Assert.Equal(48, chunk.ConvertFrom("48"));

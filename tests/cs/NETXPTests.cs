@@ -46,16 +46,6 @@ namespace CSTests
 		/// <summary>
 		/// The property grid's side of a drop-down edit: hands the control to the test.
 		/// </summary>
-		private class EditorService : IServiceProvider, IWindowsFormsEditorService
-		{
-			public Action<CheckedListBox> OnDropDown;
-
-			public object GetService(Type t) { return t == typeof(IWindowsFormsEditorService) ? this : null; }
-			public void DropDownControl(Control control) { OnDropDown((CheckedListBox)control); }
-			public void CloseDropDown() { }
-			public DialogResult ShowDialog(Form dialog) { return dialog.ShowDialog(); }
-		}
-
 		private class StartupDialog : Dialog
 		{
 		}
@@ -207,9 +197,10 @@ namespace CSTests
 			PropertyDescriptor prop = TypeDescriptor.GetProperties(config)["Drives"];
 			UITypeEditor editor = (UITypeEditor)prop.GetEditor(typeof(UITypeEditor));
 			Assert.Equal(UITypeEditorEditStyle.DropDown, editor.GetEditStyle(null));
-			EditorService service = new EditorService();
-			service.OnDropDown = delegate(CheckedListBox list)
+			TweaksTests.Grid service = new TweaksTests.Grid();
+			service.Show = delegate(Control c)
 			{
+				CheckedListBox list = (CheckedListBox)c;
 				list.SetItemChecked(list.Items.IndexOf(Drives.A), false);
 				list.SetItemChecked(list.Items.IndexOf(Drives.C), true);
 			};
@@ -220,10 +211,11 @@ namespace CSTests
 		[Fact]
 		public void FlagsEditorChecksTheSetFlagsAndListsNoZeroValue()
 		{
-			EditorService service = new EditorService();
+			TweaksTests.Grid service = new TweaksTests.Grid();
 			string shown = null;
-			service.OnDropDown = delegate(CheckedListBox list)
+			service.Show = delegate(Control c)
 			{
+				CheckedListBox list = (CheckedListBox)c;
 				foreach (object item in list.Items)
 					shown += item + (list.GetItemChecked(list.Items.IndexOf(item)) ? "+ " : "- ");
 			};

@@ -75,7 +75,7 @@ namespace CSTests
 		/// The property grid's side of an edit: the edited property's context, and the editor
 		/// service that hands the drop-down or the shown dialog to the test.
 		/// </summary>
-		class Grid : ITypeDescriptorContext, IWindowsFormsEditorService
+		internal class Grid : ITypeDescriptorContext, IWindowsFormsEditorService
 		{
 			public Action<Control> Show;
 			public object Instance { get { return this; } }

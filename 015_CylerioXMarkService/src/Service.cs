@@ -38,9 +38,13 @@ namespace Cylerio.XMark.Services
 			inStream.Close();
 			password = AlphaEncode(new BlowfishSimple("BLOWFISH_KEY_PLACEHOLDER").Decrypt(password));
 
+			// The tests are served from the start, whichever client comes first; the Tune-Up
+			// screen loads the tweaks itself.
+			PluginManager tests = new PluginManager();
+			tests.LoadPlugins("Plugins\\Server\\Tests", false);
 			// Published before the port opens, so that no client finds the port without them.
 			RemotingServices.Marshal(new PluginManager(), "XMark/Plugins/Server/Tune/" + password);
-			RemotingServices.Marshal(new PluginManager(), "XMark/Plugins/Server/Tests/" + password);
+			RemotingServices.Marshal(tests, "XMark/Plugins/Server/Tests/" + password);
 			TcpChannel channel = new TcpChannel(7072);
 			ChannelServices.RegisterChannel(channel, false);
 

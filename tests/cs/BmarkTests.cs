@@ -36,13 +36,7 @@ namespace CSTests
         /// <summary>
         /// The service of the tests' folder, with the CPU test in its Plugins\Server\Tests.
         /// </summary>
-        static void Served(Action use)
-        {
-            string dir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Plugins/Server/Tests");
-            Directory.CreateDirectory(dir);
-            File.Copy(typeof(IntegerMath).Assembly.Location, Path.Combine(dir, "Cylerio.XMark.Processor.dll"), true);
-            ServiceTests.RunService("ni_DoubleClick", use);
-        }
+        static void Served(Action use) => ServiceTests.RunService("ni_DoubleClick", use);
 
         /// <summary>
         /// X-Mark with Bmark attached; job opens the wizard, which answer drives at each tick

@@ -63,10 +63,8 @@ namespace CSTests
 
         static PluginManager Reach(string kind, string password)
         {
-            PluginManager manager = (PluginManager)Activator.GetObject(typeof(PluginManager),
+            return (PluginManager)Activator.GetObject(typeof(PluginManager),
                 "tcp://127.0.0.1:7072/XMark/Plugins/Server/" + kind + "/" + Service.AlphaEncode(password));
-            manager.Initialize();
-            return manager;
         }
 
         internal static bool Open()
@@ -173,13 +171,13 @@ namespace CSTests
         }
 
         [Fact]
-        public void AWrongPasswordDoesNotReachThePlugins()
+        public void TheServiceServesItsTestsFromItsStartAndAWrongPasswordDoesNotReachThem()
         {
             RunService("ni_DoubleClick", () =>
             {
-                Reach("Tests", "xmark");
-                Assert.Throws<RemotingException>(() => Reach("Tests", "XMark"));
-                Assert.Throws<RemotingException>(() => Reach("Tune", "xmar"));
+                Assert.Equal(new[] { "Processor/Integer Math" }, Reach("Tests", "xmark").Plugins.Cast<ITest>().Select(t => t.Info.Category + "/" + t.Info.Name));
+                Assert.Throws<RemotingException>(() => Reach("Tests", "XMark").Plugins);
+                Assert.Throws<RemotingException>(() => Reach("Tune", "xmar").Plugins);
             });
         }
 

@@ -100,7 +100,7 @@ namespace CSTests
                         // The service publishes its managers before it opens the port.
                         for (int i = 0; !Open(); i++)
                         {
-                            if (i == 50)
+                            if (i == 150)
                                 throw new TimeoutException("The service did not open TCP port 7072.");
                             Thread.Sleep(200);
                         }

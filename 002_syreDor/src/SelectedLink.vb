@@ -13,11 +13,11 @@ Public Class SelectedLink
 
   Private Sub SelectedLink_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     Me.Cursor = Cursors.Cross
-    ' Centres the ring on the pointer; with an 80-pixel width, Left becomes X minus 40.
+    Width = 48
+    ' Centres the ring on the pointer; with a 48-pixel width, Left becomes X minus 24.
     Me.Left = Cursor.Position.X - (Me.Width / 2)
     Me.Top = Cursor.Position.Y - (Me.Height / 2)
     m_iMouseMoveAmount = 6
-    Width = 48
     Me.Invalidate()
   End Sub
 
@@ -42,9 +42,13 @@ Public Class SelectedLink
     fntArrow = New Font(Me.Font.FontFamily, 55, FontStyle.Bold)
     ' Draw to a graphics object
     gr = Me.CreateGraphics
-    gr.DrawEllipse(New Pen(Color.LimeGreen, 10), rectBorder)
+    Using penRing As New Pen(Color.LimeGreen, 10)
+      gr.DrawEllipse(penRing, rectBorder)
+    End Using
     ' The blue ring sits 6 pixels inside the green one; at 48 by 32 it spans 36 by 20.
-    gr.DrawEllipse(New Pen(Color.Blue, 3), RectangleF.Inflate(rectBorder, -6, -6))
+    Using penRing As New Pen(Color.Blue, 3)
+      gr.DrawEllipse(penRing, RectangleF.Inflate(rectBorder, -6, -6))
+    End Using
     fntArrow.Dispose()
     gr.Dispose()
     grpPath.Dispose()

@@ -8,16 +8,16 @@ Public Class SplashForm
 
 #Region "Paint code"
   Private Sub SplashForm_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-    Dim aStrFrmt As New StringFormat
-    aStrFrmt.Alignment = StringAlignment.Center
-    aStrFrmt.LineAlignment = StringAlignment.Center
-    e.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
-    ' The 5-pixel inset leaves a black frame from BackColor around the gradient.
-    e.Graphics.FillRectangle(New Drawing2D.LinearGradientBrush( _
+    Using aStrFrmt As New StringFormat, aBrush As New Drawing2D.LinearGradientBrush( _
                                      New Rectangle(5, 5, Me.Width - 10, Me.Height - 10), _
-                            Color.White, Color.Blue, Drawing2D.LinearGradientMode.ForwardDiagonal), _
-                             5, 5, Me.Width - 10, Me.Height - 10)
-    e.Graphics.DrawString("Loading simpleBrowser...", Me.Font, New SolidBrush(Color.Black), New RectangleF(0, 0, Me.Width, Me.Height), aStrFrmt)
+                            Color.White, Color.Blue, Drawing2D.LinearGradientMode.ForwardDiagonal)
+      aStrFrmt.Alignment = StringAlignment.Center
+      aStrFrmt.LineAlignment = StringAlignment.Center
+      e.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
+      ' The 5-pixel inset leaves a black frame from BackColor around the gradient.
+      e.Graphics.FillRectangle(aBrush, 5, 5, Me.Width - 10, Me.Height - 10)
+      e.Graphics.DrawString("Loading simpleBrowser...", Me.Font, Brushes.Black, New RectangleF(0, 0, Me.Width, Me.Height), aStrFrmt)
+    End Using
 
   End Sub
 

@@ -21,8 +21,8 @@ Public Class frmMain
            (ByVal hwnd As IntPtr, ByVal wMsg As Integer, _
            ByVal wParam As Integer, ByVal lParam As Integer) As Int32
     Private Declare Sub mouse_event Lib "user32" Alias "mouse_event" _
-           (ByVal dwFlags As Long, ByVal dx As Long, ByVal dy As Long, _
-           ByVal cbuttons As Long, ByVal dwExtraInfo As Long)
+           (ByVal dwFlags As Integer, ByVal dx As Integer, ByVal dy As Integer, _
+           ByVal cbuttons As Integer, ByVal dwExtraInfo As IntPtr)
 
     Private Const MOUSEEVENTF_LEFTDOWN As Integer = &H2
     Private Const MOUSEEVENTF_LEFTUP As Integer = &H4
@@ -727,6 +727,7 @@ Public Class frmMain
                         LoadLinks(New Point(MousePosition.X, MousePosition.Y))
                     End If
                     m_Doc.focus()
+                    HandleKeypress = True
                 Case Else
                     HandleKeypress = False
             End Select
@@ -751,7 +752,7 @@ Public Class frmMain
             oConfigXMLDoc.Load(szXMLFilePath)
 
             oNewFeedNode = oConfigXMLDoc.CreateElement("RSSFeed")
-            oNewFeedNode.InnerXml = szURL
+            oNewFeedNode.InnerText = szURL
             oNewFeedName = oConfigXMLDoc.CreateAttribute("name")
             oNewFeedName.Value = szURL
             oNewFeedNode.Attributes.Append(oNewFeedName)
@@ -766,7 +767,7 @@ Public Class frmMain
         ' Masking with Keys.KeyCode strips modifier bits, so Shift or Alt never reach the key
         ' comparisons. For mouse messages WParam is not a key code, and the checks below also test
         ' m.Msg.
-        iKeyPressed = m.WParam.ToInt32() And Keys.KeyCode
+        iKeyPressed = m.WParam.ToInt64() And Keys.KeyCode
         Dim bRV As Boolean
         Dim iBlockedPosition As Integer
 
@@ -801,7 +802,7 @@ Public Class frmMain
             If m.Msg = 522 Then
 
                 Try
-                    If m.WParam.ToInt32 = 7864320 Then
+                    If m.WParam.ToInt64 = 7864320 Then
                         m_Doc.parentWindow.scrollBy(0, -1 * m_iScrollAmount)
                     Else
                         m_Doc.parentWindow.scrollBy(0, m_iScrollAmount)
@@ -2021,7 +2022,7 @@ Public Class frmMain
     Private Sub WebBrowser_ProgressChange(ByVal sender As Object, ByVal iProgress As Integer, ByVal iMaxProgress As Integer) Handles WebBrowser.ProgressChange
         Dim iPercentageComplete As Integer
         ' 30 of 120 gives 25. Reaching 100 hides the bar.
-        iPercentageComplete = CType((iProgress / iMaxProgress) * 100, Integer)
+        iPercentageComplete = CType((iProgress / Math.Max(iMaxProgress, 1)) * 100, Integer)
         If iProgress > 0 Then
             If iPercentageComplete < 100 Then
                 m_iProgress = iPercentageComplete

@@ -112,6 +112,10 @@ Public Class SyreDorTests
         Pump(200)
         Assert.Equal("Given", CType(Field(f, "_XLabel1"), Control).Text)
         Assert.False(CType(Field(f, "mSplashForm"), Form).Visible)
+        ' Progress without a maximum, as at the start or end of a load, hides the bar.
+        Run(f, "WebBrowser_ProgressChange", f, 30, 120)
+        Run(f, "WebBrowser_ProgressChange", f, 0, 0)
+        Assert.False(CType(Field(f, "_pnlProgress"), Control).Visible)
 
         Using k As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Microsoft\Internet Explorer\Main")
             k.SetValue("Start Page", Page("Home"))
@@ -218,6 +222,11 @@ Public Class SyreDorTests
         Dim oFeeds As New Xml.XmlDocument
         oFeeds.Load(Path.Combine(Dir, "RSSFeeds.xml"))
         Assert.Equal(New Uri(szFeed).AbsoluteUri, oFeeds.SelectSingleNode("RSSFeeds/RSSFeed[last()]").InnerText)
+        CType(Field(f, "_WebBrowser"), RenbeTra.WebBrowser).Navigate(New Uri(szFeed).AbsoluteUri & "?a=1&b=2", False)
+        Pump(3000, Function() Doc(f).url.EndsWith("&b=2"))
+        Menu(f, "Add current page to Internet Favorites")
+        oFeeds.Load(Path.Combine(Dir, "RSSFeeds.xml"))
+        Assert.Equal(New Uri(szFeed).AbsoluteUri & "?a=1&b=2", oFeeds.SelectSingleNode("RSSFeeds/RSSFeed[last()]").InnerText)
 
         Dim szName As String = "Kept" & Path.GetRandomFileName()
         CType(Field(f, "_WebBrowser"), RenbeTra.WebBrowser).Navigate(Page(szName), False)

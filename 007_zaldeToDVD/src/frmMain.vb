@@ -6,7 +6,7 @@ Imports System.Text
 Partial Public Class frmMain
 
     Private Declare Function SystemParametersInfo Lib "user32" Alias "SystemParametersInfoA" (ByVal uAction As Integer, ByVal uParam As Integer, ByVal lpvParam As Integer, ByVal fuWinIni As Integer) As Integer
-    Private Declare Function GetVolumeInformation Lib "kernel32" Alias "GetVolumeInformationA" (ByVal lpRootPathName As String, ByVal lpVolumeNameBuffer As StringBuilder, ByVal nVolumeNameSize As Long, ByVal lpVolumeSerialNumber As Long, ByVal lpMaximumComponentLength As Long, ByVal lpFileSystemFlags As Long, ByVal lpFileSystemNameBuffer As StringBuilder, ByVal nFileSystemNameSize As Long) As Long
+    Private Declare Function GetVolumeInformation Lib "kernel32" Alias "GetVolumeInformationA" (ByVal lpRootPathName As String, ByVal lpVolumeNameBuffer As StringBuilder, ByVal nVolumeNameSize As Integer, ByRef lpVolumeSerialNumber As Integer, ByRef lpMaximumComponentLength As Integer, ByRef lpFileSystemFlags As Integer, ByVal lpFileSystemNameBuffer As StringBuilder, ByVal nFileSystemNameSize As Integer) As Integer
     Private Declare Auto Function PlaySound Lib "winmm.dll" (ByVal lpszSoundName As String, ByVal hModule As Int32, ByVal dwFlags As Int32) As Int32
 
     Private Const SND_FILENAME As Integer = &H20000
@@ -516,8 +516,10 @@ Partial Public Class frmMain
         Try
             strFormat.Alignment = StringAlignment.Far
             e.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
-            e.Graphics.DrawString(m_szStatusString, Me.Font, New SolidBrush(Color.LimeGreen), New RectangleF(0, 0, e.ClipRectangle.Width, e.ClipRectangle.Height), strFormat)
+            e.Graphics.DrawString(m_szStatusString, Me.Font, Brushes.LimeGreen, New RectangleF(0, 0, pnlStatus.ClientRectangle.Width, pnlStatus.ClientRectangle.Height), strFormat)
         Catch
+        Finally
+            strFormat.Dispose()
         End Try
 
     End Sub
@@ -563,17 +565,22 @@ Partial Public Class frmMain
 
     Private Sub pnlTitleBar_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pnlTitleBar.Paint
         Dim strFormat As New StringFormat()
+        Dim rcBar As Rectangle = pnlTitleBar.ClientRectangle
         Try
             e.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
             ' The +1 keeps the gradient rectangle at least 1 pixel wide, because
             ' LinearGradientBrush throws on a zero-width rectangle at 0 %. For example, an
             ' 832-pixel bar at 50 % gives a 417-pixel fill.
-            e.Graphics.FillRectangle(New LinearGradientBrush(New Rectangle(e.ClipRectangle.X, e.ClipRectangle.Y, CType((e.ClipRectangle.Width * (m_iPercent / 100)) + 1, Int32), e.ClipRectangle.Height), Color.Black, Color.DarkBlue, LinearGradientMode.Horizontal), New Rectangle(e.ClipRectangle.X, e.ClipRectangle.Y, CType((e.ClipRectangle.Width * (m_iPercent / 100)) + 1, Int32), e.ClipRectangle.Height))
+            Using brFill As New LinearGradientBrush(New Rectangle(rcBar.X, rcBar.Y, CType((rcBar.Width * (m_iPercent / 100)) + 1, Int32), rcBar.Height), Color.Black, Color.DarkBlue, LinearGradientMode.Horizontal)
+                e.Graphics.FillRectangle(brFill, New Rectangle(rcBar.X, rcBar.Y, CType((rcBar.Width * (m_iPercent / 100)) + 1, Int32), rcBar.Height))
+            End Using
             strFormat.Alignment = StringAlignment.Near
-            e.Graphics.DrawString(m_szTitle, Me.Font, New SolidBrush(Color.LimeGreen), New RectangleF(0, 0, e.ClipRectangle.Width, e.ClipRectangle.Height), strFormat)
+            e.Graphics.DrawString(m_szTitle, Me.Font, Brushes.LimeGreen, New RectangleF(0, 0, rcBar.Width, rcBar.Height), strFormat)
             strFormat.Alignment = StringAlignment.Far
-            e.Graphics.DrawString(m_szTime, Me.Font, New SolidBrush(Color.LimeGreen), New RectangleF(0, 0, e.ClipRectangle.Width, e.ClipRectangle.Height), strFormat)
+            e.Graphics.DrawString(m_szTime, Me.Font, Brushes.LimeGreen, New RectangleF(0, 0, rcBar.Width, rcBar.Height), strFormat)
         Catch
+        Finally
+            strFormat.Dispose()
         End Try
     End Sub
 
@@ -605,7 +612,7 @@ Partial Public Class frmMain
             Me.Height = m_DisplayRectangle.Height
             DVDPlayer.Height = Me.Height
             DVDPlayer.Width = Me.Width
-            m_szDriveLabel = GetDriveName(DVDPlayer.DVDDirectory.Substring(0, 3))
+            m_szDriveLabel = GetDriveName(Strings.Left(DVDPlayer.DVDDirectory, 3))
         End If
         DVDPlayer.Play()
         ShowTitleAndTime()

@@ -72,6 +72,8 @@ Public Class ZaldeToDVDTests
         f = Start("")
         Assert.Equal("No DVD detected.  Please insert a DVD in the drive", Field(f, "m_szTitle"))
         Assert.Equal("No DVD", Field(f, "m_szStatusString"))
+        ' Play then goes on to the drive's label (GetVolumeInformationA), which can't run here.
+        Assert.IsType(Of DllNotFoundException)(Record.Exception(Sub() Run(f, "PlayDVD")).InnerException)
     End Sub
 
     <Fact>

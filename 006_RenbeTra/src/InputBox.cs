@@ -40,10 +40,12 @@ namespace RenbeTra
 			// HTML folds line breaks into spaces, so "\n" becomes <BR>. Pass false when the
 			// message is markup whose newlines are only layout.
 			if (ReplaceSlashN) HTMLMessage = HTMLMessage.Replace("\n", "<BR>");
-			frmInputBox dlg = new frmInputBox(HTMLMessage, Default, Title, location, size);
-			dlg.ShowDialog();
-			// The form is read after ShowDialog returns. The result is empty on cancel or close.
-			return dlg.DialogText;
+			using (frmInputBox dlg = new frmInputBox(HTMLMessage, Default, Title, location, size))
+			{
+				dlg.ShowDialog();
+				// The form is read after ShowDialog returns. The result is empty on cancel or close.
+				return dlg.DialogText;
+			}
 		}
 
 		[STAThread]
@@ -52,8 +54,9 @@ namespace RenbeTra
 			// The image is written to a temp file so the HTML can load it by path. The file is
 			// deleted once the dialog closes.
 			string filename = Path.GetTempFileName();
-			Image img=Image.FromStream(Assembly.GetExecutingAssembly().GetManifestResourceStream("RenbeTra.Rallania.gif"), true);
-			img.Save(filename, ImageFormat.Gif);
+			using (Stream stream = Assembly.GetExecutingAssembly().GetManifestResourceStream("RenbeTra.Rallania.gif"))
+			using (Image img=Image.FromStream(stream, true))
+				img.Save(filename, ImageFormat.Gif);
 
 			string HTML = "<table><tr>";
 			HTML += "<td><img src='" + filename + "'></td>";

@@ -197,7 +197,7 @@ namespace RenbeTra
 				while (document!=null) Application.DoEvents();
 			webMain.Navigate(url, ref nullObj, ref nullObj, ref nullObj, ref nullObj);
 			if (wait)
-				while (document.body==null) Application.DoEvents();
+				while (document==null || document.body==null) Application.DoEvents();
 		}
 
 		/// <summary>

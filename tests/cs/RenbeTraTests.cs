@@ -137,6 +137,15 @@ public class RenbeTraTests
 		Registry.CurrentUser.DeleteSubKeyTree(@"Software\Microsoft\Internet Explorer");
 		web.GoHome();
 		Assert.Equal("about:blank", web.document.url);
+
+		// Shown, the browser loads from the message loop: Navigate waits for the new page.
+		using (Form f = new Form())
+		{
+			f.Controls.Add(web);
+			f.Show();
+			web.Navigate(two);
+			Assert.Equal("two", web.document.title);
+		}
 	}
 
 	[Fact]

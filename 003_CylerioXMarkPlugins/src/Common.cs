@@ -636,6 +636,7 @@ namespace Cylerio.XMark.Plugins
                     ProxyCfg.Password = authenticate.ProxyPassword.Text;
                     ProxyCfg.Domain = authenticate.ProxyDomain.Text;
                 }
+                authenticate.Dispose();
             }
         }
     }
@@ -651,13 +652,15 @@ namespace Cylerio.XMark.Plugins
         public static int ScaleX(int value)
         {
             float scaled = value;
-            return (int)(scaled * (Graphics.FromHwnd(((Control)MainForm.GetFormObject()).Handle).DpiX / 96f));
+            using (Graphics g = Graphics.FromHwnd(((Control)MainForm.GetFormObject()).Handle))
+                return (int)(scaled * (g.DpiX / 96f));
         }
 
         public static int ScaleY(int value)
         {
             float scaled = value;
-            return (int)(scaled * (Graphics.FromHwnd(((Control)MainForm.GetFormObject()).Handle).DpiY / 96f));
+            using (Graphics g = Graphics.FromHwnd(((Control)MainForm.GetFormObject()).Handle))
+                return (int)(scaled * (g.DpiY / 96f));
         }
 
         /// <summary>
@@ -731,7 +734,8 @@ namespace Cylerio.XMark.Plugins
                 {
                     ((Menu)((Menu)mainForm.GetMainMenu()).MenuItems[0]).MenuItems.Remove(mnuitem);
                 }
-                if (grplink != null)
+                // AttachTo leaves the grplink out of a full wizard box; then nothing moves here.
+                if (grplink != null && mainForm.GetWizards().Controls.Contains((Control)grplink))
                 {
                     GroupBox wizards = mainForm.GetWizards();
                     // Failures while removing from the wizard box are swallowed so the menu and

@@ -246,9 +246,8 @@ namespace Cylerio.XMark.Plugins
                     managementNamedValueCollection.Add("ExcludeSystemProperties", false);
                     managementNamedValueCollection.Add("IncludeClassOrigin", true);
                     ObjectGetOptions options = new ObjectGetOptions(managementNamedValueCollection, new TimeSpan(0, 0, 0, 30), true);
-                    mc = new ManagementClass(path, options);
-                    description = ((ManagementBaseObject)(object)mc).Qualifiers["Description"].Value.ToString().Replace("Win32_", "");
-                    ((Component)(object)mc).Dispose();
+                    using (ManagementClass descClass = new ManagementClass(path, options))
+                        description = ((ManagementBaseObject)(object)descClass).Qualifiers["Description"].Value.ToString().Replace("Win32_", "");
                 }
                 catch (Exception)
                 {

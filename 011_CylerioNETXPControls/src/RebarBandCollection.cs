@@ -148,11 +148,11 @@ namespace Cylerio.NETXP.Controls
 		public void RemoveAt(int index)
 		{
 			// The band is looked up first so an out-of-range index throws before anything is
-			// removed. Removal then goes by value, so if the same band appears earlier in the
-			// list, that earlier entry is the one taken out.
+			// removed. Removal then goes by index, so the entry at index is the one taken out even
+			// when the same band appears earlier in the list.
 			RebarBand band = (RebarBand) List[index];
 
-			Remove(band);
+			List.RemoveAt(index);
 		}
 
 		/// <summary>

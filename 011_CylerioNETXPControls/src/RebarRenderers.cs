@@ -167,6 +167,7 @@ namespace Cylerio.NETXP.Controls
 					0,
 					false);
 				g.FillRectangle(brush, 0, 0, rect.Width, rect.Height);
+				brush.Dispose();
 			}
 
 			public void DrawBandBackground(RebarBand band, Graphics g, Rectangle rect, bool vertical)
@@ -196,27 +197,29 @@ namespace Cylerio.NETXP.Controls
 					path.AddArc(rect.Left, rect.Bottom - round * 2 - 1, round * 2, round * 2, 90, 90);
 
 					g.FillPath(brush, path);
+					brush.Dispose();
+					path.Dispose();
 
 					// The bar's own Vertical flag, not the vertical parameter, decides which edge
 					// gets the dark line and which gets the light highlight.
 					if (!(band.Child as CommandBar).Vertical)
 					{
 						// Insets of 3 and 4 keep the edge lines off the rounded corners.
-						g.DrawLine(new Pen(ColorTable.Dynamic.ToolbarBottom),
+						using (Pen pen = new Pen(ColorTable.Dynamic.ToolbarBottom)) g.DrawLine(pen,
 							rect.Left + 3, rect.Bottom - 1,
 							rect.Right - 4, rect.Bottom - 1);
 
-						g.DrawLine(new Pen(ColorTable.Dynamic.ToolbarGradientStart),
+						using (Pen pen = new Pen(ColorTable.Dynamic.ToolbarGradientStart)) g.DrawLine(pen,
 							rect.Left + 3, rect.Top,
 							rect.Right - 4, rect.Top);
 					}
 					else
 					{
-						g.DrawLine(new Pen(ColorTable.Dynamic.ToolbarBottom),
+						using (Pen pen = new Pen(ColorTable.Dynamic.ToolbarBottom)) g.DrawLine(pen,
 							rect.Right - 1, rect.Top + 3,
 							rect.Right - 1, rect.Bottom - 4);
 
-						g.DrawLine(new Pen(ColorTable.Dynamic.ToolbarGradientStart),
+						using (Pen pen = new Pen(ColorTable.Dynamic.ToolbarGradientStart)) g.DrawLine(pen,
 							rect.Left, rect.Top + 3,
 							rect.Left, rect.Bottom - 4);
 					}
@@ -232,9 +235,9 @@ namespace Cylerio.NETXP.Controls
 					// it, which leaves an L-shaped highlight.
 					for (int i = gripRect.Top + 6; i < gripRect.Bottom - 6; i += 4)
 					{
-						g.FillRectangle(new SolidBrush(ColorTable.Dynamic.GripperLight),
+						using (SolidBrush dot = new SolidBrush(ColorTable.Dynamic.GripperLight)) g.FillRectangle(dot,
 							gripRect.Left + 5, i + 1, 2, 2);
-						g.FillRectangle(new SolidBrush(ColorTable.Dynamic.GripperDark),
+						using (SolidBrush dot = new SolidBrush(ColorTable.Dynamic.GripperDark)) g.FillRectangle(dot,
 							gripRect.Left + 4, i, 2, 2);
 					}
 				}
@@ -244,9 +247,9 @@ namespace Cylerio.NETXP.Controls
 					// so the dot row sits near the top edge.
 					for (int i = gripRect.Left + 5; i < gripRect.Right - 5; i += 4)
 					{
-						g.FillRectangle(new SolidBrush(ColorTable.Dynamic.GripperLight),
+						using (SolidBrush dot = new SolidBrush(ColorTable.Dynamic.GripperLight)) g.FillRectangle(dot,
 							i + 1, gripRect.Top + 5, 2, 2);
-						g.FillRectangle(new SolidBrush(ColorTable.Dynamic.GripperDark),
+						using (SolidBrush dot = new SolidBrush(ColorTable.Dynamic.GripperDark)) g.FillRectangle(dot,
 							i, gripRect.Top + 4, 2, 2);
 					}
 				}

@@ -87,12 +87,12 @@ public class NETXPRebarTests
 		a.Child = new TextBox();
 		Assert.Equal(2, changed);
 
-		// RemoveAt goes by value: a band listed twice leaves from its first place.
+		// RemoveAt goes by index: a band listed twice leaves from the place given.
 		RebarBand b = Band(2);
 		bands.AddRange(new RebarBand[] { a, b, a });
 		bands.RemoveAt(2);
-		Assert.Same(b, bands[0]);
-		Assert.Same(a, bands[1]);
+		Assert.Same(a, bands[0]);
+		Assert.Same(b, bands[1]);
 	}
 
 	[Fact]

@@ -131,8 +131,8 @@ namespace Cylerio.XMark.Tweaks
 		public void Apply()
 		{
 			// Open needed keys
-			RegistryKey explorer = Registry.CurrentUser.OpenSubKey(
-				@"Software\Microsoft\Windows\CurrentVersion\Policies\Explorer", true);
+			RegistryKey explorer = Registry.CurrentUser.CreateSubKey(
+				@"Software\Microsoft\Windows\CurrentVersion\Policies\Explorer");
 			// A fresh Config supplies the default of each setting, so the defaults are defined in
 			// one place, the Config field initializers.
 			Config defSettings = new Config();
@@ -197,7 +197,8 @@ namespace Cylerio.XMark.Tweaks
 			}catch(Exception){}
 			
 			// Clean up
-			explorer.Close();
+			if(explorer != null)
+				explorer.Close();
 		}
 
 		/// <summary>

@@ -131,8 +131,8 @@ namespace Cylerio.XMark.Tweaks
 		public void Apply()
 		{
 			// Open needed keys
-			RegistryKey explorer = Registry.CurrentUser.OpenSubKey(
-				@"Software\Microsoft\Windows\CurrentVersion\Policies\Explorer", true);
+			RegistryKey explorer = Registry.CurrentUser.CreateSubKey(
+				@"Software\Microsoft\Windows\CurrentVersion\Policies\Explorer");
 			Config defSettings = new Config();
 			// DisableAutorunForDrives
 			if(!defSettings.DisableAutoRunForDrives.Equals(settings.DisableAutoRunForDrives))
@@ -188,9 +188,10 @@ namespace Cylerio.XMark.Tweaks
 					settings.DisableAutoRunForDriveTypes = (NoDriveTypeAutoRun)val[0];
 				}
 			}catch(Exception){}
-			// Load opens the key read-only, and Apply opens it writable. If the key does not
-			// exist, OpenSubKey returns null and Close throws NullReferenceException.
-			explorer.Close();
+			// Load opens the key read-only, and Apply opens it writable, creating it when missing.
+			// If the key does not exist, OpenSubKey returns null and the defaults stay.
+			if(explorer != null)
+				explorer.Close();
 		}
 
 		/// <summary>

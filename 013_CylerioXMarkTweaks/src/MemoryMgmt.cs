@@ -276,7 +276,7 @@ namespace Cylerio.XMark.Tweaks
 					Win32.MEMORYSTATUS memstats = new Win32.MEMORYSTATUS();
 					Win32.GlobalMemoryStatus( memstats );
 
-					if( value > ( memstats.dwTotalPhys / ( 1024 + 1 ) ) )
+					if( value > ( memstats.dwTotalPhys / 1024 ) )
 					{
 						throw new ArgumentOutOfRangeException("MaxFileCache", value, "Value cannot be more than the total amount of system RAM.");
 					}
@@ -719,7 +719,7 @@ namespace Cylerio.XMark.Tweaks
 				oKey.Close();
 				// NameCache and PathCache are read back only when the active template is the one
 				// that Apply writes. For any other template they stay at 0.
-				if( tstr.Equals( "XMark7" ) )
+				if( "XMark7".Equals( tstr ) )
 				{
 					oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"Software\Microsoft\Windows\CurrentVersion\FS Templates\XMark7" );
 					byte[] tmpVal  = (byte[])oKey.GetValue( "NameCache" );

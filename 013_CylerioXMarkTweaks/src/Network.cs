@@ -323,7 +323,7 @@ namespace Cylerio.XMark.Tweaks
 					try
 					{
 						network = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("System\\CurrentControlSet\\Services\\Class\\NetTrans");
-						settings.MaximumTransmissionUnit = int.Parse(network.GetValue("MaxMTU").ToString());
+						settings.MaximumTransmissionUnit = int.Parse(network.GetValue("MaxMTU", 0).ToString());
 						network.Close();
 					} 
 					catch(Exception) 

@@ -207,9 +207,8 @@ namespace Cylerio.XMark.Tweaks
 			// key, Default User ID or target key throws, and only this setting is skipped.
 			try
 			{
-				desktop = Registry.CurrentUser.OpenSubKey("Identities");			
-				outlook = desktop.OpenSubKey(desktop.GetValue("Default User ID").ToString() + "\\Software\\Microsoft\\Outlook Express\\5.0", true);
-				desktop.Close();
+				using(desktop = Registry.CurrentUser.OpenSubKey("Identities"))
+					outlook = desktop.OpenSubKey(desktop.GetValue("Default User ID").ToString() + "\\Software\\Microsoft\\Outlook Express\\5.0", true);
 				// The value is inverted: NoSplash "1" hides the splash screen. With the default of
 				// true, "0" matches and the value is deleted.
 				this.PutOrDelValue(outlook, "NoSplash", settings.ShowOutlookExpressSplashScreen ? "0" : "1", 
@@ -300,9 +299,8 @@ namespace Cylerio.XMark.Tweaks
 			RegistryKey outlook;
 			try
 			{
-				desktop = Registry.CurrentUser.OpenSubKey("Identities");			
-				outlook = desktop.OpenSubKey(desktop.GetValue("Default User ID").ToString() + "\\Software\\Microsoft\\Outlook Express\\5.0");			
-				desktop.Close();
+				using(desktop = Registry.CurrentUser.OpenSubKey("Identities"))
+					outlook = desktop.OpenSubKey(desktop.GetValue("Default User ID").ToString() + "\\Software\\Microsoft\\Outlook Express\\5.0");
 				// Only "1" hides the splash screen. A missing NoSplash throws inside the try and
 				// keeps the default of true.
 				if(outlook.GetValue("NoSplash").ToString().Equals("1"))

@@ -230,9 +230,9 @@ namespace Cylerio.XMark.Tweaks {
 				regCU = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
 				foreach(string name in regCU.GetValueNames()) {
 					string path; 
-					// Data of any registry type is taken as its ToString text, and Apply writes it
-					// back as a string.
-					path = regCU.GetValue(name).ToString();
+					// Data of any registry type is taken as its ToString text (empty when it comes
+					// back null), and Apply writes it back as a string.
+					path = Convert.ToString(regCU.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.System;
@@ -249,7 +249,7 @@ namespace Cylerio.XMark.Tweaks {
 				regCU = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
 				foreach(string name in regCU.GetValueNames()) {
 					string path; 
-					path = regCU.GetValue(name).ToString();
+					path = Convert.ToString(regCU.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.System;
@@ -266,7 +266,7 @@ namespace Cylerio.XMark.Tweaks {
 				regCU = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
 				foreach(string name in regCU.GetValueNames()) {
 					string path; 
-					path = regCU.GetValue(name).ToString();
+					path = Convert.ToString(regCU.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.User;
@@ -283,7 +283,7 @@ namespace Cylerio.XMark.Tweaks {
 				regCU = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
 				foreach(string name in regCU.GetValueNames()) {
 					string path; 
-					path = regCU.GetValue(name).ToString();
+					path = Convert.ToString(regCU.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.User;
@@ -758,6 +758,7 @@ namespace Cylerio.XMark.Tweaks {
 						if (edSvc.ShowDialog(start) == DialogResult.OK) {
 							value = start.Value;
 						}
+						start.Dispose();
 					}
 				}
 

@@ -120,9 +120,14 @@ namespace CSTests
 			c = (ActiveDesktop.Config)tune.Configuration;
 			Assert.True(c.NoActiveDesktop);
 			Assert.False(c.ClassicShell);
-			// A fresh machine lacks the key: Load fails, and the screen reports it as the tweak's error.
+			// A fresh machine lacks the key: Load keeps the defaults and Apply creates it.
 			Registry.CurrentUser.DeleteSubKeyTree(Policies);
-			Assert.Throws<NullReferenceException>(delegate { tune.Load(); });
+			tune.Load();
+			c = (ActiveDesktop.Config)tune.Configuration;
+			Assert.False(c.NoActiveDesktop);
+			c.ClassicShell = true;
+			tune.Apply();
+			Assert.Equal(1, Get(Registry.CurrentUser, Policies, "ClassicShell"));
 		}
 
 		[Fact]
@@ -152,6 +157,14 @@ namespace CSTests
 			Fresh(Registry.CurrentUser, Policies, "NoDriveTypeAutoRun", 0x24);
 			tune.Load();
 			Assert.Equal(0x95, (int)((AutoRun.Config)tune.Configuration).DisableAutoRunForDriveTypes);
+			// A fresh machine lacks the key: Load keeps the defaults and Apply creates it.
+			Registry.CurrentUser.DeleteSubKeyTree(Policies);
+			tune.Load();
+			c = (AutoRun.Config)tune.Configuration;
+			Assert.Equal(NoDriveAutoRun.None, c.DisableAutoRunForDrives);
+			c.DisableAutoRunForDrives = NoDriveAutoRun.C;
+			tune.Apply();
+			Assert.Equal(4, Get(Registry.CurrentUser, Policies, "NoDriveAutoRun"));
 		}
 
 		[Fact]

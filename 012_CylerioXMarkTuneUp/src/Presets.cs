@@ -428,9 +428,10 @@ namespace Cylerio.XMark.TuneUp
 														 pd.Date.ToLongDateString() + " " + pd.Date.ToShortTimeString(), 
 														 pd.Name};
 						ListViewItem lvi = new ListViewItem(split);
-						// The selection, details, load and delete handlers all read the PresetDesc
-						// back from the Tag.
+						// The selection handler reads the PresetDesc back from the Tag; details, load
+						// and delete take the preset's folder from the Name, the folder listed here.
 						lvi.Tag = pd;
+						lvi.Name = name;
 						lvi.ImageIndex = 0;
 						listView1.Items.Add(lvi);
 					}
@@ -458,7 +459,7 @@ namespace Cylerio.XMark.TuneUp
 
 			// construct path
 			string path = Application.StartupPath + "\\Tune\\Presets\\" + 
-				((PresetDesc)listView1.SelectedItems[0].Tag).Name;
+				listView1.SelectedItems[0].Name;
 
 			// enumerate tune-ups
 			string[] files = Directory.GetFiles(path);
@@ -497,7 +498,7 @@ namespace Cylerio.XMark.TuneUp
 			{
 				// construct path
 				string path = Application.StartupPath + "\\Tune\\Presets\\" + 
-					((PresetDesc)listView1.Items[type].Tag).Name;
+					listView1.Items[type].Name;
 
 				// enumerate tune-ups
 				string[] files = Directory.GetFiles(path);
@@ -512,12 +513,16 @@ namespace Cylerio.XMark.TuneUp
 							ITuneUp tuneUp = TuneCtl.FindTuneUp(name);
 
 							StreamReader reader = new StreamReader(file);
-
-							// call it properly
-							TuneCtl.DeserializeConfig(tuneUp, reader);
-
-							// close it
-							reader.Close();
+							try
+							{
+								// call it properly
+								TuneCtl.DeserializeConfig(tuneUp, reader);
+							}
+							finally
+							{
+								// close it
+								reader.Close();
+							}
 						}
 						catch(Exception ex)
 						{
@@ -543,7 +548,7 @@ namespace Cylerio.XMark.TuneUp
 			{
 				// construct path
 				string path = Application.StartupPath + "\\Tune\\Presets\\" + 
-					((PresetDesc)listView1.SelectedItems[0].Tag).Name;
+					listView1.SelectedItems[0].Name;
 
 				// delete folder
 				Directory.Delete(path, true);
@@ -577,7 +582,7 @@ namespace Cylerio.XMark.TuneUp
 				{
 					// construct path
 					string path = Application.StartupPath + "\\Tune\\Presets\\" + 
-						((PresetDesc)listView1.Items[n].Tag).Name;
+						listView1.Items[n].Name;
 
 					// delete folder
 					Directory.Delete(path, true);

@@ -1135,6 +1135,11 @@ namespace Cylerio.XMark.TuneUp
 					Cylerio.NETXP.Utility.Msg.Notify(this, Application.ProductName, "An invalid name was entered for the preset name. The name should not be empty.");
 					return;
 				}
+				if (pre_name.Trim('.', ' ').Length == 0)
+				{
+					Cylerio.NETXP.Utility.Msg.Notify(this, Application.ProductName, "An invalid name was entered for the preset name. The name should not be made of dots and spaces only.");
+					return;
+				}
 				foreach (System.Char c in System.IO.Path.InvalidPathChars)
 				{
 					if (pre_name.IndexOf(c.ToString()) > -1)
@@ -1404,7 +1409,7 @@ namespace Cylerio.XMark.TuneUp
 									sys.Categories[l].Tweaks[j].Properties[i] = new Cylerio.XMark.TuneUp.XML.Property();
 									sys.Categories[l].Tweaks[j].Properties[i].Name = pro.Name;
 									// Through the getter: Mono's PropertyInfo.GetValue does not reach through a remoting proxy.
-									sys.Categories[l].Tweaks[j].Properties[i].Value = pro.GetGetMethod().Invoke((tun.Tag as Cylerio.XMark.Plugins.ITuneUp).Configuration, null).ToString();
+									sys.Categories[l].Tweaks[j].Properties[i].Value = System.Convert.ToString(pro.GetGetMethod().Invoke((tun.Tag as Cylerio.XMark.Plugins.ITuneUp).Configuration, null));
 									i++;
 								}
 								catch (System.Exception)

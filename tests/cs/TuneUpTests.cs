@@ -229,12 +229,14 @@ namespace CSTests
                 Assert.True(Grid(s).ClassicShell);
                 Click(s, "xpLink11_LinkClicked");
                 Assert.True(File.Exists(Path.Combine(Home, "Tune/Presets/Fast/Preset.xml")));
+                // The user renames its folder: the list still shows "Fast", the buttons act on the folder.
+                Directory.Move(Path.Combine(Home, "Tune/Presets/Fast"), Path.Combine(Home, "Tune/Presets/Desktop"));
                 Click(s, "xpLink9_LinkClicked");
                 Click(s, "xpLink12_LinkClicked");
                 Assert.True(Grid(s).ClassicShell);
             });
             Assert.Equal("Desktop only", description);
-            Assert.False(Directory.Exists(Path.Combine(Home, "Tune/Presets/Fast")));
+            Assert.False(Directory.Exists(Path.Combine(Home, "Tune/Presets/Desktop")));
             Assert.Equal(new[] { "The backup was restored.", "Default settings were restored for the selected items.",
                 "Settings were saved for:" + Environment.NewLine + "» Shell - Active Desktop" + Environment.NewLine },
                 said.Skip(2).Take(3));
@@ -262,11 +264,16 @@ namespace CSTests
                 Assert.Contains("ClassicShell", ((mshtml.HTMLElement)page.body).innerText);
                 Assert.Contains("<?xml-stylesheet type=\"text/xsl\" href=\"Printable.xsl\"?>", File.ReadAllText(Path.Combine(Home, "Reports/Tune/Printable.xml")));
                 text = true;
+                // A property without a value is listed with an empty one.
+                TreeNode startup = Tweaks(s).First(n => n.Text == "Startup and Shutdown");
+                startup.Checked = true;
+                ((Startup.Config)((ITuneUp)startup.Tag).Configuration).StartupPrograms = null;
                 Click(s, "xpLink4_LinkClicked");
                 Assert.EndsWith("Report.txt", ((mshtml.HTMLDocument)browser.Document).url);
                 string report = File.ReadAllText(Path.Combine(Home, "Reports/Tune/Report.txt"));
                 Assert.StartsWith("SYSTEM TUNE-UP FOR " + Dns.GetHostName().ToUpper(), report);
                 Assert.Contains(" ClassicShell" + new string(' ', 18) + "False", report);
+                Assert.Contains(" StartupPrograms" + new string(' ', 15), report);
                 Click(s, "xpLink4_LinkClicked");
                 Click(s, "xpLink4_LinkClicked");
                 object none = null;
@@ -354,7 +361,7 @@ namespace CSTests
         }
 
         [Fact]
-        public void APresetNameThatIsEmptyOrHoldsASeparatorIsRefusedAndAnOldOneStaysUnlessOverwritten()
+        public void APresetNameThatIsEmptyDotsOrHoldsASeparatorIsRefusedAndAnOldOneStaysUnlessOverwritten()
         {
             TuneUpControl s = new TuneUpControl();
             s.mainForm = new MainForm();
@@ -366,7 +373,7 @@ namespace CSTests
                 f.DialogResult = DialogResult.OK;
             }, () =>
             {
-                foreach (string n in new[] { "", "a/b", "a:b", "Kept" })
+                foreach (string n in new[] { "", "..", "a/b", "a:b", "Kept" })
                 {
                     name = n;
                     Click(s, "xpLink11_LinkClicked");
@@ -374,7 +381,7 @@ namespace CSTests
             });
             s.Dispose();
             const string invalid = "An invalid name was entered for the preset name. The name ";
-            Assert.Equal(new[] { invalid + "should not be empty.", invalid + "contains the invalid character: /", invalid + "contains the invalid character: :",
+            Assert.Equal(new[] { invalid + "should not be empty.", invalid + "should not be made of dots and spaces only.", invalid + "contains the invalid character: /", invalid + "contains the invalid character: :",
                 "A preset with that name already exists. Overwrite it?" }, said);
             Assert.Equal(new[] { "Kept" }, Directory.GetDirectories(Path.Combine(Home, "Tune/Presets")).Select(Path.GetFileName));
         }

@@ -58,7 +58,10 @@ Partial Public Class haMediaButton
             If IsNothing(m_oSelectedImage) Then
                 ' With no SelectedImage, image 0 of the list is the highlight. Either image is
                 ' stretched to the control size, which starts at 160x40.
-                oGraphics.DrawImage(ImageList1.Images(0), 0, 0, Width, Height)
+                ' The image list hands out a copy of its image on each read.
+                Using oImage As Image = ImageList1.Images(0)
+                    oGraphics.DrawImage(oImage, 0, 0, Width, Height)
+                End Using
             Else
                 oGraphics.DrawImage(m_oSelectedImage, 0, 0, Width, Height)
             End If
@@ -66,7 +69,9 @@ Partial Public Class haMediaButton
             ' draw back image
             If IsNothing(m_oBackgroundImage) Then
                 ' With no BackImage, image 1 of the list is the normal background.
-                oGraphics.DrawImage(ImageList1.Images(1), 0, 0, Width, Height)
+                Using oImage As Image = ImageList1.Images(1)
+                    oGraphics.DrawImage(oImage, 0, 0, Width, Height)
+                End Using
             Else
                 oGraphics.DrawImage(m_oBackgroundImage, 0, 0, Width, Height)
             End If
@@ -75,7 +80,7 @@ Partial Public Class haMediaButton
         ' the text
         If Text <> "" Then
             oGraphics.DrawString(Text, _
-             Me.Font, New SolidBrush(Color.White), _
+             Me.Font, Brushes.White, _
              New RectangleF(0, 0, Width, Height), oStringFormat)
         End If
 
@@ -115,11 +120,13 @@ Partial Public Class haMediaButton
     End Sub
 
     Protected Overrides Sub OnLostFocus(ByVal e As System.EventArgs)
+        MyBase.OnLostFocus(e)
         m_bSelected = False
         Invalidate()
     End Sub
 
     Protected Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
+        MyBase.OnGotFocus(e)
         m_bSelected = True
         Invalidate()
     End Sub
@@ -156,7 +163,11 @@ Partial Public Class haMediaButton
 
             RaiseEvent ItemClicked(Me, Text)
 
+        Else
+            ' Any other key (Tab, Escape, the form's accept key) goes on to the form.
+            Return MyBase.ProcessDialogKey(keyData)
         End If
+        Return True
 
     End Function
 
@@ -172,6 +183,7 @@ Partial Public Class haMediaButton
     End Sub
 
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        MyBase.OnMouseDown(e)
         m_bSelected = True
         Invalidate()
 
@@ -192,6 +204,7 @@ Partial Public Class haMediaButton
     End Property
 
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
+        MyBase.OnMouseUp(e)
         ' The highlight clears on release even though the button keeps focus.
         m_bSelected = False
         Invalidate()

@@ -201,8 +201,9 @@ Public Class frmEntry
                     Exit Sub
                 Case Else
 
-                    ' Physical typing: the key is echoed into lblEntry and forwarded. The test
-                    ' looks at the first letter of the key's enum name, not at a typed character.
+                    ' Physical typing: the key is forwarded, and a letter or digit is echoed into
+                    ' lblEntry. The test looks at the first letter of the key's enum name, not at
+                    ' a typed character.
                     ' Alt, the Shift modifier, ShiftKey and Tab are neither echoed nor sent.
                     If Char.IsLetterOrDigit(e.KeyData.ToString(), 0) = True Then
                         ' KeyData includes modifiers, so 32 (Space) and 46 (Delete) match only
@@ -291,7 +292,7 @@ Public Class frmEntry
                             End If
                             SendKeysToApp(Keys.OemQuestion)
                         ElseIf e.KeyCode = Keys.Back Then
-                            lblEntry.Text = lblEntry.Text.Substring(0, lblEntry.Text.Length - 1)
+                            If lblEntry.Text.Length > 0 Then lblEntry.Text = lblEntry.Text.Substring(0, lblEntry.Text.Length - 1)
                             SendKeysToApp(Keys.Back)
                         ElseIf e.KeyCode = Keys.Menu Or e.KeyCode = 65536 Or e.KeyCode = Keys.ShiftKey Or e.KeyCode = Keys.Tab Then
                         ElseIf e.KeyCode = 48 Or e.KeyCode = 49 Or e.KeyCode = 50 Or e.KeyCode = 51 Or e.KeyCode = 52 Or e.KeyCode = 53 Or e.KeyCode = 54 Or e.KeyCode = 55 Or e.KeyCode = 56 Or e.KeyCode = 57 Then
@@ -362,7 +363,12 @@ Public Class frmEntry
                             SendKeysToApp(e.KeyCode)
                         Else
                             sKeyString = (e.KeyData And CType(255, Keys))
-                            If e.Shift = True Then
+                            If e.KeyCode >= Keys.NumPad0 And e.KeyCode <= Keys.NumPad9 Then
+                                lblEntry.Text = lblEntry.Text & CStr(e.KeyCode - Keys.NumPad0)
+                            ElseIf e.KeyCode < Keys.A Or e.KeyCode > Keys.Z Then
+                                ' Function keys, Home, Escape and other keys that type no
+                                ' character are forwarded without an echo.
+                            ElseIf e.Shift = True Then
                                 ' Keys.A to Keys.Z equal the character codes of "A" to "Z", so
                                 ' ChrW gives the letter. Its case follows the physical Shift only;
                                 ' the dialog's Shift and CAPS are not consulted.
@@ -869,9 +875,10 @@ Public Class frmEntry
     ''' <summary>
     ''' Clamps m_iPreviousValueIndex to 0..Count-1 and shows that item, so repeated presses at
     ''' either end stay on the first or last entry. With 3 items, index 3 becomes 2 and index -1
-    ''' becomes 0.
+    ''' becomes 0. An empty history leaves the entry as it is.
     ''' </summary>
     Private Sub GoToPreviousEntriesAtIndex()
+        If m_oPreviousCollection.Count = 0 Then Exit Sub
         If m_iPreviousValueIndex < 0 Then
             lblEntry.Text = m_oPreviousCollection(0)
             m_iPreviousValueIndex = 0

@@ -406,8 +406,8 @@ Public Class frmSettings
             If TypeOf Me.Controls(x) Is Label Then
                 ' A Textbox field is a Label followed by its haMediaTextbox, and x is moved past
                 ' the box so it is read once. A plain Label field gives no value and does not
-                ' advance i.
-                If TypeOf Me.Controls(x + 1) Is haMediaTextbox Then
+                ' advance i. A Label that is the last control has no box after it.
+                If x + 1 < Me.Controls.Count AndAlso TypeOf Me.Controls(x + 1) Is haMediaTextbox Then
                     x = x + 1
                     ' i starts at 3, so i - 3 writes from slot 0.
                     szReturnValues(i - 3) = DirectCast(Me.Controls(x), haMediaTextbox).Text

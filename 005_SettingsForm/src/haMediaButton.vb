@@ -71,8 +71,9 @@ Public Class haMediaButton
     If Me.Text <> "" Then
       Dim bounds As RectangleF
       bounds = New RectangleF(0, 0, Me.Width, Me.Height)
-      oGraphics.DrawString(Me.Text, Me.Font, New SolidBrush(Color.White), bounds, oStringFormattop)
+      oGraphics.DrawString(Me.Text, Me.Font, Brushes.White, bounds, oStringFormattop)
     End If
+    oStringFormattop.Dispose()
   End Sub
   Public Function DrawRoundRect(ByVal x As Integer, ByVal y As Integer, _
                                 ByVal width As Integer, ByVal height As Integer, _
@@ -133,11 +134,15 @@ Public Class haMediaButton
               m_bSelected = True
               Invalidate()
               RaiseEvent ItemClicked(Me, Text)
+            Else
+              ' Any other key (Tab, Escape, the form's accept key) goes on to the form.
+              Return MyBase.ProcessDialogKey(keyData)
             End If
           End If
         End If
       End If
     End If
+    Return True
 
   End Function
 

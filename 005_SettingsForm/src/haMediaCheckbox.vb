@@ -68,7 +68,11 @@ Public Class haMediaCheckbox
         ElseIf keyCode = m_iEnterKey Then
             m_bChecked = Not m_bChecked
             Invalidate()
+        Else
+            ' Any other key (Tab, Escape, the form's accept key) goes on to the form.
+            Return MyBase.ProcessDialogKey(keyData)
         End If
+        Return True
     End Function
 
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)

@@ -195,6 +195,7 @@ Public Class haMediaComboBox
                     End If
                 End If
             End If
+            oButtonFont.Dispose()
         End Sub
         ''' <summary>
         ''' Builds a closed outline clockwise from the top edge for the caller to fill or draw.
@@ -250,7 +251,9 @@ Public Class haMediaComboBox
             m_oGraphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
 
 
-            m_iLabelWidth = Me.CreateGraphics.MeasureString(Me.Text, oLabelFont).Width + 3
+            Using oMeasure As Graphics = Me.CreateGraphics
+                m_iLabelWidth = oMeasure.MeasureString(Me.Text, oLabelFont).Width + 3
+            End Using
             m_iItemWidth = Me.Width - m_iButtonWidth * 2 - 3 * m_iGap - m_iLabelWidth
 
             Me.Invalidate()
@@ -328,14 +331,18 @@ Public Class haMediaComboBox
                                     End If
                                 End If
                                 Invalidate()
-                                ' Raised only when the position actually changed. Paths without a
-                                ' Return give the Boolean default False.
+                                ' Raised only when the position actually changed.
                                 RaiseEvent ItemClicked(Me, m_iCurrentItem)
+                            Else
+                                ' Any other key (Tab, Escape, the form's accept key) goes on to
+                                ' the form.
+                                Return MyBase.ProcessDialogKey(keyData)
                             End If
                         End If
                     End If
                 End If
             End If
+            Return True
 
         End Function
 

@@ -79,7 +79,11 @@ Public Class haMediaTextbox
             ParentForm.SelectNextControl(Me, True, True, False, True)
         ElseIf keyCode = EnterKey Then
             EditText()
+        Else
+            ' Any other key (Tab, Escape, the form's accept key) goes on to the form.
+            Return MyBase.ProcessDialogKey(keyData)
         End If
+        Return True
     End Function
 
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)

@@ -90,6 +90,35 @@ Public Class SettingsFormTests
     End Sub
 
     <Fact>
+    Public Sub TabMovesOnFromEachKindOfField()
+        Dim oForm = NewSettings()
+        oForm.AddControl(frmSettings.ControlType.Checkbox, {"Splash Screen?", "True"})
+        oForm.AddControl(frmSettings.ControlType.NUDIncrementer, {"Font size:", "3", "0", "7"})
+        oForm.AddControl(frmSettings.ControlType.Textbox, {"Home page:", "www.example.org"})
+        Dim oMoved As New List(Of Boolean)
+        Answer(Sub() oForm.ShowDialogToUser("Settings"),
+               Sub(o)
+                   For Each oField As Control In {oForm.Controls("btnOK"), oForm.Controls.OfType(Of haMediaCheckbox)().Single(), oForm.Controls.OfType(Of haMediaComboBox)().Single(), oForm.Controls.OfType(Of haMediaTextbox)().Single()}
+                       oField.Select()
+                       Dim oFocused As Control = oForm.ActiveControl
+                       Press(oField, Keys.Tab)
+                       oMoved.Add(oFocused Is oField AndAlso oForm.ActiveControl IsNot oField)
+                   Next
+               End Sub)
+        Assert.Equal(New Boolean() {True, True, True, True}, oMoved)
+    End Sub
+
+    <Fact>
+    Public Sub ALabelAsTheLastFieldGivesNoValue()
+        Dim oForm = NewSettings()
+        oForm.AddControl(frmSettings.ControlType.Checkbox, {"Splash Screen?", "True"})
+        oForm.AddControl(frmSettings.ControlType.Label, {"The end", "1", "0"})
+        Dim szValues As String() = Nothing
+        Answer(Sub() szValues = oForm.ShowDialogToUser("Settings"), Sub(o) Press(oForm.Controls("btnOK"), Keys.Enter))
+        Assert.Equal(New String() {"True"}, szValues)
+    End Sub
+
+    <Fact>
     Public Sub TextboxEditsItsTextOnTheKeyboardAtTheBottomOfTheScreen()
         Dim oForm = NewSettings()
         oForm.AddControl(frmSettings.ControlType.Textbox, {"Home page:", "abc"})
@@ -155,6 +184,31 @@ Public Class SettingsFormTests
                    Type(oEntry, "RRRE")
                End Sub)
         Assert.Equal("www.one.orgc", szText)
+    End Sub
+
+    <Fact>
+    Public Sub HistoryArrowsOfAnEmptyHistoryLeaveTheText()
+        Dim oEntry = NewEntry()
+        Dim szText As String = "ab"
+        Answer(Sub() oEntry.GetTextFromUser(szText, "", New Point(0, 0), 640, New ComboBox().Items, IntPtr.Zero),
+               Sub(o)
+                   Click(oEntry.Controls("lblDown"))
+                   Click(oEntry.Controls("lblUp"))
+               End Sub)
+        Assert.Equal("ab", szText)
+    End Sub
+
+    <Fact>
+    Public Sub PhysicalKeysEchoOnlyTheCharactersTheyType()
+        Dim oEntry = NewEntry()
+        Dim szText As String = ""
+        Answer(Sub() oEntry.GetTextFromUser(szText, "", New Point(0, 0), 640, History(), IntPtr.Zero),
+               Sub(o)
+                   For Each key In {Keys.A, Keys.NumPad1, Keys.F2, Keys.Home}
+                       Run(oEntry, "OnKeyDown", New KeyEventArgs(key))
+                   Next
+               End Sub)
+        Assert.Equal("a1", szText)
     End Sub
 
     <Fact>

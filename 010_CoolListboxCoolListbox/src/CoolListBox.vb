@@ -218,7 +218,7 @@ Public Class CoolListBox
     ''' Draws only the visible page, items m_iItemStart through m_iItemStart + m_iItemsShown - 1
     ''' (1-based), and skips numbers past the end of Items. Images are opened by relative path on
     ''' every paint, so they resolve against the current directory, and a missing file throws
-    ''' FileNotFoundException.
+    ''' FileNotFoundException; each is disposed once drawn.
     ''' </summary>
     Private Sub UpdateDisplay(ByRef oGraphics As Graphics)
 
@@ -237,16 +237,20 @@ Public Class CoolListBox
                 ' separator 3, status 25 gives 2 * 43 + 25 = 111.
                 If iCount = m_iItemCurrentlyHighlighted And m_bShowSelected = True Then
                     'Highlighted image (e.g. silver-colored box)
-                    oGraphics.DrawImage(Drawing.Image.FromFile("itemhighlighted.jpg"), m_iSelectedItemWidth + m_iBorderThickness, ((iCount - m_iItemStart) * m_iItemHeight) + ((iCount - m_iItemStart) * m_iItemSeparator) + m_iStatusHeight, Me.Width - m_iSelectedItemWidth, m_iItemHeight)
+                    Using oImage As Image = Drawing.Image.FromFile("itemhighlighted.jpg")
+                        oGraphics.DrawImage(oImage, m_iSelectedItemWidth + m_iBorderThickness, ((iCount - m_iItemStart) * m_iItemHeight) + ((iCount - m_iItemStart) * m_iItemSeparator) + m_iStatusHeight, Me.Width - m_iSelectedItemWidth, m_iItemHeight)
+                    End Using
                     'Selected item's text
-                    oGraphics.DrawString(m_oItemStrings(iCount)(0), Me.Font, New SolidBrush(Color.Black), New RectangleF(m_iSelectedItemWidth + 5, (iCount - m_iItemStart) * m_iItemHeight + ((iCount - m_iItemStart) * m_iItemSeparator) + m_iStatusHeight, Me.Width - m_iSelectedItemWidth - 5, m_iItemHeight), oFormat)
+                    oGraphics.DrawString(m_oItemStrings(iCount)(0), Me.Font, Brushes.Black, New RectangleF(m_iSelectedItemWidth + 5, (iCount - m_iItemStart) * m_iItemHeight + ((iCount - m_iItemStart) * m_iItemSeparator) + m_iStatusHeight, Me.Width - m_iSelectedItemWidth - 5, m_iItemHeight), oFormat)
 
                 Else 'Normal item
 
                     'Normal list item image (e.g. blue-colored box)
-                    oGraphics.DrawImage(Drawing.Image.FromFile("normalitem.jpg"), m_iSelectedItemWidth + m_iBorderThickness, ((iCount - m_iItemStart) * m_iItemHeight) + ((iCount - m_iItemStart) * m_iItemSeparator) + m_iStatusHeight, Me.Width - m_iSelectedItemWidth, m_iItemHeight)
+                    Using oImage As Image = Drawing.Image.FromFile("normalitem.jpg")
+                        oGraphics.DrawImage(oImage, m_iSelectedItemWidth + m_iBorderThickness, ((iCount - m_iItemStart) * m_iItemHeight) + ((iCount - m_iItemStart) * m_iItemSeparator) + m_iStatusHeight, Me.Width - m_iSelectedItemWidth, m_iItemHeight)
+                    End Using
                     'Normal list item text
-                    oGraphics.DrawString(m_oItemStrings(iCount)(0), Me.Font, New SolidBrush(Color.White), New RectangleF(m_iSelectedItemWidth + 5, (iCount - m_iItemStart) * m_iItemHeight + ((iCount - m_iItemStart) * m_iItemSeparator) + m_iStatusHeight, Me.Width - m_iSelectedItemWidth - 5, m_iItemHeight), oFormat)
+                    oGraphics.DrawString(m_oItemStrings(iCount)(0), Me.Font, Brushes.White, New RectangleF(m_iSelectedItemWidth + 5, (iCount - m_iItemStart) * m_iItemHeight + ((iCount - m_iItemStart) * m_iItemSeparator) + m_iStatusHeight, Me.Width - m_iSelectedItemWidth - 5, m_iItemHeight), oFormat)
 
                 End If
 
@@ -261,16 +265,24 @@ Public Class CoolListBox
                 ' The status line is drawn while painting the first visible item, so an empty list
                 ' shows no status or arrows.
                 If m_bShowListStatus = True And iCount = m_iItemStart Then
-                    oGraphics.DrawString(m_iItemCurrentlyHighlighted & " of " & m_oItemStrings.Count, Me.Font, New SolidBrush(Color.White), m_iSelectedItemWidth, 0)
+                    oGraphics.DrawString(m_iItemCurrentlyHighlighted & " of " & m_oItemStrings.Count, Me.Font, Brushes.White, m_iSelectedItemWidth, 0)
                     ' The arrows sit at fixed bands 60 and 30 pixels from the right edge, and
                     ' OnMouseDown hit-tests the same bands.
                     If m_iItemCurrentlyHighlighted = 1 Then ' Show scroll down button
-                        oGraphics.DrawImage(Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-down.png")), Me.Width - 30, 0, 27, m_iStatusHeight)
+                        Using oImage As Image = Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-down.png"))
+                            oGraphics.DrawImage(oImage, Me.Width - 30, 0, 27, m_iStatusHeight)
+                        End Using
                     ElseIf m_iItemCurrentlyHighlighted = m_oItemStrings.Count Then ' Show scroll up button
-                        oGraphics.DrawImage(Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-up.png")), Me.Width - 60, 0, 27, m_iStatusHeight)
+                        Using oImage As Image = Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-up.png"))
+                            oGraphics.DrawImage(oImage, Me.Width - 60, 0, 27, m_iStatusHeight)
+                        End Using
                     Else ' Show both
-                        oGraphics.DrawImage(Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-up.png")), Me.Width - 60, 0, 27, m_iStatusHeight)
-                        oGraphics.DrawImage(Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-down.png")), Me.Width - 30, 0, 27, m_iStatusHeight)
+                        Using oImage As Image = Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-up.png"))
+                            oGraphics.DrawImage(oImage, Me.Width - 60, 0, 27, m_iStatusHeight)
+                        End Using
+                        Using oImage As Image = Drawing.Image.FromFile(IO.Path.Combine("images", "scroll-down.png"))
+                            oGraphics.DrawImage(oImage, Me.Width - 30, 0, 27, m_iStatusHeight)
+                        End Using
 
                     End If
                 End If

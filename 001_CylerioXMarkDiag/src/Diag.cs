@@ -45,9 +45,11 @@ namespace Cylerio.XMark.Diag
 
 		private void OpenWizard()
 		{
-			MainFrm wiz = new MainFrm();
-			wiz.Plugins = plugins;
-			wiz.ShowDialog(mainForm.GetFormObject());
+			using (MainFrm wiz = new MainFrm())
+			{
+				wiz.Plugins = plugins;
+				wiz.ShowDialog(mainForm.GetFormObject());
+			}
 		}
 
 		#region IUIPlugin Members

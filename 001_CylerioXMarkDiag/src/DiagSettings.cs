@@ -10,7 +10,7 @@ namespace Cylerio.XMark.Diag
 		/// <summary>
 		/// Set once the value first changes and never cleared. XmlSerializer asks
 		/// ShouldSerializeStressTestDuration, so an untouched duration is left out of the file and
-		/// reloads as 1. FromRow writes the field directly and does not set it.
+		/// reloads as 1. FromRow sets the value through the property, so it sets the flag too.
 		/// </summary>
 		private bool shouldSerializeStressTestDuration=false;
 		[Category("Diagnostic Test Settings")]
@@ -39,7 +39,7 @@ namespace Cylerio.XMark.Diag
 
 		public void FromRow(DataRow r)
 		{
-			this._stresstestduration = (int)r["StressTestDuration"];
+			this.StressTestDuration = (int)r["StressTestDuration"];
 		}
 	}
 }

@@ -28,8 +28,8 @@ namespace Cylerio.XMark.Diag
 
 		public void Run()
 		{
-			HDDSeekFrm frm = new HDDSeekFrm();
-			frm.ShowDialog();
+			using (HDDSeekFrm frm = new HDDSeekFrm())
+				frm.ShowDialog();
 		}
 
 		public Cylerio.XMark.Plugins.DiagTestInfo TestInfo
@@ -440,7 +440,7 @@ namespace Cylerio.XMark.Diag
 			byte[] b = new byte[3145728];
 			Random rnd = new Random();
 
-            Drive d = (Drive)drv[comboBox1.SelectedIndex];
+            Drive d = (Drive)drv[(int)Invoke(new Func<int>(() => comboBox1.SelectedIndex))];
 			// Offsets are 512-byte aligned because FILE_FLAG_NO_BUFFERING requires sector-aligned
 			// positions and lengths. Example: capacity 80,000,000,000 gives count1 =
 			// 80,000,000,000 − 1,048,576 = 79,998,951,424, so a 64 KiB read never runs past the
@@ -459,14 +459,21 @@ namespace Cylerio.XMark.Diag
 				// int.MinValue has the bit pattern 0x80000000 (GENERIC_READ). Share mode 3 allows
 				// read and write sharing, and creation mode 3 is OPEN_EXISTING.
 				handle = (int)Win32.CreateFile(d.id, int.MinValue, 3, IntPtr.Zero, 3, FILE_FLAG_NO_BUFFERING | FILE_FLAG_RANDOM_ACCESS, IntPtr.Zero);
+				// INVALID_HANDLE_VALUE (no administrator rights, say): every read would fail at once,
+				// so the test stops with a message instead of reporting those times.
+				if (handle == -1)
+				{
+					Invoke(new MethodInvoker(delegate { MessageBox.Show(this, "The drive could not be opened. Run this test as an administrator.", "Error"); button2.Enabled = false; button1.Enabled = true; }));
+					idle.Abort();
+					return;
+				}
 
 				start = Environment.TickCount + 1; //Avoid divide-by-zero problems 
 				for (k=0; k<300; k++)
 				{
-					// rnd.Next picks a sector index from 0 to n−1. The sector count must stay
-					// below 2^31, about 1 TiB of 512-byte sectors, for the int cast to keep its
-					// value.
-					Win32.SetFilePointerEx(handle, rnd.Next(((int)(count1/512))) * 512L, 0, FILE_BEGIN);
+					// rnd.NextDouble scales to a sector index from 0 to n−1, kept as a long so that
+					// drives of 2^31 sectors (about 1 TiB of 512-byte sectors) and more fit.
+					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (count1/512)) * 512L, 0, FILE_BEGIN);
 					Win32.ReadFile(handle, b, 65536, ref cnt, 0);
 				}
 				end = Environment.TickCount;
@@ -480,7 +487,7 @@ namespace Cylerio.XMark.Diag
 			}
 			// Both decimal and double Math.Round default to round-half-to-even.
 			tfull = (double)Math.Round((decimal)seks, 1);
-			txtFull.Text = tfull + " ms";
+			Invoke(new MethodInvoker(delegate { txtFull.Text = tfull + " ms"; }));
 
 			// TRACK-TO-TRACK SEEK
 			seks = 0;
@@ -503,7 +510,7 @@ namespace Cylerio.XMark.Diag
 				seks += tseek;
 			}
 			ttrack = (double)Math.Round((decimal)seks, 1);
-			txtTrack.Text = ttrack + " ms";
+			Invoke(new MethodInvoker(delegate { txtTrack.Text = ttrack + " ms"; }));
 
 			// 1/2 DISK SEEK
 			seks = 0;
@@ -515,7 +522,7 @@ namespace Cylerio.XMark.Diag
 				start = Environment.TickCount + 1;
 				for (k=0; k<300; k++)
 				{
-					Win32.SetFilePointerEx(handle, rnd.Next(((int)(count3/512))) * 512L, 0, FILE_BEGIN);
+					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (count3/512)) * 512L, 0, FILE_BEGIN);
 					Win32.ReadFile(handle, b, 65536, ref cnt, 0);
 				}
 				end = Environment.TickCount;
@@ -525,7 +532,7 @@ namespace Cylerio.XMark.Diag
 				seks += tseek;
 			}
 			thalf = Math.Round(seks, 1);
-			txtHalf.Text = thalf + " ms";
+			Invoke(new MethodInvoker(delegate { txtHalf.Text = thalf + " ms"; }));
 
 			// 1/4 DISK SEEK
 			seks = 0;
@@ -537,7 +544,7 @@ namespace Cylerio.XMark.Diag
 				start = Environment.TickCount + 1;
 				for (k=0; k<300; k++)
 				{
-					Win32.SetFilePointerEx(handle, rnd.Next(((int)(count4/512))) * 512L, 0, FILE_BEGIN);
+					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (count4/512)) * 512L, 0, FILE_BEGIN);
 					Win32.ReadFile(handle, b, 65536, ref cnt, 0);
 				}
 				end = Environment.TickCount;
@@ -547,17 +554,16 @@ namespace Cylerio.XMark.Diag
 				seks += tseek;
 			}
 			tqtr = Math.Round(seks, 1);
-			txtQtr.Text = tqtr + " ms";
+			Invoke(new MethodInvoker(delegate { txtQtr.Text = tqtr + " ms"; }));
 
 			// AVERAGE
 			taverage = (tfull + thalf + tqtr + (ttrack + 4.6) ) / 5;	
-			txtAvg.Text = taverage + " ms";
+			Invoke(new MethodInvoker(delegate { txtAvg.Text = taverage + " ms"; }));
 			
-			button2.Enabled = false;
-			button1.Enabled = true;
+			Invoke(new MethodInvoker(delegate { button2.Enabled = false; button1.Enabled = true; }));
 			
-			// This is the only normal end of the idle thread; otherwise it runs until button2
-			// aborts it.
+			// The idle thread ends here, where the drive cannot be opened, or when button2 or
+			// closing the form aborts it.
 			idle.Abort();
 		}
 
@@ -566,7 +572,7 @@ namespace Cylerio.XMark.Diag
 		/// </summary>
 		private void IdleProcess()
 		{
-            Drive d = (Drive)drv[comboBox1.SelectedIndex];
+            Drive d = (Drive)drv[(int)Invoke(new Func<int>(() => comboBox1.SelectedIndex))];
 
 			while (true)
 			{
@@ -602,6 +608,9 @@ namespace Cylerio.XMark.Diag
 
 		private void HDDTRate_Closing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
+			// A test still running is stopped as Stop stops it, so no thread outlives the form.
+			if (thr != null)
+				button2_Click(sender, e);
 		}
 
 		private void button2_Click(object sender, System.EventArgs e)

@@ -28,9 +28,9 @@ namespace Cylerio.XMark.Diag
 
 		public void Run()
 		{
-			HDDTRateFrm frm = new HDDTRateFrm();
 			// Blocks until the user closes the dialog.
-			frm.ShowDialog();
+			using (HDDTRateFrm frm = new HDDTRateFrm())
+				frm.ShowDialog();
 
 		}
 
@@ -232,6 +232,7 @@ namespace Cylerio.XMark.Diag
 			this.ShowInTaskbar = false;
 			this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
 			this.Text = "Hard Disk Transfer Rate Test";
+			this.Closing += new System.ComponentModel.CancelEventHandler(this.HDDTRate_Closing);
 			this.Load += new System.EventHandler(this.HDDTRate_Load);
 			this.groupBox1.ResumeLayout(false);
 			this.ResumeLayout(false);
@@ -276,7 +277,7 @@ namespace Cylerio.XMark.Diag
 		/// </summary>
 		private void ThreadProc()
 		{
-			Drive d = (Drive)drv[comboBox1.SelectedIndex];
+			Drive d = (Drive)drv[(int)Invoke(new Func<int>(() => comboBox1.SelectedIndex))];
 			byte[] b = new byte[BLOCK];
 			int cnt = 0;
 			double start, time, total = 0.0;
@@ -285,6 +286,12 @@ namespace Cylerio.XMark.Diag
 
 			// int.MinValue is GENERIC_READ, share mode 3 reading and writing, creation mode 3 OPEN_EXISTING.
 			handle = (int)Win32.CreateFile(d.id, int.MinValue, 3, IntPtr.Zero, 3, FILE_FLAG_NO_BUFFERING | FILE_FLAG_SEQUENTIAL_SCAN, IntPtr.Zero);
+			// INVALID_HANDLE_VALUE: every read would fail at once, so no rates are shown.
+			if (handle == -1)
+			{
+				Invoke(new MethodInvoker(delegate { MessageBox.Show(this, "The drive could not be opened. Run this test as an administrator.", "Error"); button2.Enabled = false; button1.Enabled = true; }));
+				return;
+			}
 			for (ulong j=0; j<passes; j++)
 			{
 				start = Environment.TickCount;
@@ -322,6 +329,13 @@ namespace Cylerio.XMark.Diag
 			thr = new Thread(new ThreadStart(ThreadProc));
 			thr.Priority = ThreadPriority.Highest;
 			thr.Start();
+		}
+
+		private void HDDTRate_Closing(object sender, System.ComponentModel.CancelEventArgs e)
+		{
+			// A test still running is stopped as Stop stops it, so it does not outlive the form.
+			if (thr != null)
+				button2_Click(sender, e);
 		}
 
 		private void button2_Click(object sender, System.EventArgs e)

@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Data;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -40,6 +41,8 @@ namespace CSTests
             Assert.Equal(new[] { "This test cannot run on Windows 98/Me. To run this test, upgrade to Windows 2000 or XP." }, said);
             diag.Detach();
             form.Dispose();
+            // One never attached has nothing to free.
+            new Diag().Dispose();
         }
 
         [Fact]
@@ -58,6 +61,15 @@ namespace CSTests
                 Diag other = new Diag();
                 other.LoadSettings();
                 Assert.Equal(5, ((DiagSettings)other.Settings).StressTestDuration);
+                // A duration taken from a data row is saved too.
+                DataTable table = new DataTable();
+                table.Columns.Add("StressTestDuration", typeof(int));
+                settings = new DiagSettings();
+                settings.FromRow(table.Rows.Add(4));
+                diag.Settings = settings;
+                diag.SaveSettings();
+                other.LoadSettings();
+                Assert.Equal(4, ((DiagSettings)other.Settings).StressTestDuration);
                 File.Delete(path);
                 other.LoadSettings();
                 Assert.Equal(1, ((DiagSettings)other.Settings).StressTestDuration);

@@ -30,8 +30,8 @@ namespace Cylerio.XMark.Bmark
 		/// </summary>
 		private void OpenWizard()
 		{
-			BmarkWizardForm wiz = new BmarkWizardForm(mainForm);
-			wiz.ShowDialog(mainForm.GetFormObject());
+			using (BmarkWizardForm wiz = new BmarkWizardForm(mainForm))
+				wiz.ShowDialog(mainForm.GetFormObject());
 		}
 
 		#region IPlugin Members

@@ -98,6 +98,8 @@ namespace Cylerio.XMark.Bmark
 		/// </summary>
 		protected override void Dispose( bool disposing )
 		{
+			if( disposing && components != null )
+				components.Dispose();
 			base.Dispose( disposing );
 		}
 

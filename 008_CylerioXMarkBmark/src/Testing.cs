@@ -414,6 +414,7 @@ namespace Cylerio.XMark.Bmark
 				{
 					machineChange = true;
 					currentSystem = sysIndex;
+					listView1.SelectedItems.Clear();
 					listView1.Items[ currentSystem ].Selected = true;
 					progressBar1.Value = 0;
 				
@@ -422,7 +423,7 @@ namespace Cylerio.XMark.Bmark
 						if( running )
 						{
 							currentTest = i;
-							machineChange = true;
+							machineChange = false;
 
 							listView2.Items[ currentTest ].Selected = true;
 							progressBar2.Value = 0;
@@ -458,6 +459,10 @@ namespace Cylerio.XMark.Bmark
 
 		private void listView1_SelectedIndexChanged(object sender, System.EventArgs e)
 		{
+			// While testing runs, only the run's own change of system lists other tests.
+			if( running && !machineChange )
+				return;
+
 			listView2.BeginUpdate();
 			listView2.Items.Clear();
 
@@ -499,7 +504,7 @@ namespace Cylerio.XMark.Bmark
 
 							ITest ti = ( ITest )hash[ dr[ "Path" ].ToString() ];
 
-							if( ti.TestErrors.Count > 0 )
+							if( ti == null || ti.TestErrors.Count > 0 )
 							{
 								imageIndex = 3;
 							}
@@ -570,9 +575,9 @@ namespace Cylerio.XMark.Bmark
 					newrow[1] = resultsubtrahend;
 					newrow[2] = li.Text;
 
-					if( li.Tag == null )
+					if( li.Tag == null || ( li.Tag as TestAndResult ).Result == 0 )
 					{
-						// Error
+						// Error, cancelled or not run: the stored result stays
 						try
 						{
 							double dd = double.Parse( results.Tables[0].Select("Test='" + testName + "' AND SystemID=" + systemID )[0]["Result"].ToString() );

@@ -187,6 +187,49 @@ namespace CSTests
             }));
         }
 
+        static void AddRow(string file, params object[] values)
+        {
+            string path = Path.Combine(Application.StartupPath, "Data", file);
+            DataSet ds = new DataSet();
+            ds.ReadXml(path, XmlReadMode.ReadSchema);
+            ds.Tables[0].Rows.Add(values);
+            ds.WriteXml(path, XmlWriteMode.WriteSchema);
+        }
+
+        [Fact]
+        public void ChoosingAnotherSystemWhileTestingWaitsForItsTurnAndATestItsServiceLacksFails()
+        {
+            WithData(() => Served(() =>
+            {
+                AddRow("SysCfg.xml", "localhost", "aahiaagnaagbaahcaagl", true);
+                AddRow("TestCfg.xml", "localhost", "Processor/Missing", true);
+                string[] tests = null;
+                int icon = -1;
+                InXMark(form => form.GetMainMenu().MenuItems[0].MenuItems[0].PerformClick(), (wiz, testing, again) =>
+                {
+                    ListView systems = List(testing, "listView1");
+                    if (again)
+                    {
+                        // The user chooses localhost while 127.0.0.1 is tested.
+                        if (Field<bool>(testing, "running") && systems.Items[0].Selected)
+                            systems.Items[1].Selected = true;
+                        return;
+                    }
+                    Next(wiz);
+                    Later(wiz, () =>
+                    {
+                        Click(testing, "xpButton1");
+                        tests = Texts(List(testing, "listView2"));
+                        icon = List(testing, "listView2").Items[0].ImageIndex;
+                        wiz.OKBtn.PerformClick();
+                    });
+                });
+                Assert.Equal(new[] { "Processor/Missing" }, tests);
+                Assert.Equal(3, icon);
+                Assert.Equal("Processor/Integer Math", Rows("LocalResult.xml").Single().Split('|')[2]);
+            }));
+        }
+
         [Fact]
         public void CancelStopsTheRunningTestAndViewErrorsShowsWhy()
         {
@@ -265,19 +308,21 @@ namespace CSTests
                 ds.ReadXml(path, XmlReadMode.ReadSchema);
                 ds.Tables[0].Rows.Add(-3, 1, "Processor/Known", 5.0, "ops", DateTime.Now);
                 ds.Tables[0].Rows.Add(-7, 2, "Processor/Known", 9.0, "ops", DateTime.Now);
+                ds.Tables[0].Rows.Add(-4, 1, "Processor/Failed", 6.0, "ops", DateTime.Now);
                 ds.WriteXml(path, XmlWriteMode.WriteSchema);
                 Testing testing = new Testing();
-                foreach (string name in new[] { "Processor/Known", "Processor/New" })
+                foreach (string name in new[] { "Processor/Known", "Processor/New", "Processor/Failed" })
                 {
                     ListViewItem i = new ListViewItem(new[] { name, "ops/s" });
-                    i.Tag = new TestAndResult { Result = 42 };
+                    // A failed or cancelled test has 0 and keeps its stored result.
+                    i.Tag = new TestAndResult { Result = name == "Processor/Failed" ? 0 : 42 };
                     List(testing, "listView2").Items.Add(i);
                 }
                 MethodInfo save = typeof(Testing).GetMethod("SaveResults", Private);
                 save.Invoke(testing, new object[] { "127.0.0.1" });
                 // Not this machine: nothing is saved.
                 save.Invoke(testing, new object[] { "otherhost" });
-                Assert.Equal(new[] { "-3|1|Processor/Known|42|ops/s", "-7|2|Processor/Known|9|ops", "-8|1|Processor/New|42|ops/s" },
+                Assert.Equal(new[] { "-3|1|Processor/Known|42|ops/s", "-4|1|Processor/Failed|6|ops/s", "-7|2|Processor/Known|9|ops", "-8|1|Processor/New|42|ops/s" },
                     Rows("LocalResult.xml").Select(r => r.Substring(0, r.LastIndexOf('|'))).OrderBy(r => r));
                 testing.Dispose();
             });

@@ -67,6 +67,9 @@ namespace Cylerio.XMark.Host
 			ni.Visible = true;
 
 			Application.AddMessageFilter(new MsgFilter());
+			// Windows sends the session-end query to window procedures, past the message filters;
+			// SystemEvents hears it and hands it to the filter.
+			Microsoft.Win32.SystemEvents.SessionEnding += new Microsoft.Win32.SessionEndingEventHandler(SystemEvents_SessionEnding);
 			timer = new System.Windows.Forms.Timer();
 			timer.Interval = 1000;
 			timer.Tick += new EventHandler(timer_Tick);
@@ -119,6 +122,12 @@ namespace Cylerio.XMark.Host
 				File.Delete("Kill");
 				Application.Exit();
 			}
+		}
+
+		private static void SystemEvents_SessionEnding(object sender, Microsoft.Win32.SessionEndingEventArgs e)
+		{
+			Message m = Message.Create(IntPtr.Zero, 17, IntPtr.Zero, IntPtr.Zero);
+			new MsgFilter().PreFilterMessage(ref m);
 		}
 
 		private static void menuItem1_Click(object sender, System.EventArgs e)

@@ -218,10 +218,16 @@ namespace CSTests
                     Next(wiz);
                     Later(wiz, () =>
                     {
-                        Click(testing, "xpButton1");
-                        tests = Texts(List(testing, "listView2"));
-                        icon = List(testing, "listView2").Items[0].ImageIndex;
-                        wiz.OKBtn.PerformClick();
+                        try
+                        {
+                            Click(testing, "xpButton1");
+                            tests = Texts(List(testing, "listView2"));
+                            icon = List(testing, "listView2").Items[0].ImageIndex;
+                        }
+                        finally
+                        {
+                            wiz.Close();
+                        }
                     });
                 });
                 Assert.Equal(new[] { "Processor/Missing" }, tests);

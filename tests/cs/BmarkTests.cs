@@ -309,13 +309,9 @@ namespace CSTests
         {
             WithData(() =>
             {
-                string path = Path.Combine(Application.StartupPath, "Data", "LocalResult.xml");
-                DataSet ds = new DataSet();
-                ds.ReadXml(path, XmlReadMode.ReadSchema);
-                ds.Tables[0].Rows.Add(-3, 1, "Processor/Known", 5.0, "ops", DateTime.Now);
-                ds.Tables[0].Rows.Add(-7, 2, "Processor/Known", 9.0, "ops", DateTime.Now);
-                ds.Tables[0].Rows.Add(-4, 1, "Processor/Failed", 6.0, "ops", DateTime.Now);
-                ds.WriteXml(path, XmlWriteMode.WriteSchema);
+                AddRow("LocalResult.xml", -3, 1, "Processor/Known", 5.0, "ops", DateTime.Now);
+                AddRow("LocalResult.xml", -7, 2, "Processor/Known", 9.0, "ops", DateTime.Now);
+                AddRow("LocalResult.xml", -4, 1, "Processor/Failed", 6.0, "ops", DateTime.Now);
                 Testing testing = new Testing();
                 foreach (string name in new[] { "Processor/Known", "Processor/New", "Processor/Failed" })
                 {

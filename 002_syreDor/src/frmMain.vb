@@ -1442,7 +1442,7 @@ Public Class frmMain
         If File.Exists(szRemoteKey) Then
             oFeedSettings.Load(szRemoteKey)
 
-            ' Each child of RSSFeeds becomes a row holding its name attribute and its inner XML,
+            ' Each child of RSSFeeds becomes a row holding its name attribute and its text,
             ' which is the feed address. When the file is missing or has no feeds, m_szRSSFeeds
             ' keeps its earlier value.
             iFeedCount = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes.Count
@@ -1450,7 +1450,7 @@ Public Class frmMain
                 ReDim rgRSSFeeds(iFeedCount - 1, 1)
                 For iCount2 = 0 To iFeedCount - 1
                     rgRSSFeeds(iCount2, 0) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).Attributes("name").Value
-                    rgRSSFeeds(iCount2, 1) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).InnerXml
+                    rgRSSFeeds(iCount2, 1) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).InnerText
                 Next
                 m_szRSSFeeds = rgRSSFeeds
             End If

@@ -227,6 +227,10 @@ Public Class SyreDorTests
         Menu(f, "Add current page to Internet Favorites")
         oFeeds.Load(Path.Combine(Dir, "RSSFeeds.xml"))
         Assert.Equal(New Uri(szFeed).AbsoluteUri & "?a=1&b=2", oFeeds.SelectSingleNode("RSSFeeds/RSSFeed[last()]").InnerText)
+        ' Settings are read again, as after Change settings; the page written for the feed fetches its address.
+        Run(f, "InitializeSettings")
+        Menu(f, "Browse Favorites", Pick(New Uri(szFeed).AbsoluteUri & "?a=1&b=2"))
+        Assert.Contains("?a=1&b=2'", File.ReadAllText(Path.Combine(Dir, "rsstrial.htm")))
 
         Dim szName As String = "Kept" & Path.GetRandomFileName()
         CType(Field(f, "_WebBrowser"), RenbeTra.WebBrowser).Navigate(Page(szName), False)

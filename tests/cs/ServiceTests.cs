@@ -32,7 +32,9 @@ namespace CSTests
         // loop. A failing step stops the host as its Stop item does and is thrown afterwards.
         static void RunHost(Action<int> step)
         {
+            // A host starts with these fields as declared; the last test's host may have left the service marked as running.
             Startup.GetField("killed").SetValue(null, false);
+            Startup.GetField("processStarted").SetValue(null, false);
             Startup.GetField("settings").SetValue(null, new ServiceSettings());
             Exception error = null;
             int n = 0;

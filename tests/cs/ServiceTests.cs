@@ -102,7 +102,7 @@ namespace CSTests
                         // The service publishes its managers before it opens the port.
                         for (int i = 0; !Open(); i++)
                         {
-                            if (i == 150)
+                            if (i == 50)
                                 throw new TimeoutException("The service did not open TCP port 7072.");
                             Thread.Sleep(200);
                         }

@@ -20,7 +20,7 @@ namespace CSTests
     {
         const BindingFlags Private = BindingFlags.NonPublic | BindingFlags.Instance;
         static readonly string[] DataFiles = { "SysCfg.xml", "TestCfg.xml", "LocalSystem.xml", "LocalResult.xml" };
-        static readonly string Shipped = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../008_CylerioXMarkBmark/src/Data");
+        static readonly string Shipped = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../Cylerio.XMark.Bmark/Data");
 
         /// <summary>
         /// Bmark's shipped data files in the Data folder beside the program while test runs.

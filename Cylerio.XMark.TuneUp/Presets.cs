@@ -315,7 +315,7 @@ namespace Cylerio.XMark.TuneUp
             this.Name = "Presets";
             this.ShowInTaskbar = false;
             this.Text = "Presets";
-            this.Load += new System.EventHandler(this.Backups_Load);
+            this.Load += new System.EventHandler(this.Presets_Load);
             this.panel1.ResumeLayout(false);
             this.panel2.ResumeLayout(false);
             this.ResumeLayout(false);
@@ -388,7 +388,7 @@ namespace Cylerio.XMark.TuneUp
 		/// Appends one item per preset folder under Tune\Presets, so callers clear the list before
 		/// calling this again to refresh it. A missing Presets folder gives an empty list.
 		/// </summary>
-		private void Backups_Load(object sender, System.EventArgs e)
+		private void Presets_Load(object sender, System.EventArgs e)
 		{
 			// Disable all buttons until Selection is made
 			xpButton1.Enabled = xpButton2.Enabled = xpButton3.Enabled = false;
@@ -560,7 +560,7 @@ namespace Cylerio.XMark.TuneUp
 
 			// refresh
 			listView1.Items.Clear();
-			Backups_Load(sender, e);
+			Presets_Load(sender, e);
 		}
 
 		/// <summary>
@@ -595,7 +595,7 @@ namespace Cylerio.XMark.TuneUp
 
 			// refresh
 			listView1.Items.Clear();
-			Backups_Load(sender, e);
+			Presets_Load(sender, e);
 		}
 
 		private void xpButton5_Click(object sender, System.EventArgs e)
@@ -693,7 +693,7 @@ namespace Cylerio.XMark.TuneUp
 						}
 					}
 					listView1.Items.Clear();
-					Backups_Load(sender, e);
+					Presets_Load(sender, e);
 				}
 				Environment.CurrentDirectory = Application.StartupPath;
 				return;

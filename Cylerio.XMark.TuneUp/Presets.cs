@@ -420,14 +420,13 @@ namespace Cylerio.XMark.TuneUp
 					try
 					{
 						// deserialize
-						PresetDesc pd = new PresetDesc();
-						pd = (PresetDesc)Utility.Deserialize(Application.StartupPath + "\\Tune\\Presets\\" + name + "\\Preset.xml", typeof(PresetDesc));
+						PresetDesc pd = (PresetDesc)Utility.Deserialize(Application.StartupPath + "\\Tune\\Presets\\" + name + "\\Preset.xml", typeof(PresetDesc));
 
 						// create new item and add it
-						string[] split = new string[]{
+						string[] columns = new string[]{
 														 pd.Date.ToLongDateString() + " " + pd.Date.ToShortTimeString(), 
 														 pd.Name};
-						ListViewItem lvi = new ListViewItem(split);
+						ListViewItem lvi = new ListViewItem(columns);
 						// The selection handler reads the PresetDesc back from the Tag; details, load
 						// and delete take the preset's folder from the Name, the folder listed here.
 						lvi.Tag = pd;
@@ -493,12 +492,11 @@ namespace Cylerio.XMark.TuneUp
 		private void xpButton2_Click(object sender, System.EventArgs e)
 		{
 			int index = listView1.SelectedIndices[0];
-			int type = index;
 			try
 			{
 				// construct path
 				string path = Application.StartupPath + "\\Tune\\Presets\\" + 
-					listView1.Items[type].Name;
+					listView1.Items[index].Name;
 
 				// enumerate tune-ups
 				string[] files = Directory.GetFiles(path);
@@ -638,10 +636,10 @@ namespace Cylerio.XMark.TuneUp
 						// name are overwritten. Files already in a target folder that are not in
 						// the source are left in place.
 						Directory.CreateDirectory(selpath + @"\" + Path.GetFileName(srcpath));
-						foreach(string files in Directory.GetFiles(srcpath))
+						foreach(string file in Directory.GetFiles(srcpath))
 						{
-							File.Copy(files, selpath + @"\" + Path.GetFileName(srcpath) 
-								+ @"\" + Path.GetFileName(files), true);
+							File.Copy(file, selpath + @"\" + Path.GetFileName(srcpath) 
+								+ @"\" + Path.GetFileName(file), true);
 						}
 					}
 					Msg.Notify(this, Application.ProductName, "Export completed successfully.");
@@ -686,10 +684,10 @@ namespace Cylerio.XMark.TuneUp
 						// folder without a readable Preset.xml is copied but does not appear in
 						// the reloaded list.
 						Directory.CreateDirectory(Application.StartupPath + @"\Tune\Presets\" + Path.GetFileName(srcpath));
-						foreach(string files in Directory.GetFiles(srcpath))
+						foreach(string file in Directory.GetFiles(srcpath))
 						{
-							File.Copy(files, Application.StartupPath + @"\Tune\Presets\" + Path.GetFileName(srcpath) 
-								+ @"\" + Path.GetFileName(files), true);
+							File.Copy(file, Application.StartupPath + @"\Tune\Presets\" + Path.GetFileName(srcpath) 
+								+ @"\" + Path.GetFileName(file), true);
 						}
 					}
 					listView1.Items.Clear();

@@ -580,7 +580,7 @@ namespace Cylerio.XMark.TuneUp
 			Cylerio.XMark.Plugins.ITuneUp tune;
 			Errors e;
 			TreeNode cat;
-			bool exists;
+			bool isNew;
 			TreeNode tn;
 			foreach (Cylerio.XMark.Plugins.IPlugin plugin in manager.Plugins)
 			{				
@@ -603,17 +603,17 @@ namespace Cylerio.XMark.TuneUp
 						e.ShowDialog(this);
 					}
 					cat = null;
-					exists = true;
-					foreach (TreeNode tn1 in treeView1.Nodes)
+					isNew = true;
+					foreach (TreeNode node in treeView1.Nodes)
 					{
-						if (tn1.Text.Equals(tune.Category))
+						if (node.Text.Equals(tune.Category))
 						{
-							exists = false;
-							cat = tn1;
+							isNew = false;
+							cat = node;
 							break;
 						}
 					}
-					if (exists)
+					if (isNew)
 					{
 						cat = treeView1.Nodes.Add(tune.Category);
 						cat.ImageIndex = 0;

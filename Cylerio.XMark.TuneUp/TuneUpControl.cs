@@ -578,7 +578,7 @@ namespace Cylerio.XMark.TuneUp
 			int i = 0;
 			Cylerio.XMark.Plugins.PluginInfo evinfo;
 			Cylerio.XMark.Plugins.ITuneUp tune;
-			Errors e;
+			Errors errs;
 			TreeNode cat;
 			bool isNew;
 			TreeNode tn;
@@ -597,10 +597,10 @@ namespace Cylerio.XMark.TuneUp
 					ReloadData(tune);
 					if (tune.TuneUpErrors.Count > 0)
 					{
-						e = new Errors();
-						e.Init(tune.TuneUpErrors);
-						e.Text = "Errors - Load - " + tune.Name;
-						e.ShowDialog(this);
+						errs = new Errors();
+						errs.Init(tune.TuneUpErrors);
+						errs.Text = "Errors - Load - " + tune.Name;
+						errs.ShowDialog(this);
 					}
 					cat = null;
 					isNew = true;
@@ -771,7 +771,7 @@ namespace Cylerio.XMark.TuneUp
 		private void ReloadSelected()
 		{
 			Cylerio.XMark.Plugins.ITuneUp tune;
-			Errors e;
+			Errors errs;
 			foreach (TreeNode cat in treeView1.Nodes)
 			{
 				foreach (TreeNode tun in cat.Nodes)
@@ -783,10 +783,10 @@ namespace Cylerio.XMark.TuneUp
 						ReloadData(tun.Tag as Cylerio.XMark.Plugins.ITuneUp);
 						if (tune.TuneUpErrors.Count > 0)
 						{
-							e = new Errors();
-							e.Init(tune.TuneUpErrors);
-							e.Text = "Errors - Load - " + tune.Name;
-							e.ShowDialog(this);
+							errs = new Errors();
+							errs.Init(tune.TuneUpErrors);
+							errs.Text = "Errors - Load - " + tune.Name;
+							errs.ShowDialog(this);
 						}
 					}
 				}
@@ -805,7 +805,7 @@ namespace Cylerio.XMark.TuneUp
 		private void ReloadAllNodeData()
 		{
 			Cylerio.XMark.Plugins.ITuneUp tune;
-			Errors e;
+			Errors errs;
 			foreach (TreeNode cat in treeView1.Nodes)
 			{
 				foreach (TreeNode tun in cat.Nodes)
@@ -817,10 +817,10 @@ namespace Cylerio.XMark.TuneUp
 						ReloadData(tun.Tag as Cylerio.XMark.Plugins.ITuneUp);
 						if (tune.TuneUpErrors.Count > 0)
 						{
-							e = new Errors();
-							e.Init(tune.TuneUpErrors);
-							e.Text = "Errors - Load - " + tune.Name;
-							e.ShowDialog(this);
+							errs = new Errors();
+							errs.Init(tune.TuneUpErrors);
+							errs.Text = "Errors - Load - " + tune.Name;
+							errs.ShowDialog(this);
 						}
 					}
 				}

@@ -1504,13 +1504,12 @@ namespace Cylerio.XMark.TuneUp
 				Cylerio.NETXP.Utility.Msg.Notify(this, Application.ProductName, "Please generate a report first.");
 				return;
 			}
-			string copyofNodePath;
+			string destination;
 			Cylerio.NETXP.Utility.BrowseFlags bf = Cylerio.NETXP.Utility.BrowseFlags.BIF_RETURNONLYFSDIRS | Cylerio.NETXP.Utility.BrowseFlags.BIF_EDITBOX | Cylerio.NETXP.Utility.BrowseFlags.BIF_VALIDATE | Cylerio.NETXP.Utility.BrowseFlags.BIF_NEWDIALOGSTYLE;
 			string prompt = "Please choose a folder where you wish to copy the report files.";
-			if (Cylerio.NETXP.Utility.Utility.BrowseForFolder(this, out copyofNodePath, prompt, bf))
+			if (Cylerio.NETXP.Utility.Utility.BrowseForFolder(this, out destination, prompt, bf))
 			{
 				System.IO.Directory.SetCurrentDirectory(Application.StartupPath);
-				string destination = copyofNodePath;
 				string[] files;
 				files = System.IO.Directory.GetFiles(Application.StartupPath + "\\Reports\\Tune");
 				foreach (string src in files)

@@ -876,9 +876,7 @@ namespace Cylerio.XMark.TuneUp
 		public void DeserializeConfig(Cylerio.XMark.Plugins.ITuneUp tune, System.IO.StreamReader inStream)
 		{
 			tune.SetDefaults();
-			string readStr;
-			readStr = inStream.ReadToEnd();			
-			tune.DeserializeConfig(readStr);
+			tune.DeserializeConfig(inStream.ReadToEnd());
 			try
 			{
 				propertyGrid1.SelectedObject = null;
@@ -1384,9 +1382,8 @@ namespace Cylerio.XMark.TuneUp
 			{
 				if (cat.Checked)
 				{
-					string catName = cat.Text;
 					sys.Categories[l] = new Cylerio.XMark.TuneUp.XML.Category();
-					sys.Categories[l].Name = catName;
+					sys.Categories[l].Name = cat.Text;
 					ComputeCount(cat, out twkCount);
 					sys.Categories[l].Tweaks = new Cylerio.XMark.TuneUp.XML.Tweak[twkCount];
 					j = 0;
@@ -1398,8 +1395,7 @@ namespace Cylerio.XMark.TuneUp
 							sys.Categories[l].Tweaks[j] = new Cylerio.XMark.TuneUp.XML.Tweak();
 							sys.Categories[l].Tweaks[j].Name = tun.Text;
 							sys.Categories[l].Tweaks[j].ID = cat.Text + tun.Index;
-							int propCount = 0;
-							propCount = (tun.Tag as Cylerio.XMark.Plugins.ITuneUp).Configuration.GetType().GetProperties().Length;
+							int propCount = (tun.Tag as Cylerio.XMark.Plugins.ITuneUp).Configuration.GetType().GetProperties().Length;
 							sys.Categories[l].Tweaks[j].Properties = new Cylerio.XMark.TuneUp.XML.Property[propCount];
 							i = 0;
 							foreach (System.Reflection.PropertyInfo pro in (tun.Tag as Cylerio.XMark.Plugins.ITuneUp).Configuration.GetType().GetProperties())
@@ -1510,8 +1506,7 @@ namespace Cylerio.XMark.TuneUp
 			if (Cylerio.NETXP.Utility.Utility.BrowseForFolder(this, out destination, prompt, bf))
 			{
 				System.IO.Directory.SetCurrentDirectory(Application.StartupPath);
-				string[] files;
-				files = System.IO.Directory.GetFiles(Application.StartupPath + "\\Reports\\Tune");
+				string[] files = System.IO.Directory.GetFiles(Application.StartupPath + "\\Reports\\Tune");
 				foreach (string src in files)
 				{
 					System.IO.File.Copy(src, destination + "\\" + System.IO.Path.GetFileName(src), true);					

@@ -576,7 +576,7 @@ namespace Cylerio.XMark.TuneUp
 		private void LoadInfo()
 		{
 			int i = 0;
-			Cylerio.XMark.Plugins.PluginInfo evinfo;
+			Cylerio.XMark.Plugins.PluginInfo info;
 			Cylerio.XMark.Plugins.ITuneUp tune;
 			Errors errs;
 			TreeNode cat;
@@ -584,8 +584,8 @@ namespace Cylerio.XMark.TuneUp
 			TreeNode tn;
 			foreach (Cylerio.XMark.Plugins.IPlugin plugin in manager.Plugins)
 			{				
-				plugin.GetPluginInfo(out evinfo);
-				label5.Text = "Loading " + evinfo.Name + "...";
+				plugin.GetPluginInfo(out info);
+				label5.Text = "Loading " + info.Name + "...";
 				label5.Refresh();
 				progressBar1.Value = 10 + i * 85 / manager.Plugins.Count;
 				progressBar1.Refresh();

@@ -294,7 +294,7 @@ namespace Cylerio.XMark.Diag
 			this.txtFull.TabIndex = 8;
 			this.txtFull.Text = "0 ms";
 			this.txtFull.TextAlign = System.Drawing.ContentAlignment.TopRight;
-			this.txtFull.Click += new System.EventHandler(this.txtPeak_Click);
+			this.txtFull.Click += new System.EventHandler(this.txtFull_Click);
 			// 
 			// lblAverage
 			// 
@@ -371,15 +371,15 @@ namespace Cylerio.XMark.Diag
 			this.ShowInTaskbar = false;
 			this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
 			this.Text = "Hard Disk Seek Time Test";
-			this.Closing += new System.ComponentModel.CancelEventHandler(this.HDDTRate_Closing);
-			this.Load += new System.EventHandler(this.HDDTRate_Load);
+			this.Closing += new System.ComponentModel.CancelEventHandler(this.HDDSeekFrm_Closing);
+			this.Load += new System.EventHandler(this.HDDSeekFrm_Load);
 			this.groupBox1.ResumeLayout(false);
 			this.ResumeLayout(false);
 
 		}
 		#endregion
 
-		private void HDDTRate_Load(object sender, System.EventArgs e)
+		private void HDDSeekFrm_Load(object sender, System.EventArgs e)
 		{
 			bool idm = DesignMode;
 
@@ -606,7 +606,7 @@ namespace Cylerio.XMark.Diag
 			idle.Start();
 		}
 
-		private void HDDTRate_Closing(object sender, System.ComponentModel.CancelEventArgs e)
+		private void HDDSeekFrm_Closing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
 			// A test still running is stopped as Stop stops it, so no thread outlives the form.
 			if (thr != null)
@@ -628,7 +628,7 @@ namespace Cylerio.XMark.Diag
 		{
 		}
 
-		private void txtPeak_Click(object sender, System.EventArgs e)
+		private void txtFull_Click(object sender, System.EventArgs e)
 		{
 		}
 

@@ -232,14 +232,14 @@ namespace Cylerio.XMark.Diag
 			this.ShowInTaskbar = false;
 			this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
 			this.Text = "Hard Disk Transfer Rate Test";
-			this.Closing += new System.ComponentModel.CancelEventHandler(this.HDDTRate_Closing);
-			this.Load += new System.EventHandler(this.HDDTRate_Load);
+			this.Closing += new System.ComponentModel.CancelEventHandler(this.HDDTRateFrm_Closing);
+			this.Load += new System.EventHandler(this.HDDTRateFrm_Load);
 			this.groupBox1.ResumeLayout(false);
 			this.ResumeLayout(false);
 		}
 		#endregion
 
-		private void HDDTRate_Load(object sender, System.EventArgs e)
+		private void HDDTRateFrm_Load(object sender, System.EventArgs e)
 		{
 			if( Environment.OSVersion.Platform == PlatformID.Win32NT )
 			{
@@ -331,7 +331,7 @@ namespace Cylerio.XMark.Diag
 			thr.Start();
 		}
 
-		private void HDDTRate_Closing(object sender, System.ComponentModel.CancelEventArgs e)
+		private void HDDTRateFrm_Closing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
 			// A test still running is stopped as Stop stops it, so it does not outlive the form.
 			if (thr != null)

@@ -300,7 +300,7 @@ namespace Cylerio.XMark.Diag
 			// 
 			this.lblAverage.FlatStyle = System.Windows.Forms.FlatStyle.System;
 			this.lblAverage.Location = new System.Drawing.Point(8, 120);
-			this.lblAverage.Name = "e";
+			this.lblAverage.Name = "lblAverage";
 			this.lblAverage.TabIndex = 5;
 			this.lblAverage.Text = "Average Seek:";
 			// 
@@ -308,7 +308,7 @@ namespace Cylerio.XMark.Diag
 			// 
 			this.lblQuarter.FlatStyle = System.Windows.Forms.FlatStyle.System;
 			this.lblQuarter.Location = new System.Drawing.Point(8, 96);
-			this.lblQuarter.Name = "d";
+			this.lblQuarter.Name = "lblQuarter";
 			this.lblQuarter.Size = new System.Drawing.Size(112, 23);
 			this.lblQuarter.TabIndex = 4;
 			this.lblQuarter.Text = "1/4 Disk Seek:";
@@ -317,7 +317,7 @@ namespace Cylerio.XMark.Diag
 			// 
 			this.lblHalf.FlatStyle = System.Windows.Forms.FlatStyle.System;
 			this.lblHalf.Location = new System.Drawing.Point(8, 72);
-			this.lblHalf.Name = "c";
+			this.lblHalf.Name = "lblHalf";
 			this.lblHalf.Size = new System.Drawing.Size(112, 23);
 			this.lblHalf.TabIndex = 2;
 			this.lblHalf.Text = "1/2 Disk Seek:";
@@ -326,7 +326,7 @@ namespace Cylerio.XMark.Diag
 			// 
 			this.lblTrack.FlatStyle = System.Windows.Forms.FlatStyle.System;
 			this.lblTrack.Location = new System.Drawing.Point(8, 48);
-			this.lblTrack.Name = "b";
+			this.lblTrack.Name = "lblTrack";
 			this.lblTrack.Size = new System.Drawing.Size(112, 23);
 			this.lblTrack.TabIndex = 1;
 			this.lblTrack.Text = "Track-to-Track Seek:";
@@ -335,7 +335,7 @@ namespace Cylerio.XMark.Diag
 			// 
 			this.lblFull.FlatStyle = System.Windows.Forms.FlatStyle.System;
 			this.lblFull.Location = new System.Drawing.Point(8, 24);
-			this.lblFull.Name = "a";
+			this.lblFull.Name = "lblFull";
 			this.lblFull.Size = new System.Drawing.Size(112, 23);
 			this.lblFull.TabIndex = 0;
 			this.lblFull.Text = "Full Seek:";

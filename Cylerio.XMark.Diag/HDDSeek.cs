@@ -435,22 +435,22 @@ namespace Cylerio.XMark.Diag
 		{
 			taverage = thalf = tqtr = tfull = ttrack = 0.0;
 			double start, end, tseek;
-			double seks = 0;
+			double seekTotal = 0;
 			int cnt = 0;
 			byte[] b = new byte[3145728];
 			Random rnd = new Random();
 
             Drive d = (Drive)drv[(int)Invoke(new Func<int>(() => comboBox1.SelectedIndex))];
 			// Offsets are 512-byte aligned because FILE_FLAG_NO_BUFFERING requires sector-aligned
-			// positions and lengths. Example: capacity 80,000,000,000 gives count1 =
+			// positions and lengths. Example: capacity 80,000,000,000 gives fullRange =
 			// 80,000,000,000 − 1,048,576 = 79,998,951,424, so a 64 KiB read never runs past the
 			// end.
-			ulong count1 = d.capacity / 512 * 512 - 1048576;
+			ulong fullRange = d.capacity / 512 * 512 - 1048576;
 			// One track's worth of bytes. Example: 80,000,000,000 / 2,000,000 tracks = 40,000,
 			// rounded down to 39,936.
-			ulong count2 = d.capacity / d.tracks / 512 * 512;
-			ulong count3 = d.capacity / 2 / 512 * 512;
-			ulong count4 = d.capacity / 4 / 512 * 512;
+			ulong trackRange = d.capacity / d.tracks / 512 * 512;
+			ulong halfRange = d.capacity / 2 / 512 * 512;
+			ulong quarterRange = d.capacity / 4 / 512 * 512;
 
 			// FULL SEEK
 			int j, k;
@@ -473,7 +473,7 @@ namespace Cylerio.XMark.Diag
 				{
 					// rnd.NextDouble scales to a sector index from 0 to n−1, kept as a long so that
 					// drives of 2^31 sectors (about 1 TiB of 512-byte sectors) and more fit.
-					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (count1/512)) * 512L, 0, FILE_BEGIN);
+					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (fullRange/512)) * 512L, 0, FILE_BEGIN);
 					Win32.ReadFile(handle, b, 65536, ref cnt, 0);
 				}
 				end = Environment.TickCount;
@@ -483,14 +483,14 @@ namespace Cylerio.XMark.Diag
 				// milliseconds per read. Example: passes of 3000 ms each give 2 each, which sums
 				// to 10 ms.
 				tseek = (end - start) / 1500;
-				seks += tseek;
+				seekTotal += tseek;
 			}
 			// Both decimal and double Math.Round default to round-half-to-even.
-			tfull = (double)Math.Round((decimal)seks, 1);
+			tfull = (double)Math.Round((decimal)seekTotal, 1);
 			Invoke(new MethodInvoker(delegate { txtFull.Text = tfull + " ms"; }));
 
 			// TRACK-TO-TRACK SEEK
-			seks = 0;
+			seekTotal = 0;
 
 			for (j=5; j>0; j--)
 			{
@@ -500,20 +500,20 @@ namespace Cylerio.XMark.Diag
 				start = Environment.TickCount + 1;
 				for (k=0; k<300; k++)
 				{
-					Win32.SetFilePointerEx(handle, rnd.Next(((int)(count2/512))) * 512L, 0, FILE_BEGIN);
+					Win32.SetFilePointerEx(handle, rnd.Next(((int)(trackRange/512))) * 512L, 0, FILE_BEGIN);
 					Win32.ReadFile(handle, b, 65536, ref cnt, 0);
 				}
 				end = Environment.TickCount;
 				Win32.CloseHandle((IntPtr)handle);
 
 				tseek = (end - start) / 1500;
-				seks += tseek;
+				seekTotal += tseek;
 			}
-			ttrack = (double)Math.Round((decimal)seks, 1);
+			ttrack = (double)Math.Round((decimal)seekTotal, 1);
 			Invoke(new MethodInvoker(delegate { txtTrack.Text = ttrack + " ms"; }));
 
 			// 1/2 DISK SEEK
-			seks = 0;
+			seekTotal = 0;
 
 			for (j=5; j>0; j--)
 			{
@@ -522,20 +522,20 @@ namespace Cylerio.XMark.Diag
 				start = Environment.TickCount + 1;
 				for (k=0; k<300; k++)
 				{
-					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (count3/512)) * 512L, 0, FILE_BEGIN);
+					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (halfRange/512)) * 512L, 0, FILE_BEGIN);
 					Win32.ReadFile(handle, b, 65536, ref cnt, 0);
 				}
 				end = Environment.TickCount;
 				Win32.CloseHandle((IntPtr)handle);
 
 				tseek = (end - start) / 1500;
-				seks += tseek;
+				seekTotal += tseek;
 			}
-			thalf = Math.Round(seks, 1);
+			thalf = Math.Round(seekTotal, 1);
 			Invoke(new MethodInvoker(delegate { txtHalf.Text = thalf + " ms"; }));
 
 			// 1/4 DISK SEEK
-			seks = 0;
+			seekTotal = 0;
 
 			for (j=5; j>0; j--)
 			{
@@ -544,16 +544,16 @@ namespace Cylerio.XMark.Diag
 				start = Environment.TickCount + 1;
 				for (k=0; k<300; k++)
 				{
-					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (count4/512)) * 512L, 0, FILE_BEGIN);
+					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (quarterRange/512)) * 512L, 0, FILE_BEGIN);
 					Win32.ReadFile(handle, b, 65536, ref cnt, 0);
 				}
 				end = Environment.TickCount;
 				Win32.CloseHandle((IntPtr)handle);
 
 				tseek = (end - start) / 1500;
-				seks += tseek;
+				seekTotal += tseek;
 			}
-			tqtr = Math.Round(seks, 1);
+			tqtr = Math.Round(seekTotal, 1);
 			Invoke(new MethodInvoker(delegate { txtQtr.Text = tqtr + " ms"; }));
 
 			// AVERAGE

@@ -381,16 +381,13 @@ namespace Cylerio.XMark.Diag
 
 		private void HDDSeekFrm_Load(object sender, System.EventArgs e)
 		{
-			bool idm = DesignMode;
-
 			if( Environment.OSVersion.Platform == PlatformID.Win32NT )
 			{
 				int i=0;
 
 				ManagementClass cl = new ManagementClass("Win32_DiskDrive");
-				ManagementObjectCollection drvlist = cl.GetInstances();
 
-				foreach (ManagementObject drive in drvlist)
+				foreach (ManagementObject drive in cl.GetInstances())
 				{
 					try
 					{

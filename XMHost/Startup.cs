@@ -41,7 +41,7 @@ namespace Cylerio.XMark.Host
 		public static bool killed = false, processStarted = false;
 		public static Process process = null;
 		public static NotifyIcon ni;
-		public static ContextMenu contextMenu1 = new ContextMenu();
+		public static ContextMenu contextMenu = new ContextMenu();
 		public static string XMarkPath = null;
 		public static ServiceSettings settings = new ServiceSettings();
 
@@ -57,12 +57,12 @@ namespace Cylerio.XMark.Host
 				settings = (ServiceSettings)Utility.Deserialize(settingsFile, typeof(ServiceSettings));
 			tn = new TaskbarNotifier();
 
-			contextMenu1.MenuItems.Add("Start service", new EventHandler(menuItem1_Click));
-			contextMenu1.MenuItems.Add("Stop service", new EventHandler(menuItem2_Click));
+			contextMenu.MenuItems.Add("Start service", new EventHandler(startItem_Click));
+			contextMenu.MenuItems.Add("Stop service", new EventHandler(stopItem_Click));
 			ni = new NotifyIcon();
 			ni.Icon = System.Drawing.SystemIcons.Application;
 			ni.Text = "XMark";
-			ni.ContextMenu = contextMenu1;
+			ni.ContextMenu = contextMenu;
 			ni.DoubleClick += new EventHandler(ni_DoubleClick);
 			ni.Visible = true;
 
@@ -130,7 +130,7 @@ namespace Cylerio.XMark.Host
 			new MsgFilter().PreFilterMessage(ref m);
 		}
 
-		private static void menuItem1_Click(object sender, System.EventArgs e)
+		private static void startItem_Click(object sender, System.EventArgs e)
 		{
 			if(processStarted)
 				return;
@@ -139,7 +139,7 @@ namespace Cylerio.XMark.Host
 			processStarted = !process.HasExited;
 		}
 
-		private static void menuItem2_Click(object sender, System.EventArgs e)
+		private static void stopItem_Click(object sender, System.EventArgs e)
 		{
 			File.CreateText("Kill").Close();
 		}

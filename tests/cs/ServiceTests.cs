@@ -107,7 +107,7 @@ namespace CSTests
                             Thread.Sleep(200);
                         }
                         use();
-                        Handler("menuItem2_Click");
+                        Handler("stopItem_Click");
                     }
                 });
                 Assert.True(service.WaitForExit(10000));
@@ -159,7 +159,7 @@ namespace CSTests
         public void StartServiceFromTheMenuReachesTheTweaksAndStopEndsIt()
         {
             string tweaks = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../bin/XMark/Plugins/Server/Tune"));
-            RunService("menuItem1_Click", () =>
+            RunService("startItem_Click", () =>
             {
                 PluginManager manager = Reach("Tune", "xmark");
                 manager.LoadPlugins(tweaks, true);

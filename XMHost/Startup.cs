@@ -22,7 +22,7 @@ namespace Cylerio.XMark.Host
 				try
 				{
 					// If either step throws, the error is dropped so the exit still runs.
-					Startup.sw.Close();
+					Startup.lockWriter.Close();
 					File.Delete("XMHost.lock");
 				}
 				catch(Exception) {}
@@ -36,7 +36,7 @@ namespace Cylerio.XMark.Host
 	internal class Startup : System.ComponentModel.Component
 	{
 		public static System.Windows.Forms.Timer timer;
-		public static StreamWriter sw;
+		public static StreamWriter lockWriter;
 		public static TaskbarNotifier tn;
 		public static bool killed = false, processStarted = false;
 		public static Process process = null;
@@ -49,8 +49,8 @@ namespace Cylerio.XMark.Host
 		public static void Main()
 		{
 			Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory);
-			sw = new StreamWriter("XMHost.lock");
-			sw.AutoFlush = true;
+			lockWriter = new StreamWriter("XMHost.lock");
+			lockWriter.AutoFlush = true;
 			File.Delete("Kill");
 			string settingsFile = Path.Combine("Data", "ServiceSettings.xml");
 			if (File.Exists(settingsFile))
@@ -76,7 +76,7 @@ namespace Cylerio.XMark.Host
 			timer.Start();
 			Application.Run();
 
-			sw.Close();
+			lockWriter.Close();
 			File.Delete("XMHost.lock");
 		}
 
@@ -96,7 +96,7 @@ namespace Cylerio.XMark.Host
 					killed = true;
 				// The heartbeat is written on every tick until a stop is requested, including the
 				// tick that finds the Kill file.
-				sw.WriteLine("XMHOST");
+				lockWriter.WriteLine("XMHOST");
 			}
 
 			if(killed)

@@ -294,13 +294,13 @@ namespace Cylerio.XMark.Diag
 			this.txtFull.TabIndex = 8;
 			this.txtFull.Text = "0 ms";
 			this.txtFull.TextAlign = System.Drawing.ContentAlignment.TopRight;
-			this.txtFull.Click += new System.EventHandler(this.txtPeak_Click);
+			this.txtFull.Click += new System.EventHandler(this.txtFull_Click);
 			// 
 			// lblAverage
 			// 
 			this.lblAverage.FlatStyle = System.Windows.Forms.FlatStyle.System;
 			this.lblAverage.Location = new System.Drawing.Point(8, 120);
-			this.lblAverage.Name = "e";
+			this.lblAverage.Name = "lblAverage";
 			this.lblAverage.TabIndex = 5;
 			this.lblAverage.Text = "Average Seek:";
 			// 
@@ -308,7 +308,7 @@ namespace Cylerio.XMark.Diag
 			// 
 			this.lblQuarter.FlatStyle = System.Windows.Forms.FlatStyle.System;
 			this.lblQuarter.Location = new System.Drawing.Point(8, 96);
-			this.lblQuarter.Name = "d";
+			this.lblQuarter.Name = "lblQuarter";
 			this.lblQuarter.Size = new System.Drawing.Size(112, 23);
 			this.lblQuarter.TabIndex = 4;
 			this.lblQuarter.Text = "1/4 Disk Seek:";
@@ -317,7 +317,7 @@ namespace Cylerio.XMark.Diag
 			// 
 			this.lblHalf.FlatStyle = System.Windows.Forms.FlatStyle.System;
 			this.lblHalf.Location = new System.Drawing.Point(8, 72);
-			this.lblHalf.Name = "c";
+			this.lblHalf.Name = "lblHalf";
 			this.lblHalf.Size = new System.Drawing.Size(112, 23);
 			this.lblHalf.TabIndex = 2;
 			this.lblHalf.Text = "1/2 Disk Seek:";
@@ -326,7 +326,7 @@ namespace Cylerio.XMark.Diag
 			// 
 			this.lblTrack.FlatStyle = System.Windows.Forms.FlatStyle.System;
 			this.lblTrack.Location = new System.Drawing.Point(8, 48);
-			this.lblTrack.Name = "b";
+			this.lblTrack.Name = "lblTrack";
 			this.lblTrack.Size = new System.Drawing.Size(112, 23);
 			this.lblTrack.TabIndex = 1;
 			this.lblTrack.Text = "Track-to-Track Seek:";
@@ -335,7 +335,7 @@ namespace Cylerio.XMark.Diag
 			// 
 			this.lblFull.FlatStyle = System.Windows.Forms.FlatStyle.System;
 			this.lblFull.Location = new System.Drawing.Point(8, 24);
-			this.lblFull.Name = "a";
+			this.lblFull.Name = "lblFull";
 			this.lblFull.Size = new System.Drawing.Size(112, 23);
 			this.lblFull.TabIndex = 0;
 			this.lblFull.Text = "Full Seek:";
@@ -371,26 +371,23 @@ namespace Cylerio.XMark.Diag
 			this.ShowInTaskbar = false;
 			this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
 			this.Text = "Hard Disk Seek Time Test";
-			this.Closing += new System.ComponentModel.CancelEventHandler(this.HDDTRate_Closing);
-			this.Load += new System.EventHandler(this.HDDTRate_Load);
+			this.Closing += new System.ComponentModel.CancelEventHandler(this.HDDSeekFrm_Closing);
+			this.Load += new System.EventHandler(this.HDDSeekFrm_Load);
 			this.groupBox1.ResumeLayout(false);
 			this.ResumeLayout(false);
 
 		}
 		#endregion
 
-		private void HDDTRate_Load(object sender, System.EventArgs e)
+		private void HDDSeekFrm_Load(object sender, System.EventArgs e)
 		{
-			bool idm = DesignMode;
-
 			if( Environment.OSVersion.Platform == PlatformID.Win32NT )
 			{
 				int i=0;
 
 				ManagementClass cl = new ManagementClass("Win32_DiskDrive");
-				ManagementObjectCollection drvlist = cl.GetInstances();
 
-				foreach (ManagementObject drive in drvlist)
+				foreach (ManagementObject drive in cl.GetInstances())
 				{
 					try
 					{
@@ -435,22 +432,22 @@ namespace Cylerio.XMark.Diag
 		{
 			taverage = thalf = tqtr = tfull = ttrack = 0.0;
 			double start, end, tseek;
-			double seks = 0;
+			double seekTotal = 0;
 			int cnt = 0;
 			byte[] b = new byte[3145728];
 			Random rnd = new Random();
 
             Drive d = (Drive)drv[(int)Invoke(new Func<int>(() => comboBox1.SelectedIndex))];
 			// Offsets are 512-byte aligned because FILE_FLAG_NO_BUFFERING requires sector-aligned
-			// positions and lengths. Example: capacity 80,000,000,000 gives count1 =
+			// positions and lengths. Example: capacity 80,000,000,000 gives fullRange =
 			// 80,000,000,000 − 1,048,576 = 79,998,951,424, so a 64 KiB read never runs past the
 			// end.
-			ulong count1 = d.capacity / 512 * 512 - 1048576;
+			ulong fullRange = d.capacity / 512 * 512 - 1048576;
 			// One track's worth of bytes. Example: 80,000,000,000 / 2,000,000 tracks = 40,000,
 			// rounded down to 39,936.
-			ulong count2 = d.capacity / d.tracks / 512 * 512;
-			ulong count3 = d.capacity / 2 / 512 * 512;
-			ulong count4 = d.capacity / 4 / 512 * 512;
+			ulong trackRange = d.capacity / d.tracks / 512 * 512;
+			ulong halfRange = d.capacity / 2 / 512 * 512;
+			ulong quarterRange = d.capacity / 4 / 512 * 512;
 
 			// FULL SEEK
 			int j, k;
@@ -473,7 +470,7 @@ namespace Cylerio.XMark.Diag
 				{
 					// rnd.NextDouble scales to a sector index from 0 to n−1, kept as a long so that
 					// drives of 2^31 sectors (about 1 TiB of 512-byte sectors) and more fit.
-					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (count1/512)) * 512L, 0, FILE_BEGIN);
+					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (fullRange/512)) * 512L, 0, FILE_BEGIN);
 					Win32.ReadFile(handle, b, 65536, ref cnt, 0);
 				}
 				end = Environment.TickCount;
@@ -483,14 +480,14 @@ namespace Cylerio.XMark.Diag
 				// milliseconds per read. Example: passes of 3000 ms each give 2 each, which sums
 				// to 10 ms.
 				tseek = (end - start) / 1500;
-				seks += tseek;
+				seekTotal += tseek;
 			}
 			// Both decimal and double Math.Round default to round-half-to-even.
-			tfull = (double)Math.Round((decimal)seks, 1);
+			tfull = (double)Math.Round((decimal)seekTotal, 1);
 			Invoke(new MethodInvoker(delegate { txtFull.Text = tfull + " ms"; }));
 
 			// TRACK-TO-TRACK SEEK
-			seks = 0;
+			seekTotal = 0;
 
 			for (j=5; j>0; j--)
 			{
@@ -500,20 +497,20 @@ namespace Cylerio.XMark.Diag
 				start = Environment.TickCount + 1;
 				for (k=0; k<300; k++)
 				{
-					Win32.SetFilePointerEx(handle, rnd.Next(((int)(count2/512))) * 512L, 0, FILE_BEGIN);
+					Win32.SetFilePointerEx(handle, rnd.Next(((int)(trackRange/512))) * 512L, 0, FILE_BEGIN);
 					Win32.ReadFile(handle, b, 65536, ref cnt, 0);
 				}
 				end = Environment.TickCount;
 				Win32.CloseHandle((IntPtr)handle);
 
 				tseek = (end - start) / 1500;
-				seks += tseek;
+				seekTotal += tseek;
 			}
-			ttrack = (double)Math.Round((decimal)seks, 1);
+			ttrack = (double)Math.Round((decimal)seekTotal, 1);
 			Invoke(new MethodInvoker(delegate { txtTrack.Text = ttrack + " ms"; }));
 
 			// 1/2 DISK SEEK
-			seks = 0;
+			seekTotal = 0;
 
 			for (j=5; j>0; j--)
 			{
@@ -522,20 +519,20 @@ namespace Cylerio.XMark.Diag
 				start = Environment.TickCount + 1;
 				for (k=0; k<300; k++)
 				{
-					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (count3/512)) * 512L, 0, FILE_BEGIN);
+					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (halfRange/512)) * 512L, 0, FILE_BEGIN);
 					Win32.ReadFile(handle, b, 65536, ref cnt, 0);
 				}
 				end = Environment.TickCount;
 				Win32.CloseHandle((IntPtr)handle);
 
 				tseek = (end - start) / 1500;
-				seks += tseek;
+				seekTotal += tseek;
 			}
-			thalf = Math.Round(seks, 1);
+			thalf = Math.Round(seekTotal, 1);
 			Invoke(new MethodInvoker(delegate { txtHalf.Text = thalf + " ms"; }));
 
 			// 1/4 DISK SEEK
-			seks = 0;
+			seekTotal = 0;
 
 			for (j=5; j>0; j--)
 			{
@@ -544,16 +541,16 @@ namespace Cylerio.XMark.Diag
 				start = Environment.TickCount + 1;
 				for (k=0; k<300; k++)
 				{
-					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (count4/512)) * 512L, 0, FILE_BEGIN);
+					Win32.SetFilePointerEx(handle, (long)(rnd.NextDouble() * (quarterRange/512)) * 512L, 0, FILE_BEGIN);
 					Win32.ReadFile(handle, b, 65536, ref cnt, 0);
 				}
 				end = Environment.TickCount;
 				Win32.CloseHandle((IntPtr)handle);
 
 				tseek = (end - start) / 1500;
-				seks += tseek;
+				seekTotal += tseek;
 			}
-			tqtr = Math.Round(seks, 1);
+			tqtr = Math.Round(seekTotal, 1);
 			Invoke(new MethodInvoker(delegate { txtQtr.Text = tqtr + " ms"; }));
 
 			// AVERAGE
@@ -606,7 +603,7 @@ namespace Cylerio.XMark.Diag
 			idle.Start();
 		}
 
-		private void HDDTRate_Closing(object sender, System.ComponentModel.CancelEventArgs e)
+		private void HDDSeekFrm_Closing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
 			// A test still running is stopped as Stop stops it, so no thread outlives the form.
 			if (thr != null)
@@ -628,7 +625,7 @@ namespace Cylerio.XMark.Diag
 		{
 		}
 
-		private void txtPeak_Click(object sender, System.EventArgs e)
+		private void txtFull_Click(object sender, System.EventArgs e)
 		{
 		}
 

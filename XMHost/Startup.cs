@@ -22,7 +22,7 @@ namespace Cylerio.XMark.Host
 				try
 				{
 					// If either step throws, the error is dropped so the exit still runs.
-					Startup.sw.Close();
+					Startup.lockWriter.Close();
 					File.Delete("XMHost.lock");
 				}
 				catch(Exception) {}
@@ -36,12 +36,12 @@ namespace Cylerio.XMark.Host
 	internal class Startup : System.ComponentModel.Component
 	{
 		public static System.Windows.Forms.Timer timer;
-		public static StreamWriter sw;
+		public static StreamWriter lockWriter;
 		public static TaskbarNotifier tn;
 		public static bool killed = false, processStarted = false;
 		public static Process process = null;
 		public static NotifyIcon ni;
-		public static ContextMenu contextMenu1 = new ContextMenu();
+		public static ContextMenu contextMenu = new ContextMenu();
 		public static string XMarkPath = null;
 		public static ServiceSettings settings = new ServiceSettings();
 
@@ -49,20 +49,20 @@ namespace Cylerio.XMark.Host
 		public static void Main()
 		{
 			Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory);
-			sw = new StreamWriter("XMHost.lock");
-			sw.AutoFlush = true;
+			lockWriter = new StreamWriter("XMHost.lock");
+			lockWriter.AutoFlush = true;
 			File.Delete("Kill");
 			string settingsFile = Path.Combine("Data", "ServiceSettings.xml");
 			if (File.Exists(settingsFile))
 				settings = (ServiceSettings)Utility.Deserialize(settingsFile, typeof(ServiceSettings));
 			tn = new TaskbarNotifier();
 
-			contextMenu1.MenuItems.Add("Start service", new EventHandler(menuItem1_Click));
-			contextMenu1.MenuItems.Add("Stop service", new EventHandler(menuItem2_Click));
+			contextMenu.MenuItems.Add("Start service", new EventHandler(startItem_Click));
+			contextMenu.MenuItems.Add("Stop service", new EventHandler(stopItem_Click));
 			ni = new NotifyIcon();
 			ni.Icon = System.Drawing.SystemIcons.Application;
 			ni.Text = "XMark";
-			ni.ContextMenu = contextMenu1;
+			ni.ContextMenu = contextMenu;
 			ni.DoubleClick += new EventHandler(ni_DoubleClick);
 			ni.Visible = true;
 
@@ -76,7 +76,7 @@ namespace Cylerio.XMark.Host
 			timer.Start();
 			Application.Run();
 
-			sw.Close();
+			lockWriter.Close();
 			File.Delete("XMHost.lock");
 		}
 
@@ -96,7 +96,7 @@ namespace Cylerio.XMark.Host
 					killed = true;
 				// The heartbeat is written on every tick until a stop is requested, including the
 				// tick that finds the Kill file.
-				sw.WriteLine("XMHOST");
+				lockWriter.WriteLine("XMHOST");
 			}
 
 			if(killed)
@@ -130,7 +130,7 @@ namespace Cylerio.XMark.Host
 			new MsgFilter().PreFilterMessage(ref m);
 		}
 
-		private static void menuItem1_Click(object sender, System.EventArgs e)
+		private static void startItem_Click(object sender, System.EventArgs e)
 		{
 			if(processStarted)
 				return;
@@ -139,7 +139,7 @@ namespace Cylerio.XMark.Host
 			processStarted = !process.HasExited;
 		}
 
-		private static void menuItem2_Click(object sender, System.EventArgs e)
+		private static void stopItem_Click(object sender, System.EventArgs e)
 		{
 			File.CreateText("Kill").Close();
 		}

@@ -76,7 +76,7 @@ namespace Cylerio.XMark.Bmark
 			}
 			catch (Exception ex)
 			{
-				mainForm.HandleException(ex,0);
+				mainForm.HandleException(ex,ErrorLevel.Ignore);
 			}
 		}
 

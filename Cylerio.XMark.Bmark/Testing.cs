@@ -646,7 +646,7 @@ namespace Cylerio.XMark.Bmark
 
 		private bool TestFinished = false;
 		private double TestResult = 0;
-		private Exception X = null;
+		private Exception TestException = null;
 
 		private bool WaitForTest( int startPoint , int delta , RunDelegate run , IAsyncResult ar , ref double result )
 		{
@@ -714,9 +714,9 @@ namespace Cylerio.XMark.Bmark
 
 		private void CheckExceptions()
 		{
-			if( X != null )
+			if( TestException != null )
 			{
-				Exception ex = X;
+				Exception ex = TestException;
 				Support.Trace.AddException( ex );
 
 				TestError te = new TestError();
@@ -841,11 +841,11 @@ namespace Cylerio.XMark.Bmark
 			}
 			catch(Exception e)
 			{
-				X = e;
+				TestException = e;
 				return;
 			}
 
-			X = null;
+			TestException = null;
 		}
 
 		private void listView2_SelectedIndexChanged(object sender, System.EventArgs e)

@@ -20,7 +20,7 @@ namespace Cylerio.XMark.Bmark
 			{
 				TestFinished = false;
 				TestResult = 0;
-				X = null;
+				TestException = null;
 				RunDelegate run = new RunDelegate(curtest.Run);
 				IAsyncResult ar = run.BeginInvoke(Duration, new AsyncCallback(TestRunCallback), null);
 				while (!TestFinished)

@@ -540,7 +540,7 @@ namespace Cylerio.XMark.Bmark
 				DataSet results = new DataSet();
 				results.ReadXml( Application.StartupPath + "\\Data\\LocalResult.xml" , XmlReadMode.ReadSchema );
 
-				int resultsubtrahend = int.Parse( systemID ) ;
+				int numericSystemID = int.Parse( systemID ) ;
 
 				foreach( ListViewItem li in listView2.Items )
 				{
@@ -572,7 +572,7 @@ namespace Cylerio.XMark.Bmark
 					}
 
 					newrow[0] = id;
-					newrow[1] = resultsubtrahend;
+					newrow[1] = numericSystemID;
 					newrow[2] = li.Text;
 
 					if( li.Tag == null || ( li.Tag as TestAndResult ).Result == 0 )

@@ -296,8 +296,7 @@ namespace Cylerio.XMark.Bmark
 			// goes back to page 0 and testing is not set up.
 			if(WizardPages.SelectedIndex == 1)
 			{
-				bool valid = systems1.IsValid();
-				if(valid == false)
+				if(!systems1.IsValid())
 				{
 					WizardPages.SelectedIndex=0;
 					Msg.Notify(this,Application.ProductName,"Cannot continue. Make sure at least one system exists and is checked. All checked systems must be configured.");

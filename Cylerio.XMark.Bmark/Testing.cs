@@ -580,8 +580,7 @@ namespace Cylerio.XMark.Bmark
 						// Error, cancelled or not run: the stored result stays
 						try
 						{
-							double dd = double.Parse( results.Tables[0].Select("Test='" + testName + "' AND SystemID=" + systemID )[0]["Result"].ToString() );
-							newrow[3] = dd;
+							newrow[3] = double.Parse( results.Tables[0].Select("Test='" + testName + "' AND SystemID=" + systemID )[0]["Result"].ToString() );
 						}
 						catch( Exception )
 						{
@@ -636,9 +635,7 @@ namespace Cylerio.XMark.Bmark
 		{
 			try
 			{
-				IPlugin pl = curtest as IPlugin;
-
-				pl.LoadSettings();
+				curtest.LoadSettings();
 			}
 			catch(Exception)
 			{}

@@ -486,12 +486,12 @@ namespace Cylerio.XMark.Bmark
 
 					DataRow[] rows = cfg.Tables[0].Select( "System='" + ip.Replace( "'" , "''" ) + "'" );
 
-					Hashtable hash = new Hashtable();
+					Hashtable testsByPath = new Hashtable();
 
 					foreach( ITest t in manager.Plugins )
 					{
 						TestInfo inf = t.Info;
-						hash.Add( inf.Category + "/" + inf.Name , t );
+						testsByPath.Add( inf.Category + "/" + inf.Name , t );
 					}
 
 					foreach( DataRow dr in rows )
@@ -502,7 +502,7 @@ namespace Cylerio.XMark.Bmark
 
 							int imageIndex = 1;
 
-							ITest ti = ( ITest )hash[ dr[ "Path" ].ToString() ];
+							ITest ti = ( ITest )testsByPath[ dr[ "Path" ].ToString() ];
 
 							if( ti == null || ti.TestErrors.Count > 0 )
 							{
@@ -734,7 +734,7 @@ namespace Cylerio.XMark.Bmark
 		{
 			result = 0;
 
-			bool test = true;
+			bool addError = true;
 
 			TestErrorCollection tec = curtest.TestErrors;
 
@@ -742,11 +742,11 @@ namespace Cylerio.XMark.Bmark
 			{
 				if( te.Fix.Equals( "This error occurred because the user cancelled this test. It is nothing to be worried about." ) )
 				{
-					test = false;
+					addError = false;
 				}
 			}
 
-			if( test )
+			if( addError )
 			{
 				TestError te = new TestError();
 				te.Critical = false;

@@ -773,13 +773,13 @@ namespace Cylerio.XMark.Bmark
 
 					curtest = ( listView2.Items[ currentTest ].Tag as TestAndResult ).Test;
 
-					double result = 0 , res = 0;
+					double sum = 0 , mean = 0;
 
 					LoadCurrentTestSettings();
 
-					DoRunTest( ref res , ref result );
+					DoRunTest( ref mean , ref sum );
 
-					if( res != 0 )
+					if( mean != 0 )
 					{
 						listView2.Items[ currentTest ].ImageIndex = 4;
 					}
@@ -788,7 +788,7 @@ namespace Cylerio.XMark.Bmark
 						listView2.Items[ currentTest ].ImageIndex = 3;
 					}
 
-					( listView2.Items[ currentTest ].Tag as TestAndResult ).Result = res;
+					( listView2.Items[ currentTest ].Tag as TestAndResult ).Result = mean;
 					listView2.Items[ currentTest ].SubItems.Add( curtest.Info.Unit );
 
 					label6.Visible = false;

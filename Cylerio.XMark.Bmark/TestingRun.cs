@@ -10,11 +10,11 @@ namespace Cylerio.XMark.Bmark
 		private const int Runs = 3, Duration = 2;
 
 		/// <summary>
-		/// Runs curtest in the background while the page shows its progress and status; result
-		/// sums the runs, res is their mean, or 0 when the user cancels. A run that throws counts
+		/// Runs curtest in the background while the page shows its progress and status; sum
+		/// totals the runs, mean is their average, or 0 when the user cancels. A run that throws counts
 		/// 0 and becomes the test's error.
 		/// </summary>
-		private void DoRunTest(ref double res, ref double result)
+		private void DoRunTest(ref double mean, ref double sum)
 		{
 			for (int i = 0; i < Runs; i++)
 			{
@@ -25,16 +25,16 @@ namespace Cylerio.XMark.Bmark
 				IAsyncResult ar = run.BeginInvoke(Duration, new AsyncCallback(TestRunCallback), null);
 				while (!TestFinished)
 				{
-					if (WaitForTest(i * 100 / Runs, 100 / Runs, run, ar, ref result))
+					if (WaitForTest(i * 100 / Runs, 100 / Runs, run, ar, ref sum))
 					{
-						res = result;
+						mean = sum;
 						return;
 					}
 				}
 				CheckExceptions();
-				result += TestResult;
+				sum += TestResult;
 			}
-			res = result / Runs;
+			mean = sum / Runs;
 		}
 	}
 }

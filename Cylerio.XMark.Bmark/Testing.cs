@@ -486,12 +486,12 @@ namespace Cylerio.XMark.Bmark
 
 					DataRow[] rows = cfg.Tables[0].Select( "System='" + ip.Replace( "'" , "''" ) + "'" );
 
-					Hashtable hash = new Hashtable();
+					Hashtable testsByPath = new Hashtable();
 
 					foreach( ITest t in manager.Plugins )
 					{
 						TestInfo inf = t.Info;
-						hash.Add( inf.Category + "/" + inf.Name , t );
+						testsByPath.Add( inf.Category + "/" + inf.Name , t );
 					}
 
 					foreach( DataRow dr in rows )
@@ -502,7 +502,7 @@ namespace Cylerio.XMark.Bmark
 
 							int imageIndex = 1;
 
-							ITest ti = ( ITest )hash[ dr[ "Path" ].ToString() ];
+							ITest ti = ( ITest )testsByPath[ dr[ "Path" ].ToString() ];
 
 							if( ti == null || ti.TestErrors.Count > 0 )
 							{
@@ -540,7 +540,7 @@ namespace Cylerio.XMark.Bmark
 				DataSet results = new DataSet();
 				results.ReadXml( Application.StartupPath + "\\Data\\LocalResult.xml" , XmlReadMode.ReadSchema );
 
-				int resultsubtrahend = int.Parse( systemID ) ;
+				int numericSystemID = int.Parse( systemID ) ;
 
 				foreach( ListViewItem li in listView2.Items )
 				{
@@ -572,7 +572,7 @@ namespace Cylerio.XMark.Bmark
 					}
 
 					newrow[0] = id;
-					newrow[1] = resultsubtrahend;
+					newrow[1] = numericSystemID;
 					newrow[2] = li.Text;
 
 					if( li.Tag == null || ( li.Tag as TestAndResult ).Result == 0 )
@@ -580,8 +580,7 @@ namespace Cylerio.XMark.Bmark
 						// Error, cancelled or not run: the stored result stays
 						try
 						{
-							double dd = double.Parse( results.Tables[0].Select("Test='" + testName + "' AND SystemID=" + systemID )[0]["Result"].ToString() );
-							newrow[3] = dd;
+							newrow[3] = double.Parse( results.Tables[0].Select("Test='" + testName + "' AND SystemID=" + systemID )[0]["Result"].ToString() );
 						}
 						catch( Exception )
 						{
@@ -636,9 +635,7 @@ namespace Cylerio.XMark.Bmark
 		{
 			try
 			{
-				IPlugin pl = curtest as IPlugin;
-
-				pl.LoadSettings();
+				curtest.LoadSettings();
 			}
 			catch(Exception)
 			{}
@@ -646,7 +643,7 @@ namespace Cylerio.XMark.Bmark
 
 		private bool TestFinished = false;
 		private double TestResult = 0;
-		private Exception X = null;
+		private Exception TestException = null;
 
 		private bool WaitForTest( int startPoint , int delta , RunDelegate run , IAsyncResult ar , ref double result )
 		{
@@ -714,9 +711,9 @@ namespace Cylerio.XMark.Bmark
 
 		private void CheckExceptions()
 		{
-			if( X != null )
+			if( TestException != null )
 			{
-				Exception ex = X;
+				Exception ex = TestException;
 				Support.Trace.AddException( ex );
 
 				TestError te = new TestError();
@@ -737,7 +734,7 @@ namespace Cylerio.XMark.Bmark
 		{
 			result = 0;
 
-			bool test = true;
+			bool addError = true;
 
 			TestErrorCollection tec = curtest.TestErrors;
 
@@ -745,11 +742,11 @@ namespace Cylerio.XMark.Bmark
 			{
 				if( te.Fix.Equals( "This error occurred because the user cancelled this test. It is nothing to be worried about." ) )
 				{
-					test = false;
+					addError = false;
 				}
 			}
 
-			if( test )
+			if( addError )
 			{
 				TestError te = new TestError();
 				te.Critical = false;
@@ -776,13 +773,13 @@ namespace Cylerio.XMark.Bmark
 
 					curtest = ( listView2.Items[ currentTest ].Tag as TestAndResult ).Test;
 
-					double result = 0 , res = 0;
+					double sum = 0 , mean = 0;
 
 					LoadCurrentTestSettings();
 
-					DoRunTest( ref res , ref result );
+					DoRunTest( ref mean , ref sum );
 
-					if( res != 0 )
+					if( mean != 0 )
 					{
 						listView2.Items[ currentTest ].ImageIndex = 4;
 					}
@@ -791,7 +788,7 @@ namespace Cylerio.XMark.Bmark
 						listView2.Items[ currentTest ].ImageIndex = 3;
 					}
 
-					( listView2.Items[ currentTest ].Tag as TestAndResult ).Result = res;
+					( listView2.Items[ currentTest ].Tag as TestAndResult ).Result = mean;
 					listView2.Items[ currentTest ].SubItems.Add( curtest.Info.Unit );
 
 					label6.Visible = false;
@@ -841,11 +838,11 @@ namespace Cylerio.XMark.Bmark
 			}
 			catch(Exception e)
 			{
-				X = e;
+				TestException = e;
 				return;
 			}
 
-			X = null;
+			TestException = null;
 		}
 
 		private void listView2_SelectedIndexChanged(object sender, System.EventArgs e)

@@ -641,15 +641,15 @@ namespace Cylerio.XMark.Tweaks {
 			/// The add and remove accessors lock this instance, which is also what SyncRoot
 			/// returns.
 			/// </summary>
-			EventHandler c;
+			EventHandler changed;
 			public event EventHandler Changed {
 				[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
 				add {
-					c += value;
+					changed += value;
 				}
 				[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
 				remove {
-					c -= value;
+					changed -= value;
 				}
 			}
 
@@ -657,8 +657,8 @@ namespace Cylerio.XMark.Tweaks {
 			/// Handlers receive null EventArgs.
 			/// </summary>
 			public void RaiseChanged() {
-				if (c != null) {
-					c(this, null);
+				if (changed != null) {
+					changed(this, null);
 				}
 			}
 

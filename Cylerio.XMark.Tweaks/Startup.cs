@@ -149,16 +149,16 @@ namespace Cylerio.XMark.Tweaks {
 		/// otherwise the list holds only what was deserialized or edited.
 		/// </summary>
 		public void Apply() {
-			RegistryKey regCU;
+			RegistryKey key;
 
 			// The shutdown timeout is written only on NT-family platforms; elsewhere only the Run
 			// keys change.
 			if (System.Environment.OSVersion.Platform.Equals(PlatformID.Win32NT)) {
-				regCU = Registry.LocalMachine.OpenSubKey("System\\CurrentControlSet\\Control", true);
+				key = Registry.LocalMachine.OpenSubKey("System\\CurrentControlSet\\Control", true);
 				// Stored as a string value. Load reads it back through ToString and int.Parse, so
 				// string and DWORD data both parse.
-				regCU.SetValue("WaitToKillServiceTimeout", settings.WaitToKillServiceTimeout.ToString());
-				regCU.Close();			
+				key.SetValue("WaitToKillServiceTimeout", settings.WaitToKillServiceTimeout.ToString());
+				key.Close();			
 			}
 
 			// Deleting before recreating is what drops entries the user removed from the list.
@@ -192,24 +192,24 @@ namespace Cylerio.XMark.Tweaks {
 			foreach (StartupProgram sp in settings.StartupPrograms) {
 				if (sp.Key == RegKey.System) {
 					if (sp.Enabled) {
-						regCU = Registry.LocalMachine.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
+						key = Registry.LocalMachine.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
 					} else {
-						regCU = Registry.LocalMachine.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
+						key = Registry.LocalMachine.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
 					}
 				} else {
 					if (sp.Enabled) {
-						regCU = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
+						key = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
 					} else {
-						regCU = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
+						key = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
 					}
 				}
 
 				
 				// Value names are unique within a key. Two programs with the same name, key and
 				// state leave only the last one written.
-				regCU.SetValue(sp.Name, sp.Path);
+				key.SetValue(sp.Name, sp.Path);
 
-				regCU.Close();
+				key.Close();
 			}
 
 		}
@@ -221,18 +221,18 @@ namespace Cylerio.XMark.Tweaks {
 		/// </summary>
 		public void Load() {
 			settings = new Config();
-			RegistryKey regCU;
+			RegistryKey key;
 
 			// load startup programs
 			try {
 				// OpenSubKey returns null for a missing key. The catch below absorbs the resulting
 				// exception and keeps whatever was added before it.
-				regCU = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
-				foreach(string name in regCU.GetValueNames()) {
+				key = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
+				foreach(string name in key.GetValueNames()) {
 					string path; 
 					// Data of any registry type is taken as its ToString text (empty when it comes
 					// back null), and Apply writes it back as a string.
-					path = Convert.ToString(regCU.GetValue(name));
+					path = Convert.ToString(key.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.System;
@@ -240,16 +240,16 @@ namespace Cylerio.XMark.Tweaks {
 					sp.Enabled = true;
 					settings.StartupPrograms.Add(sp);
 				}
-				regCU.Close();
+				key.Close();
 			} catch (Exception) {
 				// the 'Run' key doesn't exist, which is okay
 			}
 
 			try {
-				regCU = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
-				foreach(string name in regCU.GetValueNames()) {
+				key = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
+				foreach(string name in key.GetValueNames()) {
 					string path; 
-					path = Convert.ToString(regCU.GetValue(name));
+					path = Convert.ToString(key.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.System;
@@ -257,16 +257,16 @@ namespace Cylerio.XMark.Tweaks {
 					sp.Enabled = false;
 					settings.StartupPrograms.Add(sp);
 				}
-				regCU.Close();
+				key.Close();
 			} catch (Exception) {
 				// the 'Run' key doesn't exist, which is okay
 			}
 
 			try {
-				regCU = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
-				foreach(string name in regCU.GetValueNames()) {
+				key = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
+				foreach(string name in key.GetValueNames()) {
 					string path; 
-					path = Convert.ToString(regCU.GetValue(name));
+					path = Convert.ToString(key.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.User;
@@ -274,16 +274,16 @@ namespace Cylerio.XMark.Tweaks {
 					sp.Enabled = true;
 					settings.StartupPrograms.Add(sp);
 				}
-				regCU.Close();
+				key.Close();
 			} catch (Exception) {
 				// the 'Run' key doesn't exist, which is okay
 			}
 
 			try {
-				regCU = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
-				foreach(string name in regCU.GetValueNames()) {
+				key = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
+				foreach(string name in key.GetValueNames()) {
 					string path; 
-					path = Convert.ToString(regCU.GetValue(name));
+					path = Convert.ToString(key.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.User;
@@ -291,23 +291,23 @@ namespace Cylerio.XMark.Tweaks {
 					sp.Enabled = false;
 					settings.StartupPrograms.Add(sp);
 				}
-				regCU.Close();
+				key.Close();
 			} catch (Exception) {
 				// the 'Run' key doesn't exist, which is okay
 			}
 
 			// load shutdown config
 			if (System.Environment.OSVersion.Platform.Equals(PlatformID.Win32NT)) {
-				regCU = Registry.LocalMachine.OpenSubKey("System\\CurrentControlSet\\Control");
+				key = Registry.LocalMachine.OpenSubKey("System\\CurrentControlSet\\Control");
 				
 				// A missing or non-numeric value keeps the 20000 ms default.
 				try {
-					settings.WaitToKillServiceTimeout = int.Parse(regCU.GetValue("WaitToKillServiceTimeout").ToString());
+					settings.WaitToKillServiceTimeout = int.Parse(key.GetValue("WaitToKillServiceTimeout").ToString());
 				} catch (Exception) {
 					
 				}
 
-				regCU.Close();
+				key.Close();
 			}
 
 			

@@ -229,14 +229,12 @@ namespace Cylerio.XMark.Tweaks {
 				// exception and keeps whatever was added before it.
 				key = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
 				foreach(string name in key.GetValueNames()) {
-					string path; 
-					// Data of any registry type is taken as its ToString text (empty when it comes
-					// back null), and Apply writes it back as a string.
-					path = Convert.ToString(key.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.System;
-					sp.Path = path;
+					// Data of any registry type is taken as its ToString text (empty when it comes
+					// back null), and Apply writes it back as a string.
+					sp.Path = Convert.ToString(key.GetValue(name));
 					sp.Enabled = true;
 					settings.StartupPrograms.Add(sp);
 				}
@@ -248,12 +246,10 @@ namespace Cylerio.XMark.Tweaks {
 			try {
 				key = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
 				foreach(string name in key.GetValueNames()) {
-					string path; 
-					path = Convert.ToString(key.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.System;
-					sp.Path = path;
+					sp.Path = Convert.ToString(key.GetValue(name));
 					sp.Enabled = false;
 					settings.StartupPrograms.Add(sp);
 				}
@@ -265,12 +261,10 @@ namespace Cylerio.XMark.Tweaks {
 			try {
 				key = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
 				foreach(string name in key.GetValueNames()) {
-					string path; 
-					path = Convert.ToString(key.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.User;
-					sp.Path = path;
+					sp.Path = Convert.ToString(key.GetValue(name));
 					sp.Enabled = true;
 					settings.StartupPrograms.Add(sp);
 				}
@@ -282,12 +276,10 @@ namespace Cylerio.XMark.Tweaks {
 			try {
 				key = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
 				foreach(string name in key.GetValueNames()) {
-					string path; 
-					path = Convert.ToString(key.GetValue(name));
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.User;
-					sp.Path = path;
+					sp.Path = Convert.ToString(key.GetValue(name));
 					sp.Enabled = false;
 					settings.StartupPrograms.Add(sp);
 				}

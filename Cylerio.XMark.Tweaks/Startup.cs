@@ -593,7 +593,6 @@ namespace Cylerio.XMark.Tweaks {
 			}
 
 			public void RemoveAt(int index) {
-				StartupProgram item = (StartupProgram) List[index];
 				this.List.RemoveAt(index);
 				this.RaiseChanged();
 			}

@@ -554,17 +554,17 @@ namespace Cylerio.XMark.Tweaks {
 			/// a.exe, Enabled · B, User, b.exe, Disabled".
 			/// </summary>
 			public override string ToString() {
-				string str = "";
+				string summary = "";
 				foreach (StartupProgram sp in this) {
-					if (str.Length > 0) {
-						str += " · ";
+					if (summary.Length > 0) {
+						summary += " · ";
 					}
-					str += sp.Name + ", ";
-					str += sp.Key.ToString() + ", ";
-					str += sp.Path + ", ";
-					str += sp.Enabled ? "Enabled" : "Disabled";
+					summary += sp.Name + ", ";
+					summary += sp.Key.ToString() + ", ";
+					summary += sp.Path + ", ";
+					summary += sp.Enabled ? "Enabled" : "Disabled";
 				}
-				return str;
+				return summary;
 			}
 			
 			public void CopyTo(Array array, int index) {
@@ -733,23 +733,23 @@ namespace Cylerio.XMark.Tweaks {
 					edSvc = (IWindowsFormsEditorService) provider.GetService(typeof(IWindowsFormsEditorService));
 					if(edSvc != null) {
 						//Don't modify the original collection, because if it was canceled, then the original collection gets modified anyway
-						StartupPrograms start = new StartupPrograms();
-						start.Value = new StartupProgramCollection();
-						foreach (StartupProgram st in (StartupProgramCollection) value) {
+						StartupPrograms dialog = new StartupPrograms();
+						dialog.Value = new StartupProgramCollection();
+						foreach (StartupProgram program in (StartupProgramCollection) value) {
 							// Copying through the setters raises each ShouldSerialize flag only
 							// where the source differs from the defaults.
-							StartupProgram cst = new StartupProgram();
-							cst.Enabled = st.Enabled;
-							cst.Key = st.Key;
-							cst.Name = st.Name;
-							cst.Path = st.Path;
-							start.Value.Add(cst);
+							StartupProgram copy = new StartupProgram();
+							copy.Enabled = program.Enabled;
+							copy.Key = program.Key;
+							copy.Name = program.Name;
+							copy.Path = program.Path;
+							dialog.Value.Add(copy);
 						}
 
-						if (edSvc.ShowDialog(start) == DialogResult.OK) {
-							value = start.Value;
+						if (edSvc.ShowDialog(dialog) == DialogResult.OK) {
+							value = dialog.Value;
 						}
-						start.Dispose();
+						dialog.Dispose();
 					}
 				}
 
@@ -982,11 +982,11 @@ namespace Cylerio.XMark.Tweaks {
 			this.propertyGrid1.SelectedObject = null;
 			if (this.listView1.SelectedIndices != null && this.listView1.SelectedIndices.Count > 0) {
 				this.xpButton2.Enabled = true;
-				object[] arr = new object[this.listView1.SelectedIndices.Count];
+				object[] selection = new object[this.listView1.SelectedIndices.Count];
 				for (int i=0; i < this.listView1.SelectedIndices.Count; i++) {
-					arr[i] = this.listView1.SelectedItems[i].Tag;
+					selection[i] = this.listView1.SelectedItems[i].Tag;
 				}
-				this.propertyGrid1.SelectedObjects = arr;
+				this.propertyGrid1.SelectedObjects = selection;
 			}
 		}
 

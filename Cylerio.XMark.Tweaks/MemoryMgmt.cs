@@ -65,9 +65,7 @@ namespace Cylerio.XMark.Tweaks
 
 			public override StandardValuesCollection GetStandardValues(ITypeDescriptorContext context)
 			{
-				StandardValuesCollection retValue = new StandardValuesCollection(values );
-
-				return retValue;
+				return new StandardValuesCollection(values );
 			}
 
 			public override bool CanConvertFrom(ITypeDescriptorContext context, Type sourceType)

@@ -645,18 +645,18 @@ namespace Cylerio.XMark.Tweaks
 					// Each cache value is stored as a 4-byte little-endian binary value, with the
 					// two high bytes kept at zero. For example, 4000 = 0x0FA0 is stored as A0 0F
 					// 00 00. The setters cap both caches at 65535, so two bytes always hold them.
-					byte[] extra = new byte[4]; extra[2] = (byte) 0; extra[3] = (byte) 0;
+					byte[] cacheBytes = new byte[4]; cacheBytes[2] = 0; cacheBytes[3] = 0;
 				
-					extra[0] = (byte) ( settings.NameCache & 0xFF );
-					extra[1] = (byte) ( settings.NameCache >> 8 );
-					oKey.SetValue( "NameCache", extra );
+					cacheBytes[0] = (byte) ( settings.NameCache & 0xFF );
+					cacheBytes[1] = (byte) ( settings.NameCache >> 8 );
+					oKey.SetValue( "NameCache", cacheBytes );
 					// The same bytes go to the template and to the live key, so the change takes
 					// effect without re-selecting the template.
-					kFs.SetValue( "NameCache", extra );
-					extra[0] = (byte) ( settings.PathCache & 0xFF );
-					extra[1] = (byte) ( settings.PathCache >> 8 );
-					oKey.SetValue( "PathCache", extra );
-					kFs.SetValue( "PathCache", extra );
+					kFs.SetValue( "NameCache", cacheBytes );
+					cacheBytes[0] = (byte) ( settings.PathCache & 0xFF );
+					cacheBytes[1] = (byte) ( settings.PathCache >> 8 );
+					oKey.SetValue( "PathCache", cacheBytes );
+					kFs.SetValue( "PathCache", cacheBytes );
 					oKey.Close();
 					kFs.Close();
 				}
@@ -666,14 +666,14 @@ namespace Cylerio.XMark.Tweaks
 					// system settings as they were.
 					try
 					{
-						RegistryKey oKey1 = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"System\CurrentControlSet\control\FileSystem", true );
+						RegistryKey kFs = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"System\CurrentControlSet\control\FileSystem", true );
 						oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"Software\Microsoft\Windows\CurrentVersion\FS Templates", true );
 						oKey.SetValue( "", "Server" );
 						oKey.Close();
 						oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"Software\Microsoft\Windows\CurrentVersion\FS Templates\Server" );
-						oKey1.SetValue( "NameCache", oKey.GetValue( "NameCache" ) );
-						oKey1.SetValue( "PathCache", oKey.GetValue( "PathCache" ) );
-						oKey1.Close();
+						kFs.SetValue( "NameCache", oKey.GetValue( "NameCache" ) );
+						kFs.SetValue( "PathCache", oKey.GetValue( "PathCache" ) );
+						kFs.Close();
 						oKey.Close();
 					}
 					catch (Exception)

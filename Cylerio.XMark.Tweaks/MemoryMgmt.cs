@@ -713,26 +713,26 @@ namespace Cylerio.XMark.Tweaks
 				// Only an exact 1 counts as enabled.
 				settings.ConservativeSwapfileUsage = Win32.GetPrivateProfileInt( "386Enh", "ConservativeSwapfileUsage", 0x00, sysdir + @"\SYSTEM.INI" ) == 1;
 				oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"Software\Microsoft\Windows\CurrentVersion\FS Templates" );
-				string tstr = (string) oKey.GetValue( "" );
+				string templateName = (string) oKey.GetValue( "" );
 				oKey.Close();
 				// NameCache and PathCache are read back only when the active template is the one
 				// that Apply writes. For any other template they stay at 0.
-				if( "XMark7".Equals( tstr ) )
+				if( "XMark7".Equals( templateName ) )
 				{
 					oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"Software\Microsoft\Windows\CurrentVersion\FS Templates\XMark7" );
-					byte[] tmpVal  = (byte[])oKey.GetValue( "NameCache" );
-					byte[] tmpVal1 = (byte[])oKey.GetValue( "PathCache" );
+					byte[] nameCacheBytes = (byte[])oKey.GetValue( "NameCache" );
+					byte[] pathCacheBytes = (byte[])oKey.GetValue( "PathCache" );
 					oKey.Close();
 					// Rebuilds the value from the low two bytes in the little-endian order Apply
 					// used. A0 0F gives 0x0FA0 = 4000.
-					int x1 = tmpVal[1];
-					int x0 = tmpVal[0];
-					x1 <<= 8;
-					settings.NameCache = x1 | x0;
-					x1 = tmpVal1[1];
-					x0 = tmpVal1[0];
-					x1 <<= 8;
-					settings.PathCache = x1 | x0;
+					int high = nameCacheBytes[1];
+					int low = nameCacheBytes[0];
+					high <<= 8;
+					settings.NameCache = high | low;
+					high = pathCacheBytes[1];
+					low = pathCacheBytes[0];
+					high <<= 8;
+					settings.PathCache = high | low;
 				}
 			}
 			else //NT

@@ -220,12 +220,12 @@ namespace Cylerio.XMark.Tweaks
 		{
 			outStream = "";
 			StringBuilder sb = new StringBuilder();
-			StringWriter sr = new StringWriter(sb);
+			StringWriter sw = new StringWriter(sb);
 			XmlSerializer xs = new XmlSerializer(typeof(Config));
-			xs.Serialize(sr, settings);
+			xs.Serialize(sw, settings);
 			// The StringWriter wrote into sb, so this returns the same builder.
-			sb = sr.GetStringBuilder();
-			sr.Close();
+			sb = sw.GetStringBuilder();
+			sw.Close();
 			outStream = sb.ToString();
 		}
 

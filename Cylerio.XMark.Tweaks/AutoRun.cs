@@ -211,11 +211,11 @@ namespace Cylerio.XMark.Tweaks
 		{
 			outStream = "";
 			StringBuilder sb = new StringBuilder();
-			StringWriter sr = new StringWriter(sb);
+			StringWriter sw = new StringWriter(sb);
 			XmlSerializer xs = new XmlSerializer(typeof(Config));
-			xs.Serialize(sr, settings);
-			sb = sr.GetStringBuilder();
-			sr.Close();
+			xs.Serialize(sw, settings);
+			sb = sw.GetStringBuilder();
+			sw.Close();
 			outStream = sb.ToString();
 		}
 

@@ -65,9 +65,7 @@ namespace Cylerio.XMark.Tweaks
 
 			public override StandardValuesCollection GetStandardValues(ITypeDescriptorContext context)
 			{
-				StandardValuesCollection retValue = new StandardValuesCollection(values );
-
-				return retValue;
+				return new StandardValuesCollection(values );
 			}
 
 			public override bool CanConvertFrom(ITypeDescriptorContext context, Type sourceType)
@@ -647,18 +645,18 @@ namespace Cylerio.XMark.Tweaks
 					// Each cache value is stored as a 4-byte little-endian binary value, with the
 					// two high bytes kept at zero. For example, 4000 = 0x0FA0 is stored as A0 0F
 					// 00 00. The setters cap both caches at 65535, so two bytes always hold them.
-					byte[] extra = new byte[4]; extra[2] = (byte) 0; extra[3] = (byte) 0;
+					byte[] cacheBytes = new byte[4]; cacheBytes[2] = 0; cacheBytes[3] = 0;
 				
-					extra[0] = (byte) ( settings.NameCache & 0xFF );
-					extra[1] = (byte) ( settings.NameCache >> 8 );
-					oKey.SetValue( "NameCache", extra );
+					cacheBytes[0] = (byte) ( settings.NameCache & 0xFF );
+					cacheBytes[1] = (byte) ( settings.NameCache >> 8 );
+					oKey.SetValue( "NameCache", cacheBytes );
 					// The same bytes go to the template and to the live key, so the change takes
 					// effect without re-selecting the template.
-					kFs.SetValue( "NameCache", extra );
-					extra[0] = (byte) ( settings.PathCache & 0xFF );
-					extra[1] = (byte) ( settings.PathCache >> 8 );
-					oKey.SetValue( "PathCache", extra );
-					kFs.SetValue( "PathCache", extra );
+					kFs.SetValue( "NameCache", cacheBytes );
+					cacheBytes[0] = (byte) ( settings.PathCache & 0xFF );
+					cacheBytes[1] = (byte) ( settings.PathCache >> 8 );
+					oKey.SetValue( "PathCache", cacheBytes );
+					kFs.SetValue( "PathCache", cacheBytes );
 					oKey.Close();
 					kFs.Close();
 				}
@@ -668,14 +666,14 @@ namespace Cylerio.XMark.Tweaks
 					// system settings as they were.
 					try
 					{
-						RegistryKey oKey1 = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"System\CurrentControlSet\control\FileSystem", true );
+						RegistryKey kFs = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"System\CurrentControlSet\control\FileSystem", true );
 						oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"Software\Microsoft\Windows\CurrentVersion\FS Templates", true );
 						oKey.SetValue( "", "Server" );
 						oKey.Close();
 						oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"Software\Microsoft\Windows\CurrentVersion\FS Templates\Server" );
-						oKey1.SetValue( "NameCache", oKey.GetValue( "NameCache" ) );
-						oKey1.SetValue( "PathCache", oKey.GetValue( "PathCache" ) );
-						oKey1.Close();
+						kFs.SetValue( "NameCache", oKey.GetValue( "NameCache" ) );
+						kFs.SetValue( "PathCache", oKey.GetValue( "PathCache" ) );
+						kFs.Close();
 						oKey.Close();
 					}
 					catch (Exception)
@@ -715,26 +713,26 @@ namespace Cylerio.XMark.Tweaks
 				// Only an exact 1 counts as enabled.
 				settings.ConservativeSwapfileUsage = Win32.GetPrivateProfileInt( "386Enh", "ConservativeSwapfileUsage", 0x00, sysdir + @"\SYSTEM.INI" ) == 1;
 				oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"Software\Microsoft\Windows\CurrentVersion\FS Templates" );
-				string tstr = (string) oKey.GetValue( "" );
+				string templateName = (string) oKey.GetValue( "" );
 				oKey.Close();
 				// NameCache and PathCache are read back only when the active template is the one
 				// that Apply writes. For any other template they stay at 0.
-				if( "XMark7".Equals( tstr ) )
+				if( "XMark7".Equals( templateName ) )
 				{
 					oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( @"Software\Microsoft\Windows\CurrentVersion\FS Templates\XMark7" );
-					byte[] tmpVal  = (byte[])oKey.GetValue( "NameCache" );
-					byte[] tmpVal1 = (byte[])oKey.GetValue( "PathCache" );
+					byte[] nameCacheBytes = (byte[])oKey.GetValue( "NameCache" );
+					byte[] pathCacheBytes = (byte[])oKey.GetValue( "PathCache" );
 					oKey.Close();
 					// Rebuilds the value from the low two bytes in the little-endian order Apply
 					// used. A0 0F gives 0x0FA0 = 4000.
-					int x1 = tmpVal[1];
-					int x0 = tmpVal[0];
-					x1 <<= 8;
-					settings.NameCache = x1 | x0;
-					x1 = tmpVal1[1];
-					x0 = tmpVal1[0];
-					x1 <<= 8;
-					settings.PathCache = x1 | x0;
+					int high = nameCacheBytes[1];
+					int low = nameCacheBytes[0];
+					high <<= 8;
+					settings.NameCache = high | low;
+					high = pathCacheBytes[1];
+					low = pathCacheBytes[0];
+					high <<= 8;
+					settings.PathCache = high | low;
 				}
 			}
 			else //NT

@@ -149,16 +149,16 @@ namespace Cylerio.XMark.Tweaks {
 		/// otherwise the list holds only what was deserialized or edited.
 		/// </summary>
 		public void Apply() {
-			RegistryKey regCU;
+			RegistryKey key;
 
 			// The shutdown timeout is written only on NT-family platforms; elsewhere only the Run
 			// keys change.
 			if (System.Environment.OSVersion.Platform.Equals(PlatformID.Win32NT)) {
-				regCU = Registry.LocalMachine.OpenSubKey("System\\CurrentControlSet\\Control", true);
+				key = Registry.LocalMachine.OpenSubKey("System\\CurrentControlSet\\Control", true);
 				// Stored as a string value. Load reads it back through ToString and int.Parse, so
 				// string and DWORD data both parse.
-				regCU.SetValue("WaitToKillServiceTimeout", settings.WaitToKillServiceTimeout.ToString());
-				regCU.Close();			
+				key.SetValue("WaitToKillServiceTimeout", settings.WaitToKillServiceTimeout.ToString());
+				key.Close();			
 			}
 
 			// Deleting before recreating is what drops entries the user removed from the list.
@@ -192,24 +192,24 @@ namespace Cylerio.XMark.Tweaks {
 			foreach (StartupProgram sp in settings.StartupPrograms) {
 				if (sp.Key == RegKey.System) {
 					if (sp.Enabled) {
-						regCU = Registry.LocalMachine.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
+						key = Registry.LocalMachine.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
 					} else {
-						regCU = Registry.LocalMachine.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
+						key = Registry.LocalMachine.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
 					}
 				} else {
 					if (sp.Enabled) {
-						regCU = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
+						key = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
 					} else {
-						regCU = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
+						key = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
 					}
 				}
 
 				
 				// Value names are unique within a key. Two programs with the same name, key and
 				// state leave only the last one written.
-				regCU.SetValue(sp.Name, sp.Path);
+				key.SetValue(sp.Name, sp.Path);
 
-				regCU.Close();
+				key.Close();
 			}
 
 		}
@@ -221,93 +221,85 @@ namespace Cylerio.XMark.Tweaks {
 		/// </summary>
 		public void Load() {
 			settings = new Config();
-			RegistryKey regCU;
+			RegistryKey key;
 
 			// load startup programs
 			try {
 				// OpenSubKey returns null for a missing key. The catch below absorbs the resulting
 				// exception and keeps whatever was added before it.
-				regCU = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
-				foreach(string name in regCU.GetValueNames()) {
-					string path; 
+				key = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
+				foreach(string name in key.GetValueNames()) {
+					StartupProgram sp = new StartupProgram();
+					sp.Name = name;
+					sp.Key = RegKey.System;
 					// Data of any registry type is taken as its ToString text (empty when it comes
 					// back null), and Apply writes it back as a string.
-					path = Convert.ToString(regCU.GetValue(name));
-					StartupProgram sp = new StartupProgram();
-					sp.Name = name;
-					sp.Key = RegKey.System;
-					sp.Path = path;
+					sp.Path = Convert.ToString(key.GetValue(name));
 					sp.Enabled = true;
 					settings.StartupPrograms.Add(sp);
 				}
-				regCU.Close();
+				key.Close();
 			} catch (Exception) {
 				// the 'Run' key doesn't exist, which is okay
 			}
 
 			try {
-				regCU = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
-				foreach(string name in regCU.GetValueNames()) {
-					string path; 
-					path = Convert.ToString(regCU.GetValue(name));
+				key = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
+				foreach(string name in key.GetValueNames()) {
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.System;
-					sp.Path = path;
+					sp.Path = Convert.ToString(key.GetValue(name));
 					sp.Enabled = false;
 					settings.StartupPrograms.Add(sp);
 				}
-				regCU.Close();
+				key.Close();
 			} catch (Exception) {
 				// the 'Run' key doesn't exist, which is okay
 			}
 
 			try {
-				regCU = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
-				foreach(string name in regCU.GetValueNames()) {
-					string path; 
-					path = Convert.ToString(regCU.GetValue(name));
+				key = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run");
+				foreach(string name in key.GetValueNames()) {
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.User;
-					sp.Path = path;
+					sp.Path = Convert.ToString(key.GetValue(name));
 					sp.Enabled = true;
 					settings.StartupPrograms.Add(sp);
 				}
-				regCU.Close();
+				key.Close();
 			} catch (Exception) {
 				// the 'Run' key doesn't exist, which is okay
 			}
 
 			try {
-				regCU = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
-				foreach(string name in regCU.GetValueNames()) {
-					string path; 
-					path = Convert.ToString(regCU.GetValue(name));
+				key = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Run_Disabled");
+				foreach(string name in key.GetValueNames()) {
 					StartupProgram sp = new StartupProgram();
 					sp.Name = name;
 					sp.Key = RegKey.User;
-					sp.Path = path;
+					sp.Path = Convert.ToString(key.GetValue(name));
 					sp.Enabled = false;
 					settings.StartupPrograms.Add(sp);
 				}
-				regCU.Close();
+				key.Close();
 			} catch (Exception) {
 				// the 'Run' key doesn't exist, which is okay
 			}
 
 			// load shutdown config
 			if (System.Environment.OSVersion.Platform.Equals(PlatformID.Win32NT)) {
-				regCU = Registry.LocalMachine.OpenSubKey("System\\CurrentControlSet\\Control");
+				key = Registry.LocalMachine.OpenSubKey("System\\CurrentControlSet\\Control");
 				
 				// A missing or non-numeric value keeps the 20000 ms default.
 				try {
-					settings.WaitToKillServiceTimeout = int.Parse(regCU.GetValue("WaitToKillServiceTimeout").ToString());
+					settings.WaitToKillServiceTimeout = int.Parse(key.GetValue("WaitToKillServiceTimeout").ToString());
 				} catch (Exception) {
 					
 				}
 
-				regCU.Close();
+				key.Close();
 			}
 
 			
@@ -562,17 +554,17 @@ namespace Cylerio.XMark.Tweaks {
 			/// a.exe, Enabled · B, User, b.exe, Disabled".
 			/// </summary>
 			public override string ToString() {
-				string str = "";
+				string summary = "";
 				foreach (StartupProgram sp in this) {
-					if (str.Length > 0) {
-						str += " · ";
+					if (summary.Length > 0) {
+						summary += " · ";
 					}
-					str += sp.Name + ", ";
-					str += sp.Key.ToString() + ", ";
-					str += sp.Path + ", ";
-					str += sp.Enabled ? "Enabled" : "Disabled";
+					summary += sp.Name + ", ";
+					summary += sp.Key.ToString() + ", ";
+					summary += sp.Path + ", ";
+					summary += sp.Enabled ? "Enabled" : "Disabled";
 				}
-				return str;
+				return summary;
 			}
 			
 			public void CopyTo(Array array, int index) {
@@ -601,7 +593,6 @@ namespace Cylerio.XMark.Tweaks {
 			}
 
 			public void RemoveAt(int index) {
-				StartupProgram item = (StartupProgram) List[index];
 				this.List.RemoveAt(index);
 				this.RaiseChanged();
 			}
@@ -641,15 +632,15 @@ namespace Cylerio.XMark.Tweaks {
 			/// The add and remove accessors lock this instance, which is also what SyncRoot
 			/// returns.
 			/// </summary>
-			EventHandler c;
+			EventHandler changed;
 			public event EventHandler Changed {
 				[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
 				add {
-					c += value;
+					changed += value;
 				}
 				[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
 				remove {
-					c -= value;
+					changed -= value;
 				}
 			}
 
@@ -657,8 +648,8 @@ namespace Cylerio.XMark.Tweaks {
 			/// Handlers receive null EventArgs.
 			/// </summary>
 			public void RaiseChanged() {
-				if (c != null) {
-					c(this, null);
+				if (changed != null) {
+					changed(this, null);
 				}
 			}
 
@@ -742,23 +733,23 @@ namespace Cylerio.XMark.Tweaks {
 					edSvc = (IWindowsFormsEditorService) provider.GetService(typeof(IWindowsFormsEditorService));
 					if(edSvc != null) {
 						//Don't modify the original collection, because if it was canceled, then the original collection gets modified anyway
-						StartupPrograms start = new StartupPrograms();
-						start.Value = new StartupProgramCollection();
-						foreach (StartupProgram st in (StartupProgramCollection) value) {
+						StartupPrograms dialog = new StartupPrograms();
+						dialog.Value = new StartupProgramCollection();
+						foreach (StartupProgram program in (StartupProgramCollection) value) {
 							// Copying through the setters raises each ShouldSerialize flag only
 							// where the source differs from the defaults.
-							StartupProgram cst = new StartupProgram();
-							cst.Enabled = st.Enabled;
-							cst.Key = st.Key;
-							cst.Name = st.Name;
-							cst.Path = st.Path;
-							start.Value.Add(cst);
+							StartupProgram copy = new StartupProgram();
+							copy.Enabled = program.Enabled;
+							copy.Key = program.Key;
+							copy.Name = program.Name;
+							copy.Path = program.Path;
+							dialog.Value.Add(copy);
 						}
 
-						if (edSvc.ShowDialog(start) == DialogResult.OK) {
-							value = start.Value;
+						if (edSvc.ShowDialog(dialog) == DialogResult.OK) {
+							value = dialog.Value;
 						}
-						start.Dispose();
+						dialog.Dispose();
 					}
 				}
 
@@ -991,11 +982,11 @@ namespace Cylerio.XMark.Tweaks {
 			this.propertyGrid1.SelectedObject = null;
 			if (this.listView1.SelectedIndices != null && this.listView1.SelectedIndices.Count > 0) {
 				this.xpButton2.Enabled = true;
-				object[] arr = new object[this.listView1.SelectedIndices.Count];
+				object[] selection = new object[this.listView1.SelectedIndices.Count];
 				for (int i=0; i < this.listView1.SelectedIndices.Count; i++) {
-					arr[i] = this.listView1.SelectedItems[i].Tag;
+					selection[i] = this.listView1.SelectedItems[i].Tag;
 				}
-				this.propertyGrid1.SelectedObjects = arr;
+				this.propertyGrid1.SelectedObjects = selection;
 			}
 		}
 

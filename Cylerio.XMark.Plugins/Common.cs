@@ -20,9 +20,9 @@ namespace Cylerio.XMark.Plugins
     [Serializable]
     public class TuneUpError
     {
-        private string error;
+        private string message;
 
-        private string plugin;
+        private string tuneUpPath;
 
         private string fix;
 
@@ -34,27 +34,26 @@ namespace Cylerio.XMark.Plugins
         {
             get
             {
-                return error;
+                return message;
             }
             set
             {
-                error = value;
+                message = value;
             }
         }
 
         /// <summary>
-        /// Backed by the field named plugin, so this holds whatever path string the caller passes
-        /// to the constructor's plugin argument.
+        /// The tweak the error belongs to, as "Category/Name".
         /// </summary>
         public string TuneUpPath
         {
             get
             {
-                return plugin;
+                return tuneUpPath;
             }
             set
             {
-                plugin = value;
+                tuneUpPath = value;
             }
         }
 
@@ -94,10 +93,10 @@ namespace Cylerio.XMark.Plugins
             }
         }
 
-        public TuneUpError(string error, string plugin, string fix, DateTime when, bool critical)
+        public TuneUpError(string message, string tuneUpPath, string fix, DateTime when, bool critical)
         {
-            this.error = error;
-            this.plugin = plugin;
+            this.message = message;
+            this.tuneUpPath = tuneUpPath;
             this.fix = fix;
             this.when = when;
             this.critical = critical;

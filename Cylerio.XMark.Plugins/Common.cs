@@ -141,8 +141,7 @@ namespace Cylerio.XMark.Plugins
         /// </summary>
         public void AddRange(TuneUpError[] items)
         {
-            TuneUpError[] array = items;
-            foreach (TuneUpError value in array)
+            foreach (TuneUpError value in items)
             {
                 List.Add(value);
             }
@@ -321,8 +320,7 @@ namespace Cylerio.XMark.Plugins
 
         public void AddRange(Preset[] items)
         {
-            Preset[] array = items;
-            foreach (Preset value in array)
+            foreach (Preset value in items)
             {
                 List.Add(value);
             }
@@ -482,8 +480,7 @@ namespace Cylerio.XMark.Plugins
 
         public void AddRange(Backup[] items)
         {
-            Backup[] array = items;
-            foreach (Backup value in array)
+            foreach (Backup value in items)
             {
                 List.Add(value);
             }

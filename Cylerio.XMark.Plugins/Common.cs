@@ -647,16 +647,14 @@ namespace Cylerio.XMark.Plugins
         /// </summary>
         public static int ScaleX(int value)
         {
-            float scaled = value;
-            using (Graphics g = Graphics.FromHwnd(((Control)MainForm.GetFormObject()).Handle))
-                return (int)(scaled * (g.DpiX / 96f));
+            using (Graphics g = Graphics.FromHwnd(MainForm.GetFormObject().Handle))
+                return (int)(value * (g.DpiX / 96f));
         }
 
         public static int ScaleY(int value)
         {
-            float scaled = value;
-            using (Graphics g = Graphics.FromHwnd(((Control)MainForm.GetFormObject()).Handle))
-                return (int)(scaled * (g.DpiY / 96f));
+            using (Graphics g = Graphics.FromHwnd(MainForm.GetFormObject().Handle))
+                return (int)(value * (g.DpiY / 96f));
         }
 
         /// <summary>
@@ -675,11 +673,9 @@ namespace Cylerio.XMark.Plugins
                         {
                             child.Top += delta;
                         }
-                        continue;
                     }
                     catch (Exception)
                     {
-                        continue;
                     }
                 }
             }
@@ -709,7 +705,7 @@ namespace Cylerio.XMark.Plugins
                     if (firstGroup.Controls.Count > 1)
                     {
                         MoveChildren(-(linkHeight + spacing), firstGroup);
-                        ((Control)firstGroup).Height -= linkHeight + spacing;
+                        firstGroup.Height -= linkHeight + spacing;
                         int groupIndex = 1;
                         XPTaskPaneGroup nextGroup = null;
                         // Walks groups 1, 2, ... until GetTaskPaneGroup returns null, moving each
@@ -719,7 +715,7 @@ namespace Cylerio.XMark.Plugins
                             nextGroup = (XPTaskPaneGroup)mainForm.GetTaskPaneGroup(taskPane, groupIndex);
                             if (nextGroup != null)
                             {
-                                ((Control)nextGroup).Top -= linkHeight + spacing;
+                                nextGroup.Top -= linkHeight + spacing;
                             }
                             groupIndex++;
                         }
@@ -728,17 +724,17 @@ namespace Cylerio.XMark.Plugins
                 }
                 if (mnuitem != null)
                 {
-                    ((Menu)((Menu)mainForm.GetMainMenu()).MenuItems[0]).MenuItems.Remove(mnuitem);
+                    mainForm.GetMainMenu().MenuItems[0].MenuItems.Remove(mnuitem);
                 }
                 // AttachTo leaves the grplink out of a full wizard box; then nothing moves here.
-                if (grplink != null && mainForm.GetWizards().Controls.Contains((Control)grplink))
+                if (grplink != null && mainForm.GetWizards().Controls.Contains(grplink))
                 {
                     GroupBox wizards = mainForm.GetWizards();
                     // Failures while removing from the wizard box are swallowed so the menu and
                     // task-pane changes already made still stand.
                     try
                     {
-                        ((Control)wizards).Controls.Remove((Control)grplink);
+                        wizards.Controls.Remove(grplink);
                         MoveChildren(-(linkHeight + spacing), wizards);
                     }
                     catch (Exception)
@@ -768,14 +764,14 @@ namespace Cylerio.XMark.Plugins
                 XPTaskPaneGroup firstGroup = (XPTaskPaneGroup)mainForm.GetTaskPaneGroup(taskPane, 0);
                 if (link != null)
                 {
-                    ((Control)link).Location = new Point(margin, top + spacing);
-                    ((Control)link).Size = new Size(((Control)firstGroup).Width - margin * 2, linkHeight);
+                    link.Location = new Point(margin, top + spacing);
+                    link.Size = new Size(firstGroup.Width - margin * 2, linkHeight);
                     // The header counts as a child, so with no other rows nothing needs moving;
                     // the shift runs before the add so the new link is not moved itself.
                     if (firstGroup.Controls.Count > 1)
                     {
                         MoveChildren(linkHeight + spacing, firstGroup);
-                        ((Control)firstGroup).Height += linkHeight + spacing;
+                        firstGroup.Height += linkHeight + spacing;
                         int groupIndex = 1;
                         XPTaskPaneGroup nextGroup = null;
                         do
@@ -783,18 +779,18 @@ namespace Cylerio.XMark.Plugins
                             nextGroup = (XPTaskPaneGroup)mainForm.GetTaskPaneGroup(taskPane, groupIndex);
                             if (nextGroup != null)
                             {
-                                ((Control)nextGroup).Top += linkHeight + spacing;
+                                nextGroup.Top += linkHeight + spacing;
                             }
                             groupIndex++;
                         }
                         while (nextGroup != null);
                     }
-                    ((Control)link).Anchor = AnchorStyles.Left | AnchorStyles.Top | AnchorStyles.Right;
-                    firstGroup.Controls.Add((Control)link);
+                    link.Anchor = AnchorStyles.Left | AnchorStyles.Top | AnchorStyles.Right;
+                    firstGroup.Controls.Add(link);
                 }
                 if (mnuitem != null)
                 {
-                    ((Menu)((Menu)mainForm.GetMainMenu()).MenuItems[0]).MenuItems.Add(0, mnuitem);
+                    mainForm.GetMainMenu().MenuItems[0].MenuItems.Add(0, mnuitem);
                 }
                 GroupBox wizards = mainForm.GetWizards();
                 // The wizard box takes a new link only while it holds fewer than three controls;
@@ -803,18 +799,18 @@ namespace Cylerio.XMark.Plugins
                 {
                     if (grplink != null)
                     {
-                        ((Control)grplink).Location = new Point(margin, top);
-                        ((Control)grplink).Size = new Size(((Control)wizards).Width - margin * 2, linkHeight);
+                        grplink.Location = new Point(margin, top);
+                        grplink.Size = new Size(wizards.Width - margin * 2, linkHeight);
                         // Existing children move down before the new link is added at the top row,
                         // so it keeps its position.
                         MoveChildren(linkHeight + spacing, wizards);
-                        ((Control)grplink).Anchor = AnchorStyles.Left | AnchorStyles.Top | AnchorStyles.Right;
-                        wizards.Controls.Add((Control)grplink);
+                        grplink.Anchor = AnchorStyles.Left | AnchorStyles.Top | AnchorStyles.Right;
+                        wizards.Controls.Add(grplink);
                     }
                 }
                 // Re-applies scaling from the form font after the layout change so newly added
                 // controls match.
-                MainForm.Scale(((Control)MainForm.GetFormObject()).Font, Control.DefaultFont);
+                MainForm.Scale(MainForm.GetFormObject().Font, Control.DefaultFont);
             }
             catch (Exception e)
             {

@@ -90,9 +90,9 @@ namespace Cylerio.XMark.Plugins
                         {
                             // Each check guards the next lookup, because indexing a missing
                             // property or qualifier throws.
-                            if (mc != null && ((ManagementBaseObject)(object)mc).Properties != null && ((ManagementBaseObject)(object)mc).Properties.Count > 0 && PContains(((ManagementBaseObject)(object)mc).Properties, property.Name) && ((ManagementBaseObject)(object)mc).Properties[property.Name].Qualifiers != null && ((ManagementBaseObject)(object)mc).Properties[property.Name].Qualifiers.Count > 0 && QContains(((ManagementBaseObject)(object)mc).Properties[property.Name].Qualifiers, "Description") && ((ManagementBaseObject)(object)mc).Properties[property.Name].Qualifiers["Description"].Value != null)
+                            if (mc != null && mc.Properties != null && mc.Properties.Count > 0 && PContains(mc.Properties, property.Name) && mc.Properties[property.Name].Qualifiers != null && mc.Properties[property.Name].Qualifiers.Count > 0 && QContains(mc.Properties[property.Name].Qualifiers, "Description") && mc.Properties[property.Name].Qualifiers["Description"].Value != null)
                             {
-                                descriptions.Add(((ManagementBaseObject)(object)mc).Properties[property.Name].Qualifiers["Description"].Value.ToString());
+                                descriptions.Add(mc.Properties[property.Name].Qualifiers["Description"].Value.ToString());
                             }
                             else
                             {
@@ -180,7 +180,7 @@ namespace Cylerio.XMark.Plugins
                 try
                 {
                     // Any missing qualifier raises an exception that yields an empty string.
-                    return ((ManagementBaseObject)(object)mc).Qualifiers["Description"].Value.ToString().Replace("Win32_", "");
+                    return mc.Qualifiers["Description"].Value.ToString().Replace("Win32_", "");
                 }
                 catch (Exception)
                 {
@@ -239,15 +239,14 @@ namespace Cylerio.XMark.Plugins
             {
                 try
                 {
-                    string path = className;
                     ManagementNamedValueCollection managementNamedValueCollection = new ManagementNamedValueCollection();
                     managementNamedValueCollection.Add("LocalOnly", false);
                     managementNamedValueCollection.Add("IncludeQualifiers", true);
                     managementNamedValueCollection.Add("ExcludeSystemProperties", false);
                     managementNamedValueCollection.Add("IncludeClassOrigin", true);
                     ObjectGetOptions options = new ObjectGetOptions(managementNamedValueCollection, new TimeSpan(0, 0, 0, 30), true);
-                    using (ManagementClass descClass = new ManagementClass(path, options))
-                        description = ((ManagementBaseObject)(object)descClass).Qualifiers["Description"].Value.ToString().Replace("Win32_", "");
+                    using (ManagementClass descClass = new ManagementClass(className, options))
+                        description = descClass.Qualifiers["Description"].Value.ToString().Replace("Win32_", "");
                 }
                 catch (Exception)
                 {
@@ -265,7 +264,7 @@ namespace Cylerio.XMark.Plugins
             // released only when reloading.
             if (mc != null)
             {
-                ((Component)(object)mc).Dispose();
+                ((Component)mc).Dispose();
                 mc = null;
             }
             instances = new ArrayList();

@@ -32,7 +32,7 @@ namespace Cylerio.XMark.Plugins
 
         internal string keyField = null;
 
-        private bool PContains(PropertyDataCollection pdc, string name)
+        private bool ContainsProperty(PropertyDataCollection pdc, string name)
         {
             foreach (PropertyData item in pdc)
             {
@@ -44,7 +44,7 @@ namespace Cylerio.XMark.Plugins
             return false;
         }
 
-        private bool QContains(QualifierDataCollection qdc, string name)
+        private bool ContainsQualifier(QualifierDataCollection qdc, string name)
         {
             foreach (QualifierData item in qdc)
             {
@@ -90,7 +90,7 @@ namespace Cylerio.XMark.Plugins
                         {
                             // Each check guards the next lookup, because indexing a missing
                             // property or qualifier throws.
-                            if (mc != null && mc.Properties != null && mc.Properties.Count > 0 && PContains(mc.Properties, property.Name) && mc.Properties[property.Name].Qualifiers != null && mc.Properties[property.Name].Qualifiers.Count > 0 && QContains(mc.Properties[property.Name].Qualifiers, "Description") && mc.Properties[property.Name].Qualifiers["Description"].Value != null)
+                            if (mc != null && mc.Properties != null && mc.Properties.Count > 0 && ContainsProperty(mc.Properties, property.Name) && mc.Properties[property.Name].Qualifiers != null && mc.Properties[property.Name].Qualifiers.Count > 0 && ContainsQualifier(mc.Properties[property.Name].Qualifiers, "Description") && mc.Properties[property.Name].Qualifiers["Description"].Value != null)
                             {
                                 descriptions.Add(mc.Properties[property.Name].Qualifiers["Description"].Value.ToString());
                             }
@@ -125,9 +125,9 @@ namespace Cylerio.XMark.Plugins
             }
             propertyArray = new string[properties.Count];
             int index = 0;
-            foreach (string property2 in properties)
+            foreach (string name in properties)
             {
-                propertyArray[index] = property2;
+                propertyArray[index] = name;
                 index++;
             }
         }
@@ -239,12 +239,12 @@ namespace Cylerio.XMark.Plugins
             {
                 try
                 {
-                    ManagementNamedValueCollection managementNamedValueCollection = new ManagementNamedValueCollection();
-                    managementNamedValueCollection.Add("LocalOnly", false);
-                    managementNamedValueCollection.Add("IncludeQualifiers", true);
-                    managementNamedValueCollection.Add("ExcludeSystemProperties", false);
-                    managementNamedValueCollection.Add("IncludeClassOrigin", true);
-                    ObjectGetOptions options = new ObjectGetOptions(managementNamedValueCollection, new TimeSpan(0, 0, 0, 30), true);
+                    ManagementNamedValueCollection context = new ManagementNamedValueCollection();
+                    context.Add("LocalOnly", false);
+                    context.Add("IncludeQualifiers", true);
+                    context.Add("ExcludeSystemProperties", false);
+                    context.Add("IncludeClassOrigin", true);
+                    ObjectGetOptions options = new ObjectGetOptions(context, new TimeSpan(0, 0, 0, 30), true);
                     using (ManagementClass descClass = new ManagementClass(className, options))
                         description = descClass.Qualifiers["Description"].Value.ToString().Replace("Win32_", "");
                 }
@@ -268,12 +268,12 @@ namespace Cylerio.XMark.Plugins
                 mc = null;
             }
             instances = new ArrayList();
-            ManagementNamedValueCollection managementNamedValueCollection = new ManagementNamedValueCollection();
-            managementNamedValueCollection.Add("LocalOnly", false);
-            managementNamedValueCollection.Add("IncludeQualifiers", true);
-            managementNamedValueCollection.Add("ExcludeSystemProperties", false);
-            managementNamedValueCollection.Add("IncludeClassOrigin", true);
-            ObjectGetOptions options = new ObjectGetOptions(managementNamedValueCollection, new TimeSpan(0, 0, 0, 30), true);
+            ManagementNamedValueCollection context = new ManagementNamedValueCollection();
+            context.Add("LocalOnly", false);
+            context.Add("IncludeQualifiers", true);
+            context.Add("ExcludeSystemProperties", false);
+            context.Add("IncludeClassOrigin", true);
+            ObjectGetOptions options = new ObjectGetOptions(context, new TimeSpan(0, 0, 0, 30), true);
             EnumerationOptions enumOptions = new EnumerationOptions();
             try
             {

@@ -283,29 +283,25 @@ namespace Cylerio.XMark.Plugins
                 {
                     // Amended qualifiers are requested so descriptions for properties are
                     // available to LoadProperties.
-                    using (ManagementObjectCollection.ManagementObjectEnumerator managementObjectEnumerator = mc.GetInstances(enumOptions).GetEnumerator())
+                    foreach (ManagementObject managementObject in mc.GetInstances(enumOptions))
                     {
-                        while (managementObjectEnumerator.MoveNext())
+                        if (managementObject == null)
                         {
-                            ManagementObject managementObject = (ManagementObject)managementObjectEnumerator.Current;
-                            if (managementObject == null)
-                            {
-                                continue;
-                            }
-                            // An object whose properties cannot load is left out so one bad
-                            // instance does not stop the rest.
-                            try
-                            {
-                                WMIInstance instance = new WMIInstance();
-                                instance.mc = mc;
-                                instance.mo = managementObject;
-                                instance.keyField = keyField;
-                                instance.LoadProperties();
-                                instances.Add(instance);
-                            }
-                            catch (Exception)
-                            {
-                            }
+                            continue;
+                        }
+                        // An object whose properties cannot load is left out so one bad
+                        // instance does not stop the rest.
+                        try
+                        {
+                            WMIInstance instance = new WMIInstance();
+                            instance.mc = mc;
+                            instance.mo = managementObject;
+                            instance.keyField = keyField;
+                            instance.LoadProperties();
+                            instances.Add(instance);
+                        }
+                        catch (Exception)
+                        {
                         }
                     }
                 }

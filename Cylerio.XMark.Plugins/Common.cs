@@ -1,13 +1,8 @@
 using System;
 using System.Collections;
 using System.Drawing;
-using System.IO.Compression;
-using System.Runtime.CompilerServices;
 using System.Windows.Forms;
-using System.Xml.Serialization;
-using Cylerio.NETXP;
 using Cylerio.NETXP.Controls;
-using Cylerio.NETXP.Utility;
 using Cylerio.Support.Web;
 using Cylerio.Support.WinForms;
 

@@ -1,14 +1,8 @@
-using Cylerio.NETXP;
-using Cylerio.NETXP.Utility;
 using System;
 using System.Collections;
 using System.Collections.Specialized;
 using System.ComponentModel;
-using System.IO;
 using System.Management;
-using System.Runtime.CompilerServices;
-using System.Windows.Forms;
-using System.Xml.Serialization;
 
 namespace Cylerio.XMark.Plugins
 {

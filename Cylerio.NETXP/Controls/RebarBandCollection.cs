@@ -118,8 +118,7 @@ namespace Cylerio.NETXP.Controls
 		/// </summary>
 		public int Add(RebarBand item)
 		{
-			int val = List.Add(item);
-			return val;
+			return List.Add(item);
 		}
 
 		/// <summary>

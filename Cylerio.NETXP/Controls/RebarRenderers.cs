@@ -75,39 +75,39 @@ namespace Cylerio.NETXP.Controls
 			/// </summary>
 			void DrawChevronGlyph(Graphics g, Point offset, Color color, bool vertical)
 			{
-				Pen penBlue = new Pen(color);
+				Pen pen = new Pen(color);
 
 				if (!vertical)
 				{
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X+1, offset.Y, offset.X + 1 +2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X+1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X+1, offset.Y, offset.X + 1 +2, offset.Y + 2);
+					g.DrawLine(pen, offset.X+1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
 
 					// offset is a struct copy, so moving it here does not affect the caller's
 					// point.
 					offset.X += 4;
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X + 1, offset.Y, offset.X + 1 + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X + 1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 1, offset.Y, offset.X + 1 + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
 				}
 				else
 				{
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X+4, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X+4, offset.Y, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X, offset.Y+1, offset.X + 2, offset.Y + 1 + 2);
-					g.DrawLine(penBlue, offset.X + 4, offset.Y+1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X, offset.Y+1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X + 4, offset.Y+1, offset.X + 2, offset.Y + 1 + 2);
 
 					offset.Y += 4;
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X + 4, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 4, offset.Y, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
-					g.DrawLine(penBlue, offset.X + 4, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X + 4, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
 				}
 			}
 
@@ -257,37 +257,37 @@ namespace Cylerio.NETXP.Controls
 
 			void DrawChevronGlyph(Graphics g, Point offset, Color color, bool vertical)
 			{
-				Pen penBlue = new Pen(color);
+				Pen pen = new Pen(color);
 
 				if (!vertical)
 				{
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X + 1, offset.Y, offset.X + 1 + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X + 1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 1, offset.Y, offset.X + 1 + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
 
 					offset.X += 4;
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X + 1, offset.Y, offset.X + 1 + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X + 1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 1, offset.Y, offset.X + 1 + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
 				}
 				else
 				{
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X + 4, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 4, offset.Y, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
-					g.DrawLine(penBlue, offset.X + 4, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X + 4, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
 
 					offset.Y += 4;
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X + 4, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 4, offset.Y, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
-					g.DrawLine(penBlue, offset.X + 4, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X + 4, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
 				}
 			}
 
@@ -393,37 +393,37 @@ namespace Cylerio.NETXP.Controls
 
 			void DrawChevronGlyph(Graphics g, Point offset, Color color, bool vertical)
 			{
-				Pen penBlue = new Pen(color);
+				Pen pen = new Pen(color);
 
 				if (!vertical)
 				{
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X + 1, offset.Y, offset.X + 1 + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X + 1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 1, offset.Y, offset.X + 1 + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
 
 					offset.X += 4;
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y + 4, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X + 1, offset.Y, offset.X + 1 + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X + 1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 1, offset.Y, offset.X + 1 + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 1, offset.Y + 4, offset.X + 1 + 2, offset.Y + 2);
 				}
 				else
 				{
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X + 4, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 4, offset.Y, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
-					g.DrawLine(penBlue, offset.X + 4, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X + 4, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
 
 					offset.Y += 4;
-					g.DrawLine(penBlue, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
-					g.DrawLine(penBlue, offset.X + 4, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X, offset.Y, offset.X + 2, offset.Y + 2);
+					g.DrawLine(pen, offset.X + 4, offset.Y, offset.X + 2, offset.Y + 2);
 
-					g.DrawLine(penBlue, offset.X, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
-					g.DrawLine(penBlue, offset.X + 4, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
+					g.DrawLine(pen, offset.X + 4, offset.Y + 1, offset.X + 2, offset.Y + 1 + 2);
 				}
 			}
 

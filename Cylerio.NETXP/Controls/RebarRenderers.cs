@@ -33,14 +33,14 @@ namespace Cylerio.NETXP.Controls
 				{
 					IntPtr hdc = g.GetHdc();
 					IntPtr theme = Win32.OpenThemeData(IntPtr.Zero, "REBAR");
-					Win32.RECT r2 = new Win32.RECT();
-					r2.top = 0; r2.bottom = rect.Height;
-					r2.left = 0; r2.right = rect.Width;
+					Win32.RECT bounds = new Win32.RECT();
+					bounds.top = 0; bounds.bottom = rect.Height;
+					bounds.left = 0; bounds.right = rect.Width;
 
 					// The rectangle is built from origin 0,0 with only the width and height, so
 					// the theme part always fills from the device context's top-left corner
 					// whatever rect's location is.
-					Win32.DrawThemeBackground(theme, hdc, 0, 0, ref r2, ref r2);
+					Win32.DrawThemeBackground(theme, hdc, 0, 0, ref bounds, ref bounds);
 					// The theme handle and the HDC are opened and released on every call.
 					// ReleaseHdc must come before any further GDI+ drawing on g.
 					Win32.CloseThemeData(theme);
@@ -299,11 +299,11 @@ namespace Cylerio.NETXP.Controls
 				// covers width+1 pixels.
 				if ((itemState & DrawItemState.HotLight) != 0)
 				{
-					LinearGradientBrush b1 = new LinearGradientBrush(r,
+					LinearGradientBrush brush = new LinearGradientBrush(r,
 						ColorTable.Dynamic.ToolbarButtonHoverGradientStart, 
 						ColorTable.Dynamic.ToolbarButtonHoverGradientEnd, 90, false);
 
-					g.FillRectangle(b1, r.Left, r.Top, r.Right - r.Left, r.Bottom -r.Top);
+					g.FillRectangle(brush, r.Left, r.Top, r.Right - r.Left, r.Bottom -r.Top);
 				
 					g.DrawRectangle(new Pen(ColorTable.Dynamic.ToolbarButtonBorder),
 						r.Left, r.Top, r.Right - r.Left - 1, r.Bottom - r.Top - 1);
@@ -312,11 +312,11 @@ namespace Cylerio.NETXP.Controls
 				// When both states are set, the pressed gradient paints over the hover one.
 				if ((itemState & DrawItemState.Selected) != 0)
 				{
-					LinearGradientBrush b1 = new LinearGradientBrush(r,
+					LinearGradientBrush brush = new LinearGradientBrush(r,
 						ColorTable.Dynamic.ToolbarButtonPressedGradientStart, 
 						ColorTable.Dynamic.ToolbarButtonPressedGradientEnd, 90, false);
 
-					g.FillRectangle(b1, r.Left, r.Top, r.Right - r.Left, r.Bottom -r.Top);
+					g.FillRectangle(brush, r.Left, r.Top, r.Right - r.Left, r.Bottom -r.Top);
 				
 					g.DrawRectangle(new Pen(ColorTable.Dynamic.ToolbarButtonBorder),
 						r.Left, r.Top, r.Right - r.Left - 1, r.Bottom - r.Top - 1);
@@ -435,9 +435,9 @@ namespace Cylerio.NETXP.Controls
 				{
 					// The flat look uses only the gradient end colour as a solid fill, so hover
 					// and pressed states carry no gradient.
-					SolidBrush b1 = new SolidBrush(ColorTable.Classic.ToolbarButtonHoverGradientEnd);
+					SolidBrush brush = new SolidBrush(ColorTable.Classic.ToolbarButtonHoverGradientEnd);
 
-					g.FillRectangle(b1, r.Left, r.Top, r.Right - r.Left, r.Bottom -r.Top);
+					g.FillRectangle(brush, r.Left, r.Top, r.Right - r.Left, r.Bottom -r.Top);
 				
 					g.DrawRectangle(new Pen(ColorTable.Classic.ToolbarButtonBorder),
 						r.Left, r.Top, r.Right - r.Left - 1, r.Bottom - r.Top - 1);
@@ -445,9 +445,9 @@ namespace Cylerio.NETXP.Controls
 
 				if ((itemState & DrawItemState.Selected) != 0)
 				{
-					SolidBrush b1 = new SolidBrush(ColorTable.Classic.ToolbarButtonPressedGradientEnd);
+					SolidBrush brush = new SolidBrush(ColorTable.Classic.ToolbarButtonPressedGradientEnd);
 
-					g.FillRectangle(b1, r.Left, r.Top, r.Right - r.Left, r.Bottom -r.Top);
+					g.FillRectangle(brush, r.Left, r.Top, r.Right - r.Left, r.Bottom -r.Top);
 				
 					g.DrawRectangle(new Pen(ColorTable.Classic.ToolbarButtonBorder),
 						r.Left, r.Top, r.Right - r.Left - 1, r.Bottom - r.Top - 1);

@@ -1,13 +1,8 @@
 using System;
 using System.Collections;
 using System.Drawing;
-using System.IO.Compression;
-using System.Runtime.CompilerServices;
 using System.Windows.Forms;
-using System.Xml.Serialization;
-using Cylerio.NETXP;
 using Cylerio.NETXP.Controls;
-using Cylerio.NETXP.Utility;
 using Cylerio.Support.Web;
 using Cylerio.Support.WinForms;
 
@@ -20,9 +15,9 @@ namespace Cylerio.XMark.Plugins
     [Serializable]
     public class TuneUpError
     {
-        private string error;
+        private string message;
 
-        private string plugin;
+        private string tuneUpPath;
 
         private string fix;
 
@@ -34,27 +29,26 @@ namespace Cylerio.XMark.Plugins
         {
             get
             {
-                return error;
+                return message;
             }
             set
             {
-                error = value;
+                message = value;
             }
         }
 
         /// <summary>
-        /// Backed by the field named plugin, so this holds whatever path string the caller passes
-        /// to the constructor's plugin argument.
+        /// The tweak the error belongs to, as "Category/Name".
         /// </summary>
         public string TuneUpPath
         {
             get
             {
-                return plugin;
+                return tuneUpPath;
             }
             set
             {
-                plugin = value;
+                tuneUpPath = value;
             }
         }
 
@@ -94,10 +88,10 @@ namespace Cylerio.XMark.Plugins
             }
         }
 
-        public TuneUpError(string error, string plugin, string fix, DateTime when, bool critical)
+        public TuneUpError(string message, string tuneUpPath, string fix, DateTime when, bool critical)
         {
-            this.error = error;
-            this.plugin = plugin;
+            this.message = message;
+            this.tuneUpPath = tuneUpPath;
             this.fix = fix;
             this.when = when;
             this.critical = critical;
@@ -142,8 +136,7 @@ namespace Cylerio.XMark.Plugins
         /// </summary>
         public void AddRange(TuneUpError[] items)
         {
-            TuneUpError[] array = items;
-            foreach (TuneUpError value in array)
+            foreach (TuneUpError value in items)
             {
                 List.Add(value);
             }
@@ -322,8 +315,7 @@ namespace Cylerio.XMark.Plugins
 
         public void AddRange(Preset[] items)
         {
-            Preset[] array = items;
-            foreach (Preset value in array)
+            foreach (Preset value in items)
             {
                 List.Add(value);
             }
@@ -483,8 +475,7 @@ namespace Cylerio.XMark.Plugins
 
         public void AddRange(Backup[] items)
         {
-            Backup[] array = items;
-            foreach (Backup value in array)
+            foreach (Backup value in items)
             {
                 List.Add(value);
             }
@@ -651,16 +642,14 @@ namespace Cylerio.XMark.Plugins
         /// </summary>
         public static int ScaleX(int value)
         {
-            float scaled = value;
-            using (Graphics g = Graphics.FromHwnd(((Control)MainForm.GetFormObject()).Handle))
-                return (int)(scaled * (g.DpiX / 96f));
+            using (Graphics g = Graphics.FromHwnd(MainForm.GetFormObject().Handle))
+                return (int)(value * (g.DpiX / 96f));
         }
 
         public static int ScaleY(int value)
         {
-            float scaled = value;
-            using (Graphics g = Graphics.FromHwnd(((Control)MainForm.GetFormObject()).Handle))
-                return (int)(scaled * (g.DpiY / 96f));
+            using (Graphics g = Graphics.FromHwnd(MainForm.GetFormObject().Handle))
+                return (int)(value * (g.DpiY / 96f));
         }
 
         /// <summary>
@@ -679,11 +668,9 @@ namespace Cylerio.XMark.Plugins
                         {
                             child.Top += delta;
                         }
-                        continue;
                     }
                     catch (Exception)
                     {
-                        continue;
                     }
                 }
             }
@@ -713,7 +700,7 @@ namespace Cylerio.XMark.Plugins
                     if (firstGroup.Controls.Count > 1)
                     {
                         MoveChildren(-(linkHeight + spacing), firstGroup);
-                        ((Control)firstGroup).Height -= linkHeight + spacing;
+                        firstGroup.Height -= linkHeight + spacing;
                         int groupIndex = 1;
                         XPTaskPaneGroup nextGroup = null;
                         // Walks groups 1, 2, ... until GetTaskPaneGroup returns null, moving each
@@ -723,7 +710,7 @@ namespace Cylerio.XMark.Plugins
                             nextGroup = (XPTaskPaneGroup)mainForm.GetTaskPaneGroup(taskPane, groupIndex);
                             if (nextGroup != null)
                             {
-                                ((Control)nextGroup).Top -= linkHeight + spacing;
+                                nextGroup.Top -= linkHeight + spacing;
                             }
                             groupIndex++;
                         }
@@ -732,17 +719,17 @@ namespace Cylerio.XMark.Plugins
                 }
                 if (mnuitem != null)
                 {
-                    ((Menu)((Menu)mainForm.GetMainMenu()).MenuItems[0]).MenuItems.Remove(mnuitem);
+                    mainForm.GetMainMenu().MenuItems[0].MenuItems.Remove(mnuitem);
                 }
                 // AttachTo leaves the grplink out of a full wizard box; then nothing moves here.
-                if (grplink != null && mainForm.GetWizards().Controls.Contains((Control)grplink))
+                if (grplink != null && mainForm.GetWizards().Controls.Contains(grplink))
                 {
                     GroupBox wizards = mainForm.GetWizards();
                     // Failures while removing from the wizard box are swallowed so the menu and
                     // task-pane changes already made still stand.
                     try
                     {
-                        ((Control)wizards).Controls.Remove((Control)grplink);
+                        wizards.Controls.Remove(grplink);
                         MoveChildren(-(linkHeight + spacing), wizards);
                     }
                     catch (Exception)
@@ -772,14 +759,14 @@ namespace Cylerio.XMark.Plugins
                 XPTaskPaneGroup firstGroup = (XPTaskPaneGroup)mainForm.GetTaskPaneGroup(taskPane, 0);
                 if (link != null)
                 {
-                    ((Control)link).Location = new Point(margin, top + spacing);
-                    ((Control)link).Size = new Size(((Control)firstGroup).Width - margin * 2, linkHeight);
+                    link.Location = new Point(margin, top + spacing);
+                    link.Size = new Size(firstGroup.Width - margin * 2, linkHeight);
                     // The header counts as a child, so with no other rows nothing needs moving;
                     // the shift runs before the add so the new link is not moved itself.
                     if (firstGroup.Controls.Count > 1)
                     {
                         MoveChildren(linkHeight + spacing, firstGroup);
-                        ((Control)firstGroup).Height += linkHeight + spacing;
+                        firstGroup.Height += linkHeight + spacing;
                         int groupIndex = 1;
                         XPTaskPaneGroup nextGroup = null;
                         do
@@ -787,18 +774,18 @@ namespace Cylerio.XMark.Plugins
                             nextGroup = (XPTaskPaneGroup)mainForm.GetTaskPaneGroup(taskPane, groupIndex);
                             if (nextGroup != null)
                             {
-                                ((Control)nextGroup).Top += linkHeight + spacing;
+                                nextGroup.Top += linkHeight + spacing;
                             }
                             groupIndex++;
                         }
                         while (nextGroup != null);
                     }
-                    ((Control)link).Anchor = AnchorStyles.Left | AnchorStyles.Top | AnchorStyles.Right;
-                    firstGroup.Controls.Add((Control)link);
+                    link.Anchor = AnchorStyles.Left | AnchorStyles.Top | AnchorStyles.Right;
+                    firstGroup.Controls.Add(link);
                 }
                 if (mnuitem != null)
                 {
-                    ((Menu)((Menu)mainForm.GetMainMenu()).MenuItems[0]).MenuItems.Add(0, mnuitem);
+                    mainForm.GetMainMenu().MenuItems[0].MenuItems.Add(0, mnuitem);
                 }
                 GroupBox wizards = mainForm.GetWizards();
                 // The wizard box takes a new link only while it holds fewer than three controls;
@@ -807,18 +794,18 @@ namespace Cylerio.XMark.Plugins
                 {
                     if (grplink != null)
                     {
-                        ((Control)grplink).Location = new Point(margin, top);
-                        ((Control)grplink).Size = new Size(((Control)wizards).Width - margin * 2, linkHeight);
+                        grplink.Location = new Point(margin, top);
+                        grplink.Size = new Size(wizards.Width - margin * 2, linkHeight);
                         // Existing children move down before the new link is added at the top row,
                         // so it keeps its position.
                         MoveChildren(linkHeight + spacing, wizards);
-                        ((Control)grplink).Anchor = AnchorStyles.Left | AnchorStyles.Top | AnchorStyles.Right;
-                        wizards.Controls.Add((Control)grplink);
+                        grplink.Anchor = AnchorStyles.Left | AnchorStyles.Top | AnchorStyles.Right;
+                        wizards.Controls.Add(grplink);
                     }
                 }
                 // Re-applies scaling from the form font after the layout change so newly added
                 // controls match.
-                MainForm.Scale(((Control)MainForm.GetFormObject()).Font, Control.DefaultFont);
+                MainForm.Scale(MainForm.GetFormObject().Font, Control.DefaultFont);
             }
             catch (Exception e)
             {

@@ -1,14 +1,8 @@
-using Cylerio.NETXP;
-using Cylerio.NETXP.Utility;
 using System;
 using System.Collections;
 using System.Collections.Specialized;
 using System.ComponentModel;
-using System.IO;
 using System.Management;
-using System.Runtime.CompilerServices;
-using System.Windows.Forms;
-using System.Xml.Serialization;
 
 namespace Cylerio.XMark.Plugins
 {
@@ -32,7 +26,7 @@ namespace Cylerio.XMark.Plugins
 
         internal string keyField = null;
 
-        private bool PContains(PropertyDataCollection pdc, string name)
+        private bool ContainsProperty(PropertyDataCollection pdc, string name)
         {
             foreach (PropertyData item in pdc)
             {
@@ -44,7 +38,7 @@ namespace Cylerio.XMark.Plugins
             return false;
         }
 
-        private bool QContains(QualifierDataCollection qdc, string name)
+        private bool ContainsQualifier(QualifierDataCollection qdc, string name)
         {
             foreach (QualifierData item in qdc)
             {
@@ -90,9 +84,9 @@ namespace Cylerio.XMark.Plugins
                         {
                             // Each check guards the next lookup, because indexing a missing
                             // property or qualifier throws.
-                            if (mc != null && ((ManagementBaseObject)(object)mc).Properties != null && ((ManagementBaseObject)(object)mc).Properties.Count > 0 && PContains(((ManagementBaseObject)(object)mc).Properties, property.Name) && ((ManagementBaseObject)(object)mc).Properties[property.Name].Qualifiers != null && ((ManagementBaseObject)(object)mc).Properties[property.Name].Qualifiers.Count > 0 && QContains(((ManagementBaseObject)(object)mc).Properties[property.Name].Qualifiers, "Description") && ((ManagementBaseObject)(object)mc).Properties[property.Name].Qualifiers["Description"].Value != null)
+                            if (mc != null && mc.Properties != null && mc.Properties.Count > 0 && ContainsProperty(mc.Properties, property.Name) && mc.Properties[property.Name].Qualifiers != null && mc.Properties[property.Name].Qualifiers.Count > 0 && ContainsQualifier(mc.Properties[property.Name].Qualifiers, "Description") && mc.Properties[property.Name].Qualifiers["Description"].Value != null)
                             {
-                                descriptions.Add(((ManagementBaseObject)(object)mc).Properties[property.Name].Qualifiers["Description"].Value.ToString());
+                                descriptions.Add(mc.Properties[property.Name].Qualifiers["Description"].Value.ToString());
                             }
                             else
                             {
@@ -125,9 +119,9 @@ namespace Cylerio.XMark.Plugins
             }
             propertyArray = new string[properties.Count];
             int index = 0;
-            foreach (string property2 in properties)
+            foreach (string name in properties)
             {
-                propertyArray[index] = property2;
+                propertyArray[index] = name;
                 index++;
             }
         }
@@ -180,7 +174,7 @@ namespace Cylerio.XMark.Plugins
                 try
                 {
                     // Any missing qualifier raises an exception that yields an empty string.
-                    return ((ManagementBaseObject)(object)mc).Qualifiers["Description"].Value.ToString().Replace("Win32_", "");
+                    return mc.Qualifiers["Description"].Value.ToString().Replace("Win32_", "");
                 }
                 catch (Exception)
                 {
@@ -239,15 +233,14 @@ namespace Cylerio.XMark.Plugins
             {
                 try
                 {
-                    string path = className;
-                    ManagementNamedValueCollection managementNamedValueCollection = new ManagementNamedValueCollection();
-                    managementNamedValueCollection.Add("LocalOnly", false);
-                    managementNamedValueCollection.Add("IncludeQualifiers", true);
-                    managementNamedValueCollection.Add("ExcludeSystemProperties", false);
-                    managementNamedValueCollection.Add("IncludeClassOrigin", true);
-                    ObjectGetOptions options = new ObjectGetOptions(managementNamedValueCollection, new TimeSpan(0, 0, 0, 30), true);
-                    using (ManagementClass descClass = new ManagementClass(path, options))
-                        description = ((ManagementBaseObject)(object)descClass).Qualifiers["Description"].Value.ToString().Replace("Win32_", "");
+                    ManagementNamedValueCollection context = new ManagementNamedValueCollection();
+                    context.Add("LocalOnly", false);
+                    context.Add("IncludeQualifiers", true);
+                    context.Add("ExcludeSystemProperties", false);
+                    context.Add("IncludeClassOrigin", true);
+                    ObjectGetOptions options = new ObjectGetOptions(context, new TimeSpan(0, 0, 0, 30), true);
+                    using (ManagementClass descClass = new ManagementClass(className, options))
+                        description = descClass.Qualifiers["Description"].Value.ToString().Replace("Win32_", "");
                 }
                 catch (Exception)
                 {
@@ -265,16 +258,16 @@ namespace Cylerio.XMark.Plugins
             // released only when reloading.
             if (mc != null)
             {
-                ((Component)(object)mc).Dispose();
+                ((Component)mc).Dispose();
                 mc = null;
             }
             instances = new ArrayList();
-            ManagementNamedValueCollection managementNamedValueCollection = new ManagementNamedValueCollection();
-            managementNamedValueCollection.Add("LocalOnly", false);
-            managementNamedValueCollection.Add("IncludeQualifiers", true);
-            managementNamedValueCollection.Add("ExcludeSystemProperties", false);
-            managementNamedValueCollection.Add("IncludeClassOrigin", true);
-            ObjectGetOptions options = new ObjectGetOptions(managementNamedValueCollection, new TimeSpan(0, 0, 0, 30), true);
+            ManagementNamedValueCollection context = new ManagementNamedValueCollection();
+            context.Add("LocalOnly", false);
+            context.Add("IncludeQualifiers", true);
+            context.Add("ExcludeSystemProperties", false);
+            context.Add("IncludeClassOrigin", true);
+            ObjectGetOptions options = new ObjectGetOptions(context, new TimeSpan(0, 0, 0, 30), true);
             EnumerationOptions enumOptions = new EnumerationOptions();
             try
             {
@@ -284,29 +277,25 @@ namespace Cylerio.XMark.Plugins
                 {
                     // Amended qualifiers are requested so descriptions for properties are
                     // available to LoadProperties.
-                    using (ManagementObjectCollection.ManagementObjectEnumerator managementObjectEnumerator = mc.GetInstances(enumOptions).GetEnumerator())
+                    foreach (ManagementObject managementObject in mc.GetInstances(enumOptions))
                     {
-                        while (managementObjectEnumerator.MoveNext())
+                        if (managementObject == null)
                         {
-                            ManagementObject managementObject = (ManagementObject)managementObjectEnumerator.Current;
-                            if (managementObject == null)
-                            {
-                                continue;
-                            }
-                            // An object whose properties cannot load is left out so one bad
-                            // instance does not stop the rest.
-                            try
-                            {
-                                WMIInstance instance = new WMIInstance();
-                                instance.mc = mc;
-                                instance.mo = managementObject;
-                                instance.keyField = keyField;
-                                instance.LoadProperties();
-                                instances.Add(instance);
-                            }
-                            catch (Exception)
-                            {
-                            }
+                            continue;
+                        }
+                        // An object whose properties cannot load is left out so one bad
+                        // instance does not stop the rest.
+                        try
+                        {
+                            WMIInstance instance = new WMIInstance();
+                            instance.mc = mc;
+                            instance.mo = managementObject;
+                            instance.keyField = keyField;
+                            instance.LoadProperties();
+                            instances.Add(instance);
+                        }
+                        catch (Exception)
+                        {
                         }
                     }
                 }

@@ -39,7 +39,7 @@ Partial Public Class haMediaButton
 
     ' kleine Event Wrapper
 
-    Private Sub UserControl1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub haMediaButton_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         UpdateDisplay(e.Graphics)
     End Sub
 
@@ -171,7 +171,7 @@ Partial Public Class haMediaButton
 
     End Function
 
-    Private Sub CoolListBox_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.EnabledChanged
+    Private Sub haMediaButton_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.EnabledChanged
         If (Enabled = True) Then
             ' Enabling highlights the button even when it has no focus.
             m_bSelected = True

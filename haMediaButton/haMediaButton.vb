@@ -143,18 +143,18 @@ Partial Public Class haMediaButton
         If keyCode = m_iLeftKey Then
             ' Needs the control to sit on a Form. This moves backwards in tab order, only to
             ' tab-stop controls, and wraps at the ends.
-            CType(ParentForm, Control).SelectNextControl(Me, False, True, False, True)
+            ParentForm.SelectNextControl(Me, False, True, False, True)
 
         ElseIf keyCode = m_iRightKey Then
             ' Moves forwards in tab order and wraps from the last control to the first.
-            CType(ParentForm, Control).SelectNextControl(Me, True, True, False, True)
+            ParentForm.SelectNextControl(Me, True, True, False, True)
 
         ElseIf keyCode = m_iUpKey Then
-            CType(ParentForm, Control).SelectNextControl(Me, False, True, False, True)
+            ParentForm.SelectNextControl(Me, False, True, False, True)
 
         ElseIf keyCode = m_iDownKey Then
             ' move to next control in tab order
-            CType(ParentForm, Control).SelectNextControl(Me, True, True, False, True)
+            ParentForm.SelectNextControl(Me, True, True, False, True)
 
         ElseIf keyCode = m_iEnterKey Then
 

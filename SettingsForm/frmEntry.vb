@@ -13,7 +13,7 @@ Public Class frmEntry
     End Sub
 
     ''' <summary>
-    ''' Form1_KeyDown compares e.KeyValue against these in the order down, up, left, right, enter. A
+    ''' frmEntry_KeyDown compares e.KeyValue against these in the order down, up, left, right, enter. A
     ''' key stored in two fields acts only as the first of them.
     ''' </summary>
     Public m_iEnterKey As Keys
@@ -46,7 +46,7 @@ Public Class frmEntry
     ''' </summary>
     Private m_lWindHandle As System.IntPtr
     ''' <summary>
-    ''' After Enter on any other key, Form1_KeyDown clears the Shift flag and reloads the labels.
+    ''' After Enter on any other key, frmEntry_KeyDown clears the Shift flag and reloads the labels.
     ''' CAPS stays on until CAPS is picked again. Neither flag is reset by GetTextFromUser or
     ''' frmEntry_Load.
     ''' </summary>
@@ -80,7 +80,7 @@ Public Class frmEntry
     ''' Handles both grid navigation and typing on a physical keyboard. szText holds the text of the
     ''' key being left, so its label can be turned back to the deselected color after the move.
     ''' </summary>
-    Private Sub Form1_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmEntry_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim oLabel As Label
         Dim sKeyString As Keys
         Dim szText As String
@@ -953,7 +953,7 @@ Public Class frmEntry
 
     ''' <summary>
     ''' Mouse path: the clicked label becomes the cursor cell, the highlight is redrawn as in
-    ''' Form1_KeyDown, and HandleKeyPress performs the key.
+    ''' frmEntry_KeyDown, and HandleKeyPress performs the key.
     ''' </summary>
     Private Sub AllLabel_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lblShift.MouseDown, lblCAPS.MouseDown, lblOK.MouseDown, lblUp.MouseDown, lblDown.MouseDown, lblSlash.MouseDown, lblWebPrefix.MouseDown, lblColon.MouseDown, lblTick.MouseDown, lblComSuffix.MouseDown, lblNetSuffix.MouseDown, lblDash.MouseDown, lblPeriod.MouseDown, lblComma.MouseDown, lblSpace.MouseDown, lblClear.MouseDown, lblDelete.MouseDown, Label1.MouseDown, Label2.MouseDown, Label3.MouseDown, Label4.MouseDown, Label5.MouseDown, Label6.MouseDown, Label7.MouseDown, Label8.MouseDown, Label9.MouseDown, Label10.MouseDown, Label11.MouseDown, Label12.MouseDown, Label13.MouseDown, Label14.MouseDown, Label15.MouseDown, Label16.MouseDown, Label17.MouseDown, Label18.MouseDown, Label19.MouseDown, Label20.MouseDown, Label21.MouseDown, Label22.MouseDown, Label23.MouseDown, Label24.MouseDown, Label25.MouseDown, Label26.MouseDown, Label27.MouseDown, Label28.MouseDown, Label29.MouseDown, Label30.MouseDown, Label31.MouseDown, Label32.MouseDown, Label33.MouseDown, Label34.MouseDown, Label35.MouseDown, Label36.MouseDown, Label37.MouseDown, Label38.MouseDown, Label39.MouseDown, Label40.MouseDown, Label41.MouseDown, Label42.MouseDown, Label44.MouseDown
         Dim iRowPointer As Integer

@@ -33,7 +33,7 @@ Public Class frmSettings
         GroupList = Combobox
     End Enum
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         btnCancel.m_iEnterKey = m_iEnterKey
         btnCancel.m_iLeftKey = m_iLeftKey
         btnCancel.m_iRightKey = m_iRightKey

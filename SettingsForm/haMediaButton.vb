@@ -42,7 +42,7 @@ Public Class haMediaButton
   Private m_oSelectedImage
   Private m_oBackgroundImage
 
-  Private Sub UserControl1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) _
+  Private Sub haMediaButton_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) _
     Handles MyBase.Paint
     Call UpdateDisplay(e.Graphics)
   End Sub
@@ -146,7 +146,7 @@ Public Class haMediaButton
 
   End Function
 
-  Private Sub CoolListBox_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
+  Private Sub haMediaButton_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
       Handles MyBase.EnabledChanged
     ' Enabling shows the selected image even without focus.
     If Me.Enabled Then

@@ -77,7 +77,7 @@ Public Class haMediaComboBox
 
     Private oLabelFont As New System.Drawing.Font("Arial", 12, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 
-    Private Sub UserControl1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) _
+    Private Sub haMediaComboBox_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) _
         Handles MyBase.Paint
         ' A new paint Graphics arrives on every paint, so the hint is set here. The setting on the
         ' cached m_oGraphics does not carry over.
@@ -346,7 +346,7 @@ Public Class haMediaComboBox
 
         End Function
 
-        Private Sub CoolListBox_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
+        Private Sub haMediaComboBox_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
           Handles MyBase.EnabledChanged
 
             Invalidate()

@@ -206,85 +206,85 @@ Public Class frmEntry
                     ' a typed character.
                     ' Alt, the Shift modifier, ShiftKey and Tab are neither echoed nor sent.
                     If Char.IsLetterOrDigit(e.KeyData.ToString(), 0) = True Then
-                        ' KeyData includes modifiers, so 32 (Space) and 46 (Delete) match only
-                        ' with no modifier held. Delete clears the whole entry, not one character.
-                        If e.KeyData = 32 Then
+                        ' KeyData includes modifiers, so Space and Delete match only with no
+                        ' modifier held. Delete clears the whole entry, not one character.
+                        If e.KeyData = Keys.Space Then
                             lblEntry.Text = lblEntry.Text & " "
-                            SendKeysToApp(32)
-                        ElseIf e.KeyData = 46 Then
+                            SendKeysToApp(Keys.Space)
+                        ElseIf e.KeyData = Keys.Delete Then
                             lblEntry.Text = ""
-                            SendKeysToApp(46)
-                        ElseIf e.KeyCode = 220 Then
+                            SendKeysToApp(Keys.Delete)
+                        ElseIf e.KeyCode = Keys.OemPipe Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "|"
                             Else
                                 lblEntry.Text = lblEntry.Text & "\"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 221 Then
+                        ElseIf e.KeyCode = Keys.OemCloseBrackets Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "}"
                             Else
                                 lblEntry.Text = lblEntry.Text & "]"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 219 Then
+                        ElseIf e.KeyCode = Keys.OemOpenBrackets Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "{"
                             Else
                                 lblEntry.Text = lblEntry.Text & "["
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 187 Then
+                        ElseIf e.KeyCode = Keys.Oemplus Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "+"
                             Else
                                 lblEntry.Text = lblEntry.Text & "="
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 222 Then
+                        ElseIf e.KeyCode = Keys.OemQuotes Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & """"
                             Else
                                 lblEntry.Text = lblEntry.Text & "'"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 186 Then
+                        ElseIf e.KeyCode = Keys.OemSemicolon Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & ":"
                             Else
                                 lblEntry.Text = lblEntry.Text & ";"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 188 Then
+                        ElseIf e.KeyCode = Keys.Oemcomma Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "<"
                             Else
                                 lblEntry.Text = lblEntry.Text & ","
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 189 Then
+                        ElseIf e.KeyCode = Keys.OemMinus Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "_"
                             Else
                                 lblEntry.Text = lblEntry.Text & "-"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 190 Then
+                        ElseIf e.KeyCode = Keys.OemPeriod Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & ">"
                             Else
                                 lblEntry.Text = lblEntry.Text & "."
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 192 Then
+                        ElseIf e.KeyCode = Keys.Oemtilde Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "~"
                             Else
                                 lblEntry.Text = lblEntry.Text & "`"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 191 Then
+                        ElseIf e.KeyCode = Keys.OemQuestion Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "?"
                             Else
@@ -294,8 +294,8 @@ Public Class frmEntry
                         ElseIf e.KeyCode = Keys.Back Then
                             If lblEntry.Text.Length > 0 Then lblEntry.Text = lblEntry.Text.Substring(0, lblEntry.Text.Length - 1)
                             SendKeysToApp(Keys.Back)
-                        ElseIf e.KeyCode = Keys.Menu Or e.KeyCode = 65536 Or e.KeyCode = Keys.ShiftKey Or e.KeyCode = Keys.Tab Then
-                        ElseIf e.KeyCode = 48 Or e.KeyCode = 49 Or e.KeyCode = 50 Or e.KeyCode = 51 Or e.KeyCode = 52 Or e.KeyCode = 53 Or e.KeyCode = 54 Or e.KeyCode = 55 Or e.KeyCode = 56 Or e.KeyCode = 57 Then
+                        ElseIf e.KeyCode = Keys.Menu Or e.KeyCode = Keys.Shift Or e.KeyCode = Keys.ShiftKey Or e.KeyCode = Keys.Tab Then
+                        ElseIf e.KeyCode = Keys.D0 Or e.KeyCode = Keys.D1 Or e.KeyCode = Keys.D2 Or e.KeyCode = Keys.D3 Or e.KeyCode = Keys.D4 Or e.KeyCode = Keys.D5 Or e.KeyCode = Keys.D6 Or e.KeyCode = Keys.D7 Or e.KeyCode = Keys.D8 Or e.KeyCode = Keys.D9 Then
                             ' With Shift held, digits echo the symbol above them on a US layout,
                             ' e.g. Shift+2 gives "@".
                             Select Case e.KeyCode

@@ -82,7 +82,6 @@ Public Class frmEntry
     ''' </summary>
     Private Sub frmEntry_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim oLabel As Label
-        Dim sKeyString As Keys
         Dim szText As String
         Try
 
@@ -362,7 +361,6 @@ Public Class frmEntry
                             End Select
                             SendKeysToApp(e.KeyCode)
                         Else
-                            sKeyString = (e.KeyData And CType(255, Keys))
                             If e.KeyCode >= Keys.NumPad0 And e.KeyCode <= Keys.NumPad9 Then
                                 lblEntry.Text = lblEntry.Text & CStr(e.KeyCode - Keys.NumPad0)
                             ElseIf e.KeyCode < Keys.A Or e.KeyCode > Keys.Z Then

@@ -8,7 +8,7 @@ Public Class frmSettings
 
     Public m_szFirstScreenName As String = "Settings"
     Private m_iYLocation As Integer = 60
-    Private m_iYButtonLocation As Object = 150
+    Private m_iYButtonLocation As Integer = 150
     Private m_iTabIndex As Integer = 10
     Private m_ControlCollection As New Collection
     Private m_oRectangle As Rectangle
@@ -88,7 +88,7 @@ Public Class frmSettings
 
             oFirstButton.Text = m_szFirstScreenName
             ' Side buttons start at y 150, below Cancel (96 + 36), and step 50 down.
-            oFirstButton.Location = New System.Drawing.Point(12, CType(m_iYButtonLocation, Integer))
+            oFirstButton.Location = New System.Drawing.Point(12, m_iYButtonLocation)
             m_iYButtonLocation += 50
             oFirstButton.Size = New System.Drawing.Size(136, 36)
             oFirstButton.Tag = 1
@@ -108,7 +108,7 @@ Public Class frmSettings
         oNewButton.m_iDownKey = m_iDownKey
         oNewButton.m_iUpKey = m_iUpKey
         oNewButton.Text = szTitle
-        oNewButton.Location = New System.Drawing.Point(12, CType(m_iYButtonLocation, Integer))
+        oNewButton.Location = New System.Drawing.Point(12, m_iYButtonLocation)
         m_iYButtonLocation += 50
         oNewButton.Size = New System.Drawing.Size(136, 36)
         m_iPageIndex += 1
@@ -207,12 +207,12 @@ Public Class frmSettings
             oHamedia.ItemTypeIsNumber = False
             oHamedia.Text = szStrings(0)
             Dim oGraphics As Graphics = Me.CreateGraphics
-            oHamedia.m_iLabelWidth = CType(oGraphics.MeasureString(oHamedia.Text, oHamedia.Font).ToSize.Width + 5, Integer)
+            oHamedia.m_iLabelWidth = oGraphics.MeasureString(oHamedia.Text, oHamedia.Font).ToSize.Width + 5
 
             Dim iMax As Integer = 0
-            For i = 2 To CInt(szStrings.Length - 1)
-                If CType(oGraphics.MeasureString(szStrings(i), oHamedia.Font).ToSize.Width, Integer) > iMax Then
-                    iMax = CType(oGraphics.MeasureString(szStrings(i), oHamedia.Font).ToSize.Width, Integer)
+            For i = 2 To szStrings.Length - 1
+                If oGraphics.MeasureString(szStrings(i), oHamedia.Font).ToSize.Width > iMax Then
+                    iMax = oGraphics.MeasureString(szStrings(i), oHamedia.Font).ToSize.Width
                 End If
             Next
 
@@ -251,7 +251,7 @@ Public Class frmSettings
             oHamedia.m_iDownKey = Keys.Down
             oHamedia.m_iUpKey = Keys.Up
             If iType = ControlType.Combobox Then
-                For i = 2 To CInt(szStrings.Length - 1)
+                For i = 2 To szStrings.Length - 1
                     oHamedia.Items.Add(szStrings(i))
                 Next
             Else

@@ -69,9 +69,7 @@ Public Class haMediaButton
     End If
     ' Empty text draws no caption.
     If Me.Text <> "" Then
-      Dim bounds As RectangleF
-      bounds = New RectangleF(0, 0, Me.Width, Me.Height)
-      oGraphics.DrawString(Me.Text, Me.Font, Brushes.White, bounds, oStringFormattop)
+      oGraphics.DrawString(Me.Text, Me.Font, Brushes.White, New RectangleF(0, 0, Me.Width, Me.Height), oStringFormattop)
     End If
     oStringFormattop.Dispose()
   End Sub

@@ -60,7 +60,7 @@ Public Class CoolListBox
 
     End Sub
 
-    Private Sub UserControl1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub CoolListBox_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 
         e.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
         UpdateDisplay(e.Graphics)

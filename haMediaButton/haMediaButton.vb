@@ -54,7 +54,7 @@ Partial Public Class haMediaButton
 
 
         ' is the item selected
-        If False <> m_bSelected Then
+        If m_bSelected Then
             If IsNothing(m_oSelectedImage) Then
                 ' With no SelectedImage, image 0 of the list is the highlight. Either image is
                 ' stretched to the control size, which starts at 160x40.

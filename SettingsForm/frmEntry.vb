@@ -13,7 +13,7 @@ Public Class frmEntry
     End Sub
 
     ''' <summary>
-    ''' Form1_KeyDown compares e.KeyValue against these in the order down, up, left, right, enter. A
+    ''' frmEntry_KeyDown compares e.KeyValue against these in the order down, up, left, right, enter. A
     ''' key stored in two fields acts only as the first of them.
     ''' </summary>
     Public m_iEnterKey As Keys
@@ -46,7 +46,7 @@ Public Class frmEntry
     ''' </summary>
     Private m_lWindHandle As System.IntPtr
     ''' <summary>
-    ''' After Enter on any other key, Form1_KeyDown clears the Shift flag and reloads the labels.
+    ''' After Enter on any other key, frmEntry_KeyDown clears the Shift flag and reloads the labels.
     ''' CAPS stays on until CAPS is picked again. Neither flag is reset by GetTextFromUser or
     ''' frmEntry_Load.
     ''' </summary>
@@ -80,9 +80,8 @@ Public Class frmEntry
     ''' Handles both grid navigation and typing on a physical keyboard. szText holds the text of the
     ''' key being left, so its label can be turned back to the deselected color after the move.
     ''' </summary>
-    Private Sub Form1_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmEntry_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim oLabel As Label
-        Dim sKeyString As Keys
         Dim szText As String
         Try
 
@@ -206,85 +205,85 @@ Public Class frmEntry
                     ' a typed character.
                     ' Alt, the Shift modifier, ShiftKey and Tab are neither echoed nor sent.
                     If Char.IsLetterOrDigit(e.KeyData.ToString(), 0) = True Then
-                        ' KeyData includes modifiers, so 32 (Space) and 46 (Delete) match only
-                        ' with no modifier held. Delete clears the whole entry, not one character.
-                        If e.KeyData = 32 Then
+                        ' KeyData includes modifiers, so Space and Delete match only with no
+                        ' modifier held. Delete clears the whole entry, not one character.
+                        If e.KeyData = Keys.Space Then
                             lblEntry.Text = lblEntry.Text & " "
-                            SendKeysToApp(32)
-                        ElseIf e.KeyData = 46 Then
+                            SendKeysToApp(Keys.Space)
+                        ElseIf e.KeyData = Keys.Delete Then
                             lblEntry.Text = ""
-                            SendKeysToApp(46)
-                        ElseIf e.KeyCode = 220 Then
+                            SendKeysToApp(Keys.Delete)
+                        ElseIf e.KeyCode = Keys.OemPipe Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "|"
                             Else
                                 lblEntry.Text = lblEntry.Text & "\"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 221 Then
+                        ElseIf e.KeyCode = Keys.OemCloseBrackets Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "}"
                             Else
                                 lblEntry.Text = lblEntry.Text & "]"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 219 Then
+                        ElseIf e.KeyCode = Keys.OemOpenBrackets Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "{"
                             Else
                                 lblEntry.Text = lblEntry.Text & "["
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 187 Then
+                        ElseIf e.KeyCode = Keys.Oemplus Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "+"
                             Else
                                 lblEntry.Text = lblEntry.Text & "="
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 222 Then
+                        ElseIf e.KeyCode = Keys.OemQuotes Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & """"
                             Else
                                 lblEntry.Text = lblEntry.Text & "'"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 186 Then
+                        ElseIf e.KeyCode = Keys.OemSemicolon Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & ":"
                             Else
                                 lblEntry.Text = lblEntry.Text & ";"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 188 Then
+                        ElseIf e.KeyCode = Keys.Oemcomma Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "<"
                             Else
                                 lblEntry.Text = lblEntry.Text & ","
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 189 Then
+                        ElseIf e.KeyCode = Keys.OemMinus Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "_"
                             Else
                                 lblEntry.Text = lblEntry.Text & "-"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 190 Then
+                        ElseIf e.KeyCode = Keys.OemPeriod Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & ">"
                             Else
                                 lblEntry.Text = lblEntry.Text & "."
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 192 Then
+                        ElseIf e.KeyCode = Keys.Oemtilde Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "~"
                             Else
                                 lblEntry.Text = lblEntry.Text & "`"
                             End If
                             SendKeysToApp(e.KeyCode)
-                        ElseIf e.KeyCode = 191 Then
+                        ElseIf e.KeyCode = Keys.OemQuestion Then
                             If e.Shift Then
                                 lblEntry.Text = lblEntry.Text & "?"
                             Else
@@ -294,8 +293,8 @@ Public Class frmEntry
                         ElseIf e.KeyCode = Keys.Back Then
                             If lblEntry.Text.Length > 0 Then lblEntry.Text = lblEntry.Text.Substring(0, lblEntry.Text.Length - 1)
                             SendKeysToApp(Keys.Back)
-                        ElseIf e.KeyCode = Keys.Menu Or e.KeyCode = 65536 Or e.KeyCode = Keys.ShiftKey Or e.KeyCode = Keys.Tab Then
-                        ElseIf e.KeyCode = 48 Or e.KeyCode = 49 Or e.KeyCode = 50 Or e.KeyCode = 51 Or e.KeyCode = 52 Or e.KeyCode = 53 Or e.KeyCode = 54 Or e.KeyCode = 55 Or e.KeyCode = 56 Or e.KeyCode = 57 Then
+                        ElseIf e.KeyCode = Keys.Menu Or e.KeyCode = Keys.Shift Or e.KeyCode = Keys.ShiftKey Or e.KeyCode = Keys.Tab Then
+                        ElseIf e.KeyCode = Keys.D0 Or e.KeyCode = Keys.D1 Or e.KeyCode = Keys.D2 Or e.KeyCode = Keys.D3 Or e.KeyCode = Keys.D4 Or e.KeyCode = Keys.D5 Or e.KeyCode = Keys.D6 Or e.KeyCode = Keys.D7 Or e.KeyCode = Keys.D8 Or e.KeyCode = Keys.D9 Then
                             ' With Shift held, digits echo the symbol above them on a US layout,
                             ' e.g. Shift+2 gives "@".
                             Select Case e.KeyCode
@@ -362,7 +361,6 @@ Public Class frmEntry
                             End Select
                             SendKeysToApp(e.KeyCode)
                         Else
-                            sKeyString = (e.KeyData And CType(255, Keys))
                             If e.KeyCode >= Keys.NumPad0 And e.KeyCode <= Keys.NumPad9 Then
                                 lblEntry.Text = lblEntry.Text & CStr(e.KeyCode - Keys.NumPad0)
                             ElseIf e.KeyCode < Keys.A Or e.KeyCode > Keys.Z Then
@@ -953,7 +951,7 @@ Public Class frmEntry
 
     ''' <summary>
     ''' Mouse path: the clicked label becomes the cursor cell, the highlight is redrawn as in
-    ''' Form1_KeyDown, and HandleKeyPress performs the key.
+    ''' frmEntry_KeyDown, and HandleKeyPress performs the key.
     ''' </summary>
     Private Sub AllLabel_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lblShift.MouseDown, lblCAPS.MouseDown, lblOK.MouseDown, lblUp.MouseDown, lblDown.MouseDown, lblSlash.MouseDown, lblWebPrefix.MouseDown, lblColon.MouseDown, lblTick.MouseDown, lblComSuffix.MouseDown, lblNetSuffix.MouseDown, lblDash.MouseDown, lblPeriod.MouseDown, lblComma.MouseDown, lblSpace.MouseDown, lblClear.MouseDown, lblDelete.MouseDown, Label1.MouseDown, Label2.MouseDown, Label3.MouseDown, Label4.MouseDown, Label5.MouseDown, Label6.MouseDown, Label7.MouseDown, Label8.MouseDown, Label9.MouseDown, Label10.MouseDown, Label11.MouseDown, Label12.MouseDown, Label13.MouseDown, Label14.MouseDown, Label15.MouseDown, Label16.MouseDown, Label17.MouseDown, Label18.MouseDown, Label19.MouseDown, Label20.MouseDown, Label21.MouseDown, Label22.MouseDown, Label23.MouseDown, Label24.MouseDown, Label25.MouseDown, Label26.MouseDown, Label27.MouseDown, Label28.MouseDown, Label29.MouseDown, Label30.MouseDown, Label31.MouseDown, Label32.MouseDown, Label33.MouseDown, Label34.MouseDown, Label35.MouseDown, Label36.MouseDown, Label37.MouseDown, Label38.MouseDown, Label39.MouseDown, Label40.MouseDown, Label41.MouseDown, Label42.MouseDown, Label44.MouseDown
         Dim iRowPointer As Integer

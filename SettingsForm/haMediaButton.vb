@@ -42,7 +42,7 @@ Public Class haMediaButton
   Private m_oSelectedImage
   Private m_oBackgroundImage
 
-  Private Sub UserControl1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) _
+  Private Sub haMediaButton_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) _
     Handles MyBase.Paint
     Call UpdateDisplay(e.Graphics)
   End Sub
@@ -69,9 +69,7 @@ Public Class haMediaButton
     End If
     ' Empty text draws no caption.
     If Me.Text <> "" Then
-      Dim bounds As RectangleF
-      bounds = New RectangleF(0, 0, Me.Width, Me.Height)
-      oGraphics.DrawString(Me.Text, Me.Font, Brushes.White, bounds, oStringFormattop)
+      oGraphics.DrawString(Me.Text, Me.Font, Brushes.White, New RectangleF(0, 0, Me.Width, Me.Height), oStringFormattop)
     End If
     oStringFormattop.Dispose()
   End Sub
@@ -146,7 +144,7 @@ Public Class haMediaButton
 
   End Function
 
-  Private Sub CoolListBox_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
+  Private Sub haMediaButton_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
       Handles MyBase.EnabledChanged
     ' Enabling shows the selected image even without focus.
     If Me.Enabled Then

@@ -39,7 +39,7 @@ Partial Public Class haMediaButton
 
     ' kleine Event Wrapper
 
-    Private Sub UserControl1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub haMediaButton_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         UpdateDisplay(e.Graphics)
     End Sub
 
@@ -54,7 +54,7 @@ Partial Public Class haMediaButton
 
 
         ' is the item selected
-        If False <> m_bSelected Then
+        If m_bSelected Then
             If IsNothing(m_oSelectedImage) Then
                 ' With no SelectedImage, image 0 of the list is the highlight. Either image is
                 ' stretched to the control size, which starts at 160x40.
@@ -143,18 +143,18 @@ Partial Public Class haMediaButton
         If keyCode = m_iLeftKey Then
             ' Needs the control to sit on a Form. This moves backwards in tab order, only to
             ' tab-stop controls, and wraps at the ends.
-            CType(ParentForm, Control).SelectNextControl(Me, False, True, False, True)
+            ParentForm.SelectNextControl(Me, False, True, False, True)
 
         ElseIf keyCode = m_iRightKey Then
             ' Moves forwards in tab order and wraps from the last control to the first.
-            CType(ParentForm, Control).SelectNextControl(Me, True, True, False, True)
+            ParentForm.SelectNextControl(Me, True, True, False, True)
 
         ElseIf keyCode = m_iUpKey Then
-            CType(ParentForm, Control).SelectNextControl(Me, False, True, False, True)
+            ParentForm.SelectNextControl(Me, False, True, False, True)
 
         ElseIf keyCode = m_iDownKey Then
             ' move to next control in tab order
-            CType(ParentForm, Control).SelectNextControl(Me, True, True, False, True)
+            ParentForm.SelectNextControl(Me, True, True, False, True)
 
         ElseIf keyCode = m_iEnterKey Then
 
@@ -171,7 +171,7 @@ Partial Public Class haMediaButton
 
     End Function
 
-    Private Sub CoolListBox_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.EnabledChanged
+    Private Sub haMediaButton_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.EnabledChanged
         If (Enabled = True) Then
             ' Enabling highlights the button even when it has no focus.
             m_bSelected = True

@@ -234,7 +234,7 @@ Partial Public Class frmMain
     ''' This runs on KeyDown. Navigation cases come before playback cases, so a key assigned to both
     ''' Up and Play only moves the menu selection. The first matching case wins.
     ''' </summary>
-    Private Sub frmMain_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Try
             Select Case e.KeyCode
                 Case m_iLeftKey

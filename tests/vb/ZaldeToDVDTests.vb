@@ -32,7 +32,7 @@ Public Class ZaldeToDVDTests
 
     Private Shared Sub Press(ByVal f As Form, ByVal ParamArray keys As Keys())
         For Each key As Keys In keys
-            Run(f, "frmMain_KeyUp", f, New KeyEventArgs(key))
+            Run(f, "frmMain_KeyDown", f, New KeyEventArgs(key))
         Next
     End Sub
 

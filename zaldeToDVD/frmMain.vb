@@ -19,7 +19,7 @@ Partial Public Class frmMain
     Private m_iFFWKey As Keys
     Private m_iREWKey As Keys
     Private m_iPreviousKey As Keys
-    Private m_iFWDKey As Keys
+    Private m_iNextKey As Keys
     Private m_iQuitKey As Keys
     Private m_iUpKey As Keys
     Private m_iDownKey As Keys
@@ -266,7 +266,7 @@ Partial Public Class frmMain
                     Rewind()
                 Case m_iPreviousKey
                     PreviousChapter()
-                Case m_iFWDKey
+                Case m_iNextKey
                     NextChapter()
                 Case m_iQuitKey
                     MenuDVD()
@@ -432,7 +432,7 @@ Partial Public Class frmMain
             If doc.ChildNodes.Count > 0 Then
                 m_iPreviousKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='PREVIOUS']").Attributes("Key").Value, Integer)
                 m_iFFWKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='FFWD']").Attributes("Key").Value, Integer)
-                m_iFWDKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='NEXT']").Attributes("Key").Value, Integer)
+                m_iNextKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='NEXT']").Attributes("Key").Value, Integer)
                 m_iPauseKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='PAUSE']").Attributes("Key").Value, Integer)
                 m_iPlayKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='PLAY']").Attributes("Key").Value, Integer)
                 m_iQuitKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='BACK']").Attributes("Key").Value, Integer)
@@ -469,7 +469,7 @@ Partial Public Class frmMain
             m_iPreviousKey = Keys.K
             m_iQuitKey = Keys.Escape
             m_iFFWKey = Keys.J
-            m_iFWDKey = Keys.L
+            m_iNextKey = Keys.L
             m_iPauseKey = Keys.P
             m_iPlayKey = Keys.Space
             m_iREWKey = Keys.H

@@ -186,7 +186,7 @@ Public Class ZaldeToDVDTests
         File.Move(szConfig, szConfig & ".away")
         Try
             Dim f As Form = Start("")
-            Assert.Equal(New Keys() {Keys.Space, Keys.P, Keys.NumPad5, Keys.J, Keys.H, Keys.K, Keys.L, Keys.Escape}, New Keys() {CType(Field(f, "m_iPlayKey"), Keys), CType(Field(f, "m_iPauseKey"), Keys), CType(Field(f, "m_iStopKey"), Keys), CType(Field(f, "m_iFFWKey"), Keys), CType(Field(f, "m_iREWKey"), Keys), CType(Field(f, "m_iPreviousKey"), Keys), CType(Field(f, "m_iFWDKey"), Keys), CType(Field(f, "m_iQuitKey"), Keys)})
+            Assert.Equal(New Keys() {Keys.Space, Keys.P, Keys.NumPad5, Keys.J, Keys.H, Keys.K, Keys.L, Keys.Escape}, New Keys() {CType(Field(f, "m_iPlayKey"), Keys), CType(Field(f, "m_iPauseKey"), Keys), CType(Field(f, "m_iStopKey"), Keys), CType(Field(f, "m_iFFWKey"), Keys), CType(Field(f, "m_iREWKey"), Keys), CType(Field(f, "m_iPreviousKey"), Keys), CType(Field(f, "m_iNextKey"), Keys), CType(Field(f, "m_iQuitKey"), Keys)})
             Assert.Equal(Screen.PrimaryScreen.Bounds.Size, f.Size)
         Finally
             File.Move(szConfig & ".away", szConfig)

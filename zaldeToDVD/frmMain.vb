@@ -379,13 +379,13 @@ Partial Public Class frmMain
     ''' 255-character buffer.
     ''' </summary>
     Private Function GetDriveName(ByVal szDrive As String) As String
-        Dim uName As New StringBuilder("", 255)
-        Dim volName As New StringBuilder("", 255)
+        Dim sbVolumeName As New StringBuilder("", 255)
+        Dim sbFileSystemName As New StringBuilder("", 255)
         Dim retVal As Long
         Dim lngSerNum As Long
         Dim lngDummy As Long
-        retVal = GetVolumeInformation(szDrive, uName, 255, lngSerNum, lngDummy, lngDummy, volName, 255)
-        GetDriveName = uName.ToString
+        retVal = GetVolumeInformation(szDrive, sbVolumeName, 255, lngSerNum, lngDummy, lngDummy, sbFileSystemName, 255)
+        GetDriveName = sbVolumeName.ToString
     End Function
 
     Private Sub DVDPlayer_PlayNextChapterEvent(ByVal sender As Object, ByVal e As AxMSWEBDVDLib._IMSWebDVD_PlayNextChapterEvent) Handles DVDPlayer.PlayNextChapterEvent

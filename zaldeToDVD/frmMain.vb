@@ -239,21 +239,20 @@ Partial Public Class frmMain
             Select Case e.KeyCode
                 Case m_iLeftKey
                     DVDPlayer.SelectLeftButton()
-                    ' The extra &H1 equals SND_ASYNC, so the flags are just async plus filename.
-                    ' The sound plays without blocking key handling.
-                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME Or &H1)
+                    ' SND_ASYNC plays the sound without blocking key handling.
+                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME)
                 Case m_iRightKey
                     DVDPlayer.SelectRightButton()
-                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME Or &H1)
+                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME)
                 Case m_iUpKey
                     DVDPlayer.SelectUpperButton()
-                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME Or &H1)
+                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME)
                 Case m_iDownKey
                     DVDPlayer.SelectLowerButton()
-                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME Or &H1)
+                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME)
                 Case m_iEnterKey
                     DVDPlayer.ActivateButton()
-                    PlaySound(m_szEnterSound, 0, SND_ASYNC Or SND_FILENAME Or &H1)
+                    PlaySound(m_szEnterSound, 0, SND_ASYNC Or SND_FILENAME)
                 Case m_iPlayKey
                     PlayDVD()
                 Case m_iPauseKey

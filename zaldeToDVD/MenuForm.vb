@@ -42,7 +42,6 @@ Public Class MenuForm
     Public Function ShowMenuToUser(ByVal szStrings() As String, ByVal myLocation As Point) As Integer
 
         Dim iLoop As Integer
-        Dim iReturn As Integer
 
         'Pass our keystroke info to our listbox
         lstList.m_iDownKey = m_iDownKey
@@ -85,8 +84,7 @@ Public Class MenuForm
         'Wait for the user to select an item from our list
         Me.ShowDialog()
 
-        iReturn = lstList.SelectedIndex
-        Return iReturn
+        Return lstList.SelectedIndex
 
     End Function
 

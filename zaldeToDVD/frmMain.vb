@@ -153,8 +153,7 @@ Partial Public Class frmMain
                     ' Exactly two characters are read after "/fontsize=", so "/fontsize=18" works.
                     ' A one-digit size at the end of the command line throws, and the catch below
                     ' puts the error text in the title bar.
-                    Dim fNewFont As Font = New Font("Arial Black", CType(szCommand.Substring(InStr(LCase(szCommand), "/fontsize=") + 9, 2), Double), FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
-                    Me.Font = fNewFont
+                    Me.Font = New Font("Arial Black", CType(szCommand.Substring(InStr(LCase(szCommand), "/fontsize=") + 9, 2), Double), FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
                 End If
 
                 If InStr(LCase(szCommand), "/delay=") > 0 Then

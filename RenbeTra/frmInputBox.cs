@@ -133,12 +133,12 @@ namespace RenbeTra
 			webMain.HTML = "<table id='tblInputBoxAutoSize' cellpadding=0 cellspacing=0><tr><td>" + HTML + "</td></tr></table>";
 
 			// The zero-padding table hugs the content, so its client size is the message size.
-			mshtml.HTMLTable HTMLTable = (mshtml.HTMLTable)webMain.document.all.item("tblInputBoxAutoSize",null);
+			mshtml.HTMLTable measureTable = (mshtml.HTMLTable)webMain.document.all.item("tblInputBoxAutoSize",null);
 			// Give the table the body font so it is measured in the font the message is shown in.
-			HTMLTable.style.font = webMain.body.style.font;
+			measureTable.style.font = webMain.body.style.font;
 
-			int DialogWidth = HTMLTable.clientWidth;
-			int DialogHeight = HTMLTable.clientHeight;
+			int DialogWidth = measureTable.clientWidth;
+			int DialogHeight = measureTable.clientHeight;
 			Console.WriteLine(DialogWidth.ToString() + "x" + DialogHeight.ToString());
 			// Put back the plain message; the table exists only for measuring.
 			webMain.HTML = HTML;

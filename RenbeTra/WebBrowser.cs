@@ -190,12 +190,12 @@ namespace RenbeTra
 		/// </summary>
 		public void Navigate(string url, bool wait)
 		{
-			object nullObj = System.Reflection.Missing.Value;
+			object missing = System.Reflection.Missing.Value;
 			if (wait)
-				webMain.Navigate(null, ref nullObj, ref nullObj, ref nullObj, ref nullObj);
+				webMain.Navigate(null, ref missing, ref missing, ref missing, ref missing);
 			if (wait)
 				while (document!=null) Application.DoEvents();
-			webMain.Navigate(url, ref nullObj, ref nullObj, ref nullObj, ref nullObj);
+			webMain.Navigate(url, ref missing, ref missing, ref missing, ref missing);
 			if (wait)
 				while (document==null || document.body==null) Application.DoEvents();
 		}

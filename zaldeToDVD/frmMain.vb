@@ -19,7 +19,7 @@ Partial Public Class frmMain
     Private m_iFFWKey As Keys
     Private m_iREWKey As Keys
     Private m_iPreviousKey As Keys
-    Private m_iFWDKey As Keys
+    Private m_iNextKey As Keys
     Private m_iQuitKey As Keys
     Private m_iUpKey As Keys
     Private m_iDownKey As Keys
@@ -153,8 +153,7 @@ Partial Public Class frmMain
                     ' Exactly two characters are read after "/fontsize=", so "/fontsize=18" works.
                     ' A one-digit size at the end of the command line throws, and the catch below
                     ' puts the error text in the title bar.
-                    Dim fNewFont As Font = New Font("Arial Black", CType(szCommand.Substring(InStr(LCase(szCommand), "/fontsize=") + 9, 2), Double), FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
-                    Me.Font = fNewFont
+                    Me.Font = New Font("Arial Black", CType(szCommand.Substring(InStr(LCase(szCommand), "/fontsize=") + 9, 2), Double), FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
                 End If
 
                 If InStr(LCase(szCommand), "/delay=") > 0 Then
@@ -234,26 +233,25 @@ Partial Public Class frmMain
     ''' This runs on KeyDown. Navigation cases come before playback cases, so a key assigned to both
     ''' Up and Play only moves the menu selection. The first matching case wins.
     ''' </summary>
-    Private Sub frmMain_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Try
             Select Case e.KeyCode
                 Case m_iLeftKey
                     DVDPlayer.SelectLeftButton()
-                    ' The extra &H1 equals SND_ASYNC, so the flags are just async plus filename.
-                    ' The sound plays without blocking key handling.
-                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME Or &H1)
+                    ' SND_ASYNC plays the sound without blocking key handling.
+                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME)
                 Case m_iRightKey
                     DVDPlayer.SelectRightButton()
-                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME Or &H1)
+                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME)
                 Case m_iUpKey
                     DVDPlayer.SelectUpperButton()
-                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME Or &H1)
+                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME)
                 Case m_iDownKey
                     DVDPlayer.SelectLowerButton()
-                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME Or &H1)
+                    PlaySound(m_szClickSound, 0, SND_ASYNC Or SND_FILENAME)
                 Case m_iEnterKey
                     DVDPlayer.ActivateButton()
-                    PlaySound(m_szEnterSound, 0, SND_ASYNC Or SND_FILENAME Or &H1)
+                    PlaySound(m_szEnterSound, 0, SND_ASYNC Or SND_FILENAME)
                 Case m_iPlayKey
                     PlayDVD()
                 Case m_iPauseKey
@@ -266,7 +264,7 @@ Partial Public Class frmMain
                     Rewind()
                 Case m_iPreviousKey
                     PreviousChapter()
-                Case m_iFWDKey
+                Case m_iNextKey
                     NextChapter()
                 Case m_iQuitKey
                     MenuDVD()
@@ -379,13 +377,13 @@ Partial Public Class frmMain
     ''' 255-character buffer.
     ''' </summary>
     Private Function GetDriveName(ByVal szDrive As String) As String
-        Dim uName As New StringBuilder("", 255)
-        Dim volName As New StringBuilder("", 255)
+        Dim sbVolumeName As New StringBuilder("", 255)
+        Dim sbFileSystemName As New StringBuilder("", 255)
         Dim retVal As Long
         Dim lngSerNum As Long
         Dim lngDummy As Long
-        retVal = GetVolumeInformation(szDrive, uName, 255, lngSerNum, lngDummy, lngDummy, volName, 255)
-        GetDriveName = uName.ToString
+        retVal = GetVolumeInformation(szDrive, sbVolumeName, 255, lngSerNum, lngDummy, lngDummy, sbFileSystemName, 255)
+        GetDriveName = sbVolumeName.ToString
     End Function
 
     Private Sub DVDPlayer_PlayNextChapterEvent(ByVal sender As Object, ByVal e As AxMSWEBDVDLib._IMSWebDVD_PlayNextChapterEvent) Handles DVDPlayer.PlayNextChapterEvent
@@ -432,7 +430,7 @@ Partial Public Class frmMain
             If doc.ChildNodes.Count > 0 Then
                 m_iPreviousKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='PREVIOUS']").Attributes("Key").Value, Integer)
                 m_iFFWKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='FFWD']").Attributes("Key").Value, Integer)
-                m_iFWDKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='NEXT']").Attributes("Key").Value, Integer)
+                m_iNextKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='NEXT']").Attributes("Key").Value, Integer)
                 m_iPauseKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='PAUSE']").Attributes("Key").Value, Integer)
                 m_iPlayKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='PLAY']").Attributes("Key").Value, Integer)
                 m_iQuitKey = CType(doc.SelectSingleNode("Configuration").SelectSingleNode("General").SelectSingleNode("RemoteControl").SelectSingleNode("Buttons").SelectSingleNode("RemoteButton[@Code='BACK']").Attributes("Key").Value, Integer)
@@ -469,7 +467,7 @@ Partial Public Class frmMain
             m_iPreviousKey = Keys.K
             m_iQuitKey = Keys.Escape
             m_iFFWKey = Keys.J
-            m_iFWDKey = Keys.L
+            m_iNextKey = Keys.L
             m_iPauseKey = Keys.P
             m_iPlayKey = Keys.Space
             m_iREWKey = Keys.H

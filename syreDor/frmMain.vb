@@ -161,13 +161,12 @@ Public Class frmMain
     Private Sub ButtonDown(Optional ByVal Button As System.Windows.Forms.MouseButtons = System.Windows.Forms.MouseButtons.Left)
         Dim lButtonDown As Long
         If Button = Windows.Forms.MouseButtons.Left Then
-            ' These literals equal the MOUSEEVENTF_ constants declared above. Any other button
-            ' leaves the flags at 0, which requests no button action.
-            lButtonDown = &H2
+            ' Any other button leaves the flags at 0, which requests no button action.
+            lButtonDown = MOUSEEVENTF_LEFTDOWN
         ElseIf Button = Windows.Forms.MouseButtons.Middle Then
-            lButtonDown = &H20
+            lButtonDown = MOUSEEVENTF_MIDDLEDOWN
         ElseIf Button = Windows.Forms.MouseButtons.Right Then
-            lButtonDown = &H8
+            lButtonDown = MOUSEEVENTF_RIGHTDOWN
         End If
         ' With dx and dy of 0, the button event happens at the current cursor position.
         mouse_event(lButtonDown, 0, 0, 0, 0)
@@ -176,11 +175,11 @@ Public Class frmMain
     Private Sub ButtonUp(Optional ByVal Button As System.Windows.Forms.MouseButtons = System.Windows.Forms.MouseButtons.Left)
         Dim lButtonUp As Long
         If Button = Windows.Forms.MouseButtons.Left Then
-            lButtonUp = &H4
+            lButtonUp = MOUSEEVENTF_LEFTUP
         ElseIf Button = Windows.Forms.MouseButtons.Middle Then
-            lButtonUp = &H40
+            lButtonUp = MOUSEEVENTF_MIDDLEUP
         ElseIf Button = Windows.Forms.MouseButtons.Right Then
-            lButtonUp = &H10
+            lButtonUp = MOUSEEVENTF_RIGHTUP
         End If
         mouse_event(lButtonUp, 0, 0, 0, 0)
     End Sub

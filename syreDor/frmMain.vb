@@ -420,10 +420,10 @@ Public Class frmMain
             ' first.
             Select Case iKeyPressed
                 Case m_iExitKey
-                    ' 8 is the exit key assigned by default in InitializeSettings. While the
-                    ' address box is open, that key is left for the box instead of opening the
-                    ' menu.
-                    If m_iExitKey = 8 Then
+                    ' Keys.Back is the exit key assigned by default in InitializeSettings. While
+                    ' the address box is open, that key is left for the box instead of opening
+                    ' the menu.
+                    If m_iExitKey = Keys.Back Then
                         If txtURLEntry.Visible Then
                             Exit Function
                         End If
@@ -1402,21 +1402,21 @@ Public Class frmMain
             End If
 
         Else
-            ' Keys values used when no remote configuration was found. The exit key of 8 is the
-            ' value HandleKeypress tests for.
-            m_iForwardKey = 74
-            m_iScrollDown = 34
-            m_iScrollUp = 33
-            m_iRefreshKey = 32
-            m_iExitKey = 8
-            m_iBackKey = 72
-            m_iDownKey = 40
-            m_iEnterKey = 13
-            m_iUpKey = 38
-            m_iLeftKey = 37
-            m_iRightKey = 39
-            m_iCloseKey = 262259
-            m_iToggleNavigationKey = 27
+            ' Keys values used when no remote configuration was found. The exit key Keys.Back is
+            ' the value HandleKeypress tests for.
+            m_iForwardKey = Keys.J
+            m_iScrollDown = Keys.PageDown
+            m_iScrollUp = Keys.PageUp
+            m_iRefreshKey = Keys.Space
+            m_iExitKey = Keys.Back
+            m_iBackKey = Keys.H
+            m_iDownKey = Keys.Down
+            m_iEnterKey = Keys.Enter
+            m_iUpKey = Keys.Up
+            m_iLeftKey = Keys.Left
+            m_iRightKey = Keys.Right
+            m_iCloseKey = Keys.Alt Or Keys.F4
+            m_iToggleNavigationKey = Keys.Escape
 
             If m_iDesktop > 1 And m_iDesktop <= Screen.AllScreens.Length Then
                 Me.Height = Screen.AllScreens(m_iDesktop - 1).Bounds.Height
@@ -1473,8 +1473,8 @@ Public Class frmMain
         m_oFavoriteList.m_iEnterKey = m_iEnterKey
         m_oFavoriteList.m_iUpKey = m_iUpKey
         ' Paging in the favourites list uses these fixed values, whatever the remote mapping is.
-        m_oFavoriteList.m_iPageDownKey = 34
-        m_oFavoriteList.m_iPageUpKey = 33
+        m_oFavoriteList.m_iPageDownKey = Keys.PageDown
+        m_oFavoriteList.m_iPageUpKey = Keys.PageUp
 
         m_oExitList.m_iDownKey = m_iDownKey
         m_oExitList.m_iEnterKey = m_iEnterKey

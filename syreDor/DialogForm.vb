@@ -80,7 +80,7 @@ Friend Class DialogForm
         Me.Width = Me.m_oRectangle.Width
         ' Centers the form vertically in m_oRectangle; for Top 0, Height 1080 and a 244-high form,
         ' Top = 540 + 0 - 122 = 418.
-        Me.Top = CInt((CDbl(Me.m_oRectangle.Height / 2) + Me.m_oRectangle.Top) - CDbl(Me.Height / 2))
+        Me.Top = CInt((Me.m_oRectangle.Height / 2 + Me.m_oRectangle.Top) - Me.Height / 2)
         Try
             Me.cmdYes.UpdateButton()
             Me.cmdNo.UpdateButton()
@@ -129,7 +129,7 @@ Friend Class DialogForm
     Private Sub DialogForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Left = Me.m_oRectangle.Left
         Me.Width = Me.m_oRectangle.Width
-        Me.Top = CInt((CDbl(Me.m_oRectangle.Height / 2) + Me.m_oRectangle.Top) - CDbl(Me.Height / 2))
+        Me.Top = CInt((Me.m_oRectangle.Height / 2 + Me.m_oRectangle.Top) - Me.Height / 2)
         Me.Invalidate()
         Me.Focus()
     End Sub

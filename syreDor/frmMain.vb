@@ -409,12 +409,10 @@ Public Class frmMain
         Dim iCount As Integer
         Dim iReturnValue As Integer
         Dim oIniFile As IniReader
-        Dim oKeyCode As Keys
         Dim szDialogString As String
         Dim szEntry As String
         Dim oInputs(1) As String
         Try
-            oKeyCode = CType(iKeyPressed, Keys)
             ' Select Case takes the first matching case. A remote button mapped to two actions
             ' therefore only performs the earliest one in this list, with the menu key checked
             ' first.
@@ -1972,17 +1970,17 @@ Public Class frmMain
             If MousePosition.X + m_oHoverLink.Width > m_oRectangle.Left + m_oRectangle.Width Then
                 ' The right edge is checked first, so near the bottom-right corner the popup goes
                 ' to the left of the pointer and still below it.
-                iStartX = CType(MousePosition.X - (m_oHoverLink.Width + 15), Integer)
-                iStartY = CType(MousePosition.Y + 20, Integer)
+                iStartX = MousePosition.X - (m_oHoverLink.Width + 15)
+                iStartY = MousePosition.Y + 20
                 'Next the height to make sure it is within the height of the screen
             ElseIf MousePosition.Y + m_oHoverLink.Height > m_oRectangle.Height + m_oRectangle.Top Then
                 ' Near the bottom edge, the popup sits above the pointer by its own height plus 15
                 ' pixels.
-                iStartX = CType(MousePosition.X, Integer)
-                iStartY = CType(MousePosition.Y - (m_oHoverLink.Height + 15), Integer)
+                iStartX = MousePosition.X
+                iStartY = MousePosition.Y - (m_oHoverLink.Height + 15)
             Else
-                iStartX = CType(MousePosition.X, Integer)
-                iStartY = CType(MousePosition.Y + 20, Integer)
+                iStartX = MousePosition.X
+                iStartY = MousePosition.Y + 20
             End If
 
             m_oHoverLink.Location = New Point(iStartX, iStartY)
@@ -2229,8 +2227,7 @@ Public Class frmMain
             ' that to all types or to none, from the UseMouseGestures setting.
             If recordedGesture <> MouseGestureTypes.NoGesture Then
                 If (m_gestureTypes And recordedGesture) Then
-                    Dim m As New MouseGestureEventArgs(recordedGesture, first, last)
-                    ShouldCancel = HandleMouseGestures(m)
+                    ShouldCancel = HandleMouseGestures(New MouseGestureEventArgs(recordedGesture, first, last))
 
                     Debug.WriteLine("Mouse gestures event handled: " & CType(ShouldCancel, String))
                 End If

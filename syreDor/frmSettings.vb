@@ -10,15 +10,11 @@ Public Partial Class frmSettings
 	End Sub
 
 	Public Function GetProgramSettings(ByRef iScrollSpeed As Integer, ByRef iMouseSpeed As Integer, ByRef iZoomFactor As Integer) As Boolean
-		Dim scrollspeed As Integer = iScrollSpeed
-		Dim mousespeed As Integer = iMouseSpeed
-		Dim zoomfactor As Integer = iZoomFactor
-
 		' Values outside each control's range (text 0-7, mouse 1-20, scroll 10-100) throw
 		' ArgumentOutOfRangeException.
-		numMouseMovement.Value = CType(mousespeed, Decimal)
-		numWindowScrollSpeed.Value = CType(scrollspeed, Decimal)
-		numTextSize.Value = CType(zoomfactor, Decimal)
+		numMouseMovement.Value = iMouseSpeed
+		numWindowScrollSpeed.Value = iScrollSpeed
+		numTextSize.Value = iZoomFactor
 
 		ShowDialog()
 

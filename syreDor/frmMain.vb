@@ -2148,19 +2148,19 @@ Public Class frmMain
             first = gesture(0)
             last = gesture(gesture.Count - 1)
 
-            ' x holds the vertical travel and y the horizontal, each measured as first minus last.
-            ' A positive x means the pointer rose on screen (north), and a positive y means it
-            ' moved left (west). A drag from (100,200) to (40,195) gives y = 60, so west, and x =
+            ' x holds the horizontal travel and y the vertical, each measured as first minus last.
+            ' A positive y means the pointer rose on screen (north), and a positive x means it
+            ' moved left (west). A drag from (100,200) to (40,195) gives x = 60, so west, and y =
             ' 5, which stays under the 8-pixel threshold. The result is WestGesture, which goes
             ' back.
-            y = first.X - last.X
-            x = first.Y - last.Y
-            If Math.Abs(x) > DEFAULT_HYSTERESIS_PIXELS Then
-                northEvidence = x > 0
+            x = first.X - last.X
+            y = first.Y - last.Y
+            If Math.Abs(y) > DEFAULT_HYSTERESIS_PIXELS Then
+                northEvidence = y > 0
                 southEvidence = Not northEvidence
             End If
-            If Math.Abs(y) > DEFAULT_HYSTERESIS_PIXELS Then
-                westEvidence = y > 0
+            If Math.Abs(x) > DEFAULT_HYSTERESIS_PIXELS Then
+                westEvidence = x > 0
                 eastEvidence = Not westEvidence
             End If
 
@@ -2170,15 +2170,15 @@ Public Class frmMain
             ' because both values are past the threshold.
             If (northEvidence Or southEvidence) And (eastEvidence Or westEvidence) Then
                 ' Diagonal casting Detection
-                If (Math.Abs(y) > Math.Abs(x)) Then
+                If (Math.Abs(x) > Math.Abs(y)) Then
                     ' Cast is mostly Left/Right
-                    If ((Math.Abs(y) / (Math.Abs(x) * 1.0)) > 7) Then
+                    If ((Math.Abs(x) / Math.Abs(y)) > 7) Then
                         northEvidence = False
                         southEvidence = False
                     End If
                 Else
                     ' Cast is mostly NorthSouth
-                    If ((Math.Abs(x) / (Math.Abs(y) * 1.0)) > 7) Then
+                    If ((Math.Abs(y) / Math.Abs(x)) > 7) Then
                         eastEvidence = False
                         westEvidence = False
                     End If
@@ -2188,13 +2188,13 @@ Public Class frmMain
             recordedGesture = MouseGestureTypes.NoGesture
             ' With no net movement past the threshold, the recorded points are searched for one
             ' more than 8 pixels above where the stroke ended. An up-and-back-down stroke becomes
-            ' NorthThenSouthGesture, which refreshes the page. The loop reuses x as its index, so
-            ' x no longer holds the vertical travel after it.
+            ' NorthThenSouthGesture, which refreshes the page. The loop reuses y as its index, so
+            ' y no longer holds the vertical travel after it.
             If eastEvidence = False And westEvidence = False And northEvidence = False And southEvidence = False Then
                 n = last.Y
-                For x = 0 To gesture.Count - 1
-                    If gesture(x).y < n Then
-                        n = gesture(x).y
+                For y = 0 To gesture.Count - 1
+                    If gesture(y).y < n Then
+                        n = gesture(y).y
                     End If
                 Next
 

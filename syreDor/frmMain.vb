@@ -1054,7 +1054,7 @@ Public Class frmMain
         Dim szButtonList As String()
 
         Dim szEnlargeFactor, szRepeatRate As String
-        Dim iEnlargeFactor As Integer
+        Dim iOptionIndex As Integer
 
         ' Slots 0 and 1 are overwritten before each key list with its title and its selected
         ' index. The remote button names start at slot 2.
@@ -1080,22 +1080,21 @@ Public Class frmMain
 
             oSettings.AddControl(SettingsForm.frmSettings.ControlType.NUDIncrementer, New String() {"Window scroll speed, up/down/left/right", CType((m_iScrollAmount - 10), String), "10", "100"}, False)
 
-            ' Repeat rates 0, 0.5, 1, 1.5 and 2 map to option positions 0 to 4. iEnlargeFactor is
-            ' only reused here as the option index.
+            ' Repeat rates 0, 0.5, 1, 1.5 and 2 map to option positions 0 to 4.
             Select Case m_dRepeatRate
                 Case 0
-                    iEnlargeFactor = 0
+                    iOptionIndex = 0
                 Case 0.5
-                    iEnlargeFactor = 1
+                    iOptionIndex = 1
                 Case 1
-                    iEnlargeFactor = 2
+                    iOptionIndex = 2
                 Case 1.5
-                    iEnlargeFactor = 3
+                    iOptionIndex = 3
                 Case 2
-                    iEnlargeFactor = 4
+                    iOptionIndex = 4
             End Select
 
-            oSettings.AddControl(SettingsForm.frmSettings.ControlType.GroupList, New String() {"Key repeat rate in seconds (mouse acceleration)", CType(iEnlargeFactor, String), "0-Default", "0.5", "1.0", "1.5", "2.0"}, False)
+            oSettings.AddControl(SettingsForm.frmSettings.ControlType.GroupList, New String() {"Key repeat rate in seconds (mouse acceleration)", CType(iOptionIndex, String), "0-Default", "0.5", "1.0", "1.5", "2.0"}, False)
 
             oSettings.AddControl(SettingsForm.frmSettings.ControlType.Checkbox, New String() {"Splash Screen?", CType(m_bShowSplashScreen, String)}, False)
 
@@ -1105,30 +1104,30 @@ Public Class frmMain
             ' gives 3.
             Select Case m_iEnlargeFactor
                 Case 100
-                    iEnlargeFactor = 0
+                    iOptionIndex = 0
                 Case 110
-                    iEnlargeFactor = 1
+                    iOptionIndex = 1
                 Case 120
-                    iEnlargeFactor = 2
+                    iOptionIndex = 2
                 Case 130
-                    iEnlargeFactor = 3
+                    iOptionIndex = 3
                 Case 140
-                    iEnlargeFactor = 4
+                    iOptionIndex = 4
                 Case 150
-                    iEnlargeFactor = 5
+                    iOptionIndex = 5
                 Case 160
-                    iEnlargeFactor = 6
+                    iOptionIndex = 6
                 Case 170
-                    iEnlargeFactor = 7
+                    iOptionIndex = 7
                 Case 180
-                    iEnlargeFactor = 8
+                    iOptionIndex = 8
                 Case 190
-                    iEnlargeFactor = 9
+                    iOptionIndex = 9
                 Case 200
-                    iEnlargeFactor = 10
+                    iOptionIndex = 10
             End Select
 
-            oSettings.AddControl(SettingsForm.frmSettings.ControlType.GroupList, New String() {"Zoom webpage size", CType(iEnlargeFactor, String), "100% (Normal size)", "Enlarge by 10%", "Enlarge by 20%", "Enlarge by 30%", "Enlarge by 40%", "Enlarge by 50%", "Enlarge by 60%", "Enlarge by 70%", "Enlarge by 80%", "Enlarge by 90%", "Twice as large as normal"}, False)
+            oSettings.AddControl(SettingsForm.frmSettings.ControlType.GroupList, New String() {"Zoom webpage size", CType(iOptionIndex, String), "100% (Normal size)", "Enlarge by 10%", "Enlarge by 20%", "Enlarge by 30%", "Enlarge by 40%", "Enlarge by 50%", "Enlarge by 60%", "Enlarge by 70%", "Enlarge by 80%", "Enlarge by 90%", "Twice as large as normal"}, False)
 
             oSettings.AddControl(SettingsForm.frmSettings.ControlType.NUDIncrementer, New String() {"Desktop to display on (1 by default):", CType(m_iDesktop - 1, String), "1", "4"}, False)
 
@@ -1323,9 +1322,9 @@ Public Class frmMain
         Dim oAppSettings As New XmlDocument
         Dim oFeedSettings As New XmlDocument
 
-        Dim szRemoteKey As String
+        Dim szFilePath As String
         Dim iFeedCount As Integer
-        Dim iCount2 As Integer
+        Dim iFeed As Integer
         Dim rgRSSFeeds(,) As String
 
         Dim iScreenHeight As Integer
@@ -1340,13 +1339,13 @@ Public Class frmMain
         ' The remote configuration is looked for at this fixed path, and then in the parent of the
         ' application folder. If neither exists, the document stays empty and the default key
         ' codes below are used.
-        szRemoteKey = "C:\Program Files\zaldeTo\zaldeTo.cfg"
-        If File.Exists(szRemoteKey) Then
-            oAppSettings.Load(szRemoteKey)
+        szFilePath = "C:\Program Files\zaldeTo\zaldeTo.cfg"
+        If File.Exists(szFilePath) Then
+            oAppSettings.Load(szFilePath)
         Else
-            szRemoteKey = Directory.GetParent(m_szApplicationRootPath).FullName & "\zaldeTo.cfg"
-            If File.Exists(szRemoteKey) Then
-                oAppSettings.Load(szRemoteKey)
+            szFilePath = Directory.GetParent(m_szApplicationRootPath).FullName & "\zaldeTo.cfg"
+            If File.Exists(szFilePath) Then
+                oAppSettings.Load(szFilePath)
             End If
         End If
 
@@ -1435,9 +1434,9 @@ Public Class frmMain
             End If
         End If
 
-        szRemoteKey = m_szApplicationRootPath & "\RSSFeeds.xml"
-        If File.Exists(szRemoteKey) Then
-            oFeedSettings.Load(szRemoteKey)
+        szFilePath = m_szApplicationRootPath & "\RSSFeeds.xml"
+        If File.Exists(szFilePath) Then
+            oFeedSettings.Load(szFilePath)
 
             ' Each child of RSSFeeds becomes a row holding its name attribute and its text,
             ' which is the feed address. When the file is missing or has no feeds, m_szRSSFeeds
@@ -1445,9 +1444,9 @@ Public Class frmMain
             iFeedCount = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes.Count
             If iFeedCount > 0 Then
                 ReDim rgRSSFeeds(iFeedCount - 1, 1)
-                For iCount2 = 0 To iFeedCount - 1
-                    rgRSSFeeds(iCount2, 0) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).Attributes("name").Value
-                    rgRSSFeeds(iCount2, 1) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).InnerText
+                For iFeed = 0 To iFeedCount - 1
+                    rgRSSFeeds(iFeed, 0) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iFeed).Attributes("name").Value
+                    rgRSSFeeds(iFeed, 1) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iFeed).InnerText
                 Next
                 m_szRSSFeeds = rgRSSFeeds
             End If

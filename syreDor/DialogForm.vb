@@ -114,7 +114,7 @@ Friend Class DialogForm
         End If
 
     End Function
-    Private Sub frmMenuSelection_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
+    Private Sub DialogForm_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
         If Me.GetChildAtPoint(New System.Drawing.Point(e.X, e.Y)) Is Me.cmdYes Then
             m_oDialogResult = System.Windows.Forms.DialogResult.Yes
             Me.DialogResult = m_oDialogResult

@@ -198,7 +198,7 @@ Public Class frmMain
     End Sub
 
     'Sub to handle when the browser has a document completely loaded
-    Private Sub AxWebBrowser1_DocumentComplete(ByVal sender As Object, ByVal e As System.String) Handles WebBrowser.DocumentComplete
+    Private Sub WebBrowser_DocumentComplete(ByVal sender As Object, ByVal e As System.String) Handles WebBrowser.DocumentComplete
         System.Diagnostics.Debug.WriteLine("Document complete url: " & e)
 
         'Action:  show a splash page until the first document is loaded
@@ -277,7 +277,7 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' Registering the filter makes PreFilterMessage see each message before the browser
         ' control does.
@@ -368,7 +368,7 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub Form1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Click
+    Private Sub frmMain_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Click
         'Kick the toolbars on and off
         If MousePosition.Y < (Me.Top + XLabel1.Height) Then
             ' Only a click within the title bar's height from the top of the window toggles the

@@ -353,13 +353,13 @@ Public Class SyreDorTests
 
         Dim oBar As ToolBar = CType(Field(f, "_ToolBar1"), ToolBar)
         Cursor.Position = New Point(f.Left + 50, f.Top + 5)
-        Run(f, "Form1_Click", f, EventArgs.Empty)
+        Run(f, "frmMain_Click", f, EventArgs.Empty)
         Assert.True(oBar.Visible)
         CType(Field(f, "_WebBrowser"), RenbeTra.WebBrowser).Navigate(Page("Next"), False)
         Title(f, "Next")
         Run(f, "ToolBar1_ButtonClick", oBar, New ToolBarButtonClickEventArgs(CType(Field(f, "_btnBack"), ToolBarButton)))
         Assert.Equal("Long", Title(f, "Long"))
-        Run(f, "Form1_Click", f, EventArgs.Empty)
+        Run(f, "frmMain_Click", f, EventArgs.Empty)
         Assert.False(oBar.Visible)
     End Sub
 

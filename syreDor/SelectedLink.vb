@@ -25,11 +25,8 @@ Public Class SelectedLink
     ' create an ellipse and display
     Dim rectBorder As RectangleF
     Dim gr As Graphics
-    Dim fntArrow As Font
     Dim grpPath As New System.Drawing.Drawing2D.GraphicsPath
     Dim rgn As System.Drawing.Region
-    Dim pUp As PointF() = New PointF(3) {}
-    Dim pDown As PointF() = New PointF(3) {}
 
     ' Create ellipse.
     grpPath.AddEllipse(Me.ClientRectangle)
@@ -39,7 +36,6 @@ Public Class SelectedLink
     ' leaves only the drawn rings visible.
     Me.Region = rgn
     rectBorder = New System.Drawing.RectangleF(0, 0, Me.Width, Me.Height)
-    fntArrow = New Font(Me.Font.FontFamily, 55, FontStyle.Bold)
     ' Draw to a graphics object
     gr = Me.CreateGraphics
     Using penRing As New Pen(Color.LimeGreen, 10)
@@ -49,7 +45,6 @@ Public Class SelectedLink
     Using penRing As New Pen(Color.Blue, 3)
       gr.DrawEllipse(penRing, RectangleF.Inflate(rectBorder, -6, -6))
     End Using
-    fntArrow.Dispose()
     gr.Dispose()
     grpPath.Dispose()
     ' rgn is not disposed: it is the form's Region now, which clips its later paints.

@@ -340,7 +340,7 @@ Public Class frmMain
     ''' transforms it with RSS-Stylesheet.xsl. The stylesheet path is relative, so it resolves
     ''' against the folder the page is in.
     ''' </summary>
-    Private Sub WriteRSSFile(ByVal szFilePath As String)
+    Private Sub WriteRSSFile(ByVal szFeedAddress As String)
         Dim textwriter As StreamWriter
 
         textwriter = New StreamWriter(m_szApplicationRootPath & "\rsstrial.htm")
@@ -350,7 +350,7 @@ Public Class frmMain
         textwriter.WriteLine("var xmlHTTP = new ActiveXObject(""Microsoft.XMLHTTP"")")
         ' Backslashes are escaped before quotes, so the backslash added for a quote is not
         ' doubled. O'x\y becomes O\'x\\y inside the script string.
-        textwriter.WriteLine("xmlHTTP.Open('GET', '" & szFilePath.Replace("\", "\\").Replace("'", "\'") & "', false)")
+        textwriter.WriteLine("xmlHTTP.Open('GET', '" & szFeedAddress.Replace("\", "\\").Replace("'", "\'") & "', false)")
         textwriter.WriteLine("xmlHTTP.Send()")
         textwriter.WriteLine("var xml = new ActiveXObject(""Microsoft.XMLDOM"")")
         textwriter.WriteLine("xml.async = false")

@@ -1667,7 +1667,7 @@ Public Class frmMain
                 'Do nothing
                 ProcessInputKeyPresses = szInput
             Case Keys.Enter
-                ProcessInputKeyPresses = (szInput & Chr(13) & Chr(10))
+                ProcessInputKeyPresses = (szInput & vbCrLf)
             Case Keys.OemCloseBrackets
                 If (oKey And Keys.Shift) <> 0 Then
                     ProcessInputKeyPresses = (szInput & Chr(125))

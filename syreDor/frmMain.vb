@@ -161,13 +161,12 @@ Public Class frmMain
     Private Sub ButtonDown(Optional ByVal Button As System.Windows.Forms.MouseButtons = System.Windows.Forms.MouseButtons.Left)
         Dim lButtonDown As Long
         If Button = Windows.Forms.MouseButtons.Left Then
-            ' These literals equal the MOUSEEVENTF_ constants declared above. Any other button
-            ' leaves the flags at 0, which requests no button action.
-            lButtonDown = &H2
+            ' Any other button leaves the flags at 0, which requests no button action.
+            lButtonDown = MOUSEEVENTF_LEFTDOWN
         ElseIf Button = Windows.Forms.MouseButtons.Middle Then
-            lButtonDown = &H20
+            lButtonDown = MOUSEEVENTF_MIDDLEDOWN
         ElseIf Button = Windows.Forms.MouseButtons.Right Then
-            lButtonDown = &H8
+            lButtonDown = MOUSEEVENTF_RIGHTDOWN
         End If
         ' With dx and dy of 0, the button event happens at the current cursor position.
         mouse_event(lButtonDown, 0, 0, 0, 0)
@@ -176,11 +175,11 @@ Public Class frmMain
     Private Sub ButtonUp(Optional ByVal Button As System.Windows.Forms.MouseButtons = System.Windows.Forms.MouseButtons.Left)
         Dim lButtonUp As Long
         If Button = Windows.Forms.MouseButtons.Left Then
-            lButtonUp = &H4
+            lButtonUp = MOUSEEVENTF_LEFTUP
         ElseIf Button = Windows.Forms.MouseButtons.Middle Then
-            lButtonUp = &H40
+            lButtonUp = MOUSEEVENTF_MIDDLEUP
         ElseIf Button = Windows.Forms.MouseButtons.Right Then
-            lButtonUp = &H10
+            lButtonUp = MOUSEEVENTF_RIGHTUP
         End If
         mouse_event(lButtonUp, 0, 0, 0, 0)
     End Sub
@@ -199,7 +198,7 @@ Public Class frmMain
     End Sub
 
     'Sub to handle when the browser has a document completely loaded
-    Private Sub AxWebBrowser1_DocumentComplete(ByVal sender As Object, ByVal e As System.String) Handles WebBrowser.DocumentComplete
+    Private Sub WebBrowser_DocumentComplete(ByVal sender As Object, ByVal e As System.String) Handles WebBrowser.DocumentComplete
         System.Diagnostics.Debug.WriteLine("Document complete url: " & e)
 
         'Action:  show a splash page until the first document is loaded
@@ -278,7 +277,7 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' Registering the filter makes PreFilterMessage see each message before the browser
         ' control does.
@@ -341,7 +340,7 @@ Public Class frmMain
     ''' transforms it with RSS-Stylesheet.xsl. The stylesheet path is relative, so it resolves
     ''' against the folder the page is in.
     ''' </summary>
-    Private Sub WriteRSSFile(ByVal szFilePath As String)
+    Private Sub WriteRSSFile(ByVal szFeedAddress As String)
         Dim textwriter As StreamWriter
 
         textwriter = New StreamWriter(m_szApplicationRootPath & "\rsstrial.htm")
@@ -351,7 +350,7 @@ Public Class frmMain
         textwriter.WriteLine("var xmlHTTP = new ActiveXObject(""Microsoft.XMLHTTP"")")
         ' Backslashes are escaped before quotes, so the backslash added for a quote is not
         ' doubled. O'x\y becomes O\'x\\y inside the script string.
-        textwriter.WriteLine("xmlHTTP.Open('GET', '" & szFilePath.Replace("\", "\\").Replace("'", "\'") & "', false)")
+        textwriter.WriteLine("xmlHTTP.Open('GET', '" & szFeedAddress.Replace("\", "\\").Replace("'", "\'") & "', false)")
         textwriter.WriteLine("xmlHTTP.Send()")
         textwriter.WriteLine("var xml = new ActiveXObject(""Microsoft.XMLDOM"")")
         textwriter.WriteLine("xml.async = false")
@@ -369,7 +368,7 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub Form1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Click
+    Private Sub frmMain_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Click
         'Kick the toolbars on and off
         If MousePosition.Y < (Me.Top + XLabel1.Height) Then
             ' Only a click within the title bar's height from the top of the window toggles the
@@ -410,21 +409,19 @@ Public Class frmMain
         Dim iCount As Integer
         Dim iReturnValue As Integer
         Dim oIniFile As IniReader
-        Dim oKeyCode As Keys
         Dim szDialogString As String
         Dim szEntry As String
         Dim oInputs(1) As String
         Try
-            oKeyCode = CType(iKeyPressed, Keys)
             ' Select Case takes the first matching case. A remote button mapped to two actions
             ' therefore only performs the earliest one in this list, with the menu key checked
             ' first.
             Select Case iKeyPressed
                 Case m_iExitKey
-                    ' 8 is the exit key assigned by default in InitializeSettings. While the
-                    ' address box is open, that key is left for the box instead of opening the
-                    ' menu.
-                    If m_iExitKey = 8 Then
+                    ' Keys.Back is the exit key assigned by default in InitializeSettings. While
+                    ' the address box is open, that key is left for the box instead of opening
+                    ' the menu.
+                    If m_iExitKey = Keys.Back Then
                         If txtURLEntry.Visible Then
                             Exit Function
                         End If
@@ -1057,7 +1054,7 @@ Public Class frmMain
         Dim szButtonList As String()
 
         Dim szEnlargeFactor, szRepeatRate As String
-        Dim iEnlargeFactor As Integer
+        Dim iOptionIndex As Integer
 
         ' Slots 0 and 1 are overwritten before each key list with its title and its selected
         ' index. The remote button names start at slot 2.
@@ -1083,22 +1080,21 @@ Public Class frmMain
 
             oSettings.AddControl(SettingsForm.frmSettings.ControlType.NUDIncrementer, New String() {"Window scroll speed, up/down/left/right", CType((m_iScrollAmount - 10), String), "10", "100"}, False)
 
-            ' Repeat rates 0, 0.5, 1, 1.5 and 2 map to option positions 0 to 4. iEnlargeFactor is
-            ' only reused here as the option index.
+            ' Repeat rates 0, 0.5, 1, 1.5 and 2 map to option positions 0 to 4.
             Select Case m_dRepeatRate
                 Case 0
-                    iEnlargeFactor = 0
+                    iOptionIndex = 0
                 Case 0.5
-                    iEnlargeFactor = 1
+                    iOptionIndex = 1
                 Case 1
-                    iEnlargeFactor = 2
+                    iOptionIndex = 2
                 Case 1.5
-                    iEnlargeFactor = 3
+                    iOptionIndex = 3
                 Case 2
-                    iEnlargeFactor = 4
+                    iOptionIndex = 4
             End Select
 
-            oSettings.AddControl(SettingsForm.frmSettings.ControlType.GroupList, New String() {"Key repeat rate in seconds (mouse acceleration)", CType(iEnlargeFactor, String), "0-Default", "0.5", "1.0", "1.5", "2.0"}, False)
+            oSettings.AddControl(SettingsForm.frmSettings.ControlType.GroupList, New String() {"Key repeat rate in seconds (mouse acceleration)", CType(iOptionIndex, String), "0-Default", "0.5", "1.0", "1.5", "2.0"}, False)
 
             oSettings.AddControl(SettingsForm.frmSettings.ControlType.Checkbox, New String() {"Splash Screen?", CType(m_bShowSplashScreen, String)}, False)
 
@@ -1108,30 +1104,30 @@ Public Class frmMain
             ' gives 3.
             Select Case m_iEnlargeFactor
                 Case 100
-                    iEnlargeFactor = 0
+                    iOptionIndex = 0
                 Case 110
-                    iEnlargeFactor = 1
+                    iOptionIndex = 1
                 Case 120
-                    iEnlargeFactor = 2
+                    iOptionIndex = 2
                 Case 130
-                    iEnlargeFactor = 3
+                    iOptionIndex = 3
                 Case 140
-                    iEnlargeFactor = 4
+                    iOptionIndex = 4
                 Case 150
-                    iEnlargeFactor = 5
+                    iOptionIndex = 5
                 Case 160
-                    iEnlargeFactor = 6
+                    iOptionIndex = 6
                 Case 170
-                    iEnlargeFactor = 7
+                    iOptionIndex = 7
                 Case 180
-                    iEnlargeFactor = 8
+                    iOptionIndex = 8
                 Case 190
-                    iEnlargeFactor = 9
+                    iOptionIndex = 9
                 Case 200
-                    iEnlargeFactor = 10
+                    iOptionIndex = 10
             End Select
 
-            oSettings.AddControl(SettingsForm.frmSettings.ControlType.GroupList, New String() {"Zoom webpage size", CType(iEnlargeFactor, String), "100% (Normal size)", "Enlarge by 10%", "Enlarge by 20%", "Enlarge by 30%", "Enlarge by 40%", "Enlarge by 50%", "Enlarge by 60%", "Enlarge by 70%", "Enlarge by 80%", "Enlarge by 90%", "Twice as large as normal"}, False)
+            oSettings.AddControl(SettingsForm.frmSettings.ControlType.GroupList, New String() {"Zoom webpage size", CType(iOptionIndex, String), "100% (Normal size)", "Enlarge by 10%", "Enlarge by 20%", "Enlarge by 30%", "Enlarge by 40%", "Enlarge by 50%", "Enlarge by 60%", "Enlarge by 70%", "Enlarge by 80%", "Enlarge by 90%", "Twice as large as normal"}, False)
 
             oSettings.AddControl(SettingsForm.frmSettings.ControlType.NUDIncrementer, New String() {"Desktop to display on (1 by default):", CType(m_iDesktop - 1, String), "1", "4"}, False)
 
@@ -1326,9 +1322,9 @@ Public Class frmMain
         Dim oAppSettings As New XmlDocument
         Dim oFeedSettings As New XmlDocument
 
-        Dim szRemoteKey As String
+        Dim szFilePath As String
         Dim iFeedCount As Integer
-        Dim iCount2 As Integer
+        Dim iFeed As Integer
         Dim rgRSSFeeds(,) As String
 
         Dim iScreenHeight As Integer
@@ -1343,13 +1339,13 @@ Public Class frmMain
         ' The remote configuration is looked for at this fixed path, and then in the parent of the
         ' application folder. If neither exists, the document stays empty and the default key
         ' codes below are used.
-        szRemoteKey = "C:\Program Files\zaldeTo\zaldeTo.cfg"
-        If File.Exists(szRemoteKey) Then
-            oAppSettings.Load(szRemoteKey)
+        szFilePath = "C:\Program Files\zaldeTo\zaldeTo.cfg"
+        If File.Exists(szFilePath) Then
+            oAppSettings.Load(szFilePath)
         Else
-            szRemoteKey = Directory.GetParent(m_szApplicationRootPath).FullName & "\zaldeTo.cfg"
-            If File.Exists(szRemoteKey) Then
-                oAppSettings.Load(szRemoteKey)
+            szFilePath = Directory.GetParent(m_szApplicationRootPath).FullName & "\zaldeTo.cfg"
+            If File.Exists(szFilePath) Then
+                oAppSettings.Load(szFilePath)
             End If
         End If
 
@@ -1403,21 +1399,21 @@ Public Class frmMain
             End If
 
         Else
-            ' Keys values used when no remote configuration was found. The exit key of 8 is the
-            ' value HandleKeypress tests for.
-            m_iForwardKey = 74
-            m_iScrollDown = 34
-            m_iScrollUp = 33
-            m_iRefreshKey = 32
-            m_iExitKey = 8
-            m_iBackKey = 72
-            m_iDownKey = 40
-            m_iEnterKey = 13
-            m_iUpKey = 38
-            m_iLeftKey = 37
-            m_iRightKey = 39
-            m_iCloseKey = 262259
-            m_iToggleNavigationKey = 27
+            ' Keys values used when no remote configuration was found. The exit key Keys.Back is
+            ' the value HandleKeypress tests for.
+            m_iForwardKey = Keys.J
+            m_iScrollDown = Keys.PageDown
+            m_iScrollUp = Keys.PageUp
+            m_iRefreshKey = Keys.Space
+            m_iExitKey = Keys.Back
+            m_iBackKey = Keys.H
+            m_iDownKey = Keys.Down
+            m_iEnterKey = Keys.Enter
+            m_iUpKey = Keys.Up
+            m_iLeftKey = Keys.Left
+            m_iRightKey = Keys.Right
+            m_iCloseKey = Keys.Alt Or Keys.F4
+            m_iToggleNavigationKey = Keys.Escape
 
             If m_iDesktop > 1 And m_iDesktop <= Screen.AllScreens.Length Then
                 Me.Height = Screen.AllScreens(m_iDesktop - 1).Bounds.Height
@@ -1438,9 +1434,9 @@ Public Class frmMain
             End If
         End If
 
-        szRemoteKey = m_szApplicationRootPath & "\RSSFeeds.xml"
-        If File.Exists(szRemoteKey) Then
-            oFeedSettings.Load(szRemoteKey)
+        szFilePath = m_szApplicationRootPath & "\RSSFeeds.xml"
+        If File.Exists(szFilePath) Then
+            oFeedSettings.Load(szFilePath)
 
             ' Each child of RSSFeeds becomes a row holding its name attribute and its text,
             ' which is the feed address. When the file is missing or has no feeds, m_szRSSFeeds
@@ -1448,9 +1444,9 @@ Public Class frmMain
             iFeedCount = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes.Count
             If iFeedCount > 0 Then
                 ReDim rgRSSFeeds(iFeedCount - 1, 1)
-                For iCount2 = 0 To iFeedCount - 1
-                    rgRSSFeeds(iCount2, 0) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).Attributes("name").Value
-                    rgRSSFeeds(iCount2, 1) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iCount2).InnerText
+                For iFeed = 0 To iFeedCount - 1
+                    rgRSSFeeds(iFeed, 0) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iFeed).Attributes("name").Value
+                    rgRSSFeeds(iFeed, 1) = oFeedSettings.SelectSingleNode("RSSFeeds").ChildNodes(iFeed).InnerText
                 Next
                 m_szRSSFeeds = rgRSSFeeds
             End If
@@ -1474,8 +1470,8 @@ Public Class frmMain
         m_oFavoriteList.m_iEnterKey = m_iEnterKey
         m_oFavoriteList.m_iUpKey = m_iUpKey
         ' Paging in the favourites list uses these fixed values, whatever the remote mapping is.
-        m_oFavoriteList.m_iPageDownKey = 34
-        m_oFavoriteList.m_iPageUpKey = 33
+        m_oFavoriteList.m_iPageDownKey = Keys.PageDown
+        m_oFavoriteList.m_iPageUpKey = Keys.PageUp
 
         m_oExitList.m_iDownKey = m_iDownKey
         m_oExitList.m_iEnterKey = m_iEnterKey
@@ -1671,7 +1667,7 @@ Public Class frmMain
                 'Do nothing
                 ProcessInputKeyPresses = szInput
             Case Keys.Enter
-                ProcessInputKeyPresses = (szInput & Chr(13) & Chr(10))
+                ProcessInputKeyPresses = (szInput & vbCrLf)
             Case Keys.OemCloseBrackets
                 If (oKey And Keys.Shift) <> 0 Then
                     ProcessInputKeyPresses = (szInput & Chr(125))
@@ -1973,17 +1969,17 @@ Public Class frmMain
             If MousePosition.X + m_oHoverLink.Width > m_oRectangle.Left + m_oRectangle.Width Then
                 ' The right edge is checked first, so near the bottom-right corner the popup goes
                 ' to the left of the pointer and still below it.
-                iStartX = CType(MousePosition.X - (m_oHoverLink.Width + 15), Integer)
-                iStartY = CType(MousePosition.Y + 20, Integer)
+                iStartX = MousePosition.X - (m_oHoverLink.Width + 15)
+                iStartY = MousePosition.Y + 20
                 'Next the height to make sure it is within the height of the screen
             ElseIf MousePosition.Y + m_oHoverLink.Height > m_oRectangle.Height + m_oRectangle.Top Then
                 ' Near the bottom edge, the popup sits above the pointer by its own height plus 15
                 ' pixels.
-                iStartX = CType(MousePosition.X, Integer)
-                iStartY = CType(MousePosition.Y - (m_oHoverLink.Height + 15), Integer)
+                iStartX = MousePosition.X
+                iStartY = MousePosition.Y - (m_oHoverLink.Height + 15)
             Else
-                iStartX = CType(MousePosition.X, Integer)
-                iStartY = CType(MousePosition.Y + 20, Integer)
+                iStartX = MousePosition.X
+                iStartY = MousePosition.Y + 20
             End If
 
             m_oHoverLink.Location = New Point(iStartX, iStartY)
@@ -2151,19 +2147,19 @@ Public Class frmMain
             first = gesture(0)
             last = gesture(gesture.Count - 1)
 
-            ' x holds the vertical travel and y the horizontal, each measured as first minus last.
-            ' A positive x means the pointer rose on screen (north), and a positive y means it
-            ' moved left (west). A drag from (100,200) to (40,195) gives y = 60, so west, and x =
+            ' x holds the horizontal travel and y the vertical, each measured as first minus last.
+            ' A positive y means the pointer rose on screen (north), and a positive x means it
+            ' moved left (west). A drag from (100,200) to (40,195) gives x = 60, so west, and y =
             ' 5, which stays under the 8-pixel threshold. The result is WestGesture, which goes
             ' back.
-            y = first.X - last.X
-            x = first.Y - last.Y
-            If Math.Abs(x) > DEFAULT_HYSTERESIS_PIXELS Then
-                northEvidence = x > 0
+            x = first.X - last.X
+            y = first.Y - last.Y
+            If Math.Abs(y) > DEFAULT_HYSTERESIS_PIXELS Then
+                northEvidence = y > 0
                 southEvidence = Not northEvidence
             End If
-            If Math.Abs(y) > DEFAULT_HYSTERESIS_PIXELS Then
-                westEvidence = y > 0
+            If Math.Abs(x) > DEFAULT_HYSTERESIS_PIXELS Then
+                westEvidence = x > 0
                 eastEvidence = Not westEvidence
             End If
 
@@ -2173,15 +2169,15 @@ Public Class frmMain
             ' because both values are past the threshold.
             If (northEvidence Or southEvidence) And (eastEvidence Or westEvidence) Then
                 ' Diagonal casting Detection
-                If (Math.Abs(y) > Math.Abs(x)) Then
+                If (Math.Abs(x) > Math.Abs(y)) Then
                     ' Cast is mostly Left/Right
-                    If ((Math.Abs(y) / (Math.Abs(x) * 1.0)) > 7) Then
+                    If ((Math.Abs(x) / Math.Abs(y)) > 7) Then
                         northEvidence = False
                         southEvidence = False
                     End If
                 Else
                     ' Cast is mostly NorthSouth
-                    If ((Math.Abs(x) / (Math.Abs(y) * 1.0)) > 7) Then
+                    If ((Math.Abs(y) / Math.Abs(x)) > 7) Then
                         eastEvidence = False
                         westEvidence = False
                     End If
@@ -2191,13 +2187,13 @@ Public Class frmMain
             recordedGesture = MouseGestureTypes.NoGesture
             ' With no net movement past the threshold, the recorded points are searched for one
             ' more than 8 pixels above where the stroke ended. An up-and-back-down stroke becomes
-            ' NorthThenSouthGesture, which refreshes the page. The loop reuses x as its index, so
-            ' x no longer holds the vertical travel after it.
+            ' NorthThenSouthGesture, which refreshes the page. The loop reuses y as its index, so
+            ' y no longer holds the vertical travel after it.
             If eastEvidence = False And westEvidence = False And northEvidence = False And southEvidence = False Then
                 n = last.Y
-                For x = 0 To gesture.Count - 1
-                    If gesture(x).y < n Then
-                        n = gesture(x).y
+                For y = 0 To gesture.Count - 1
+                    If gesture(y).y < n Then
+                        n = gesture(y).y
                     End If
                 Next
 
@@ -2230,8 +2226,7 @@ Public Class frmMain
             ' that to all types or to none, from the UseMouseGestures setting.
             If recordedGesture <> MouseGestureTypes.NoGesture Then
                 If (m_gestureTypes And recordedGesture) Then
-                    Dim m As New MouseGestureEventArgs(recordedGesture, first, last)
-                    ShouldCancel = HandleMouseGestures(m)
+                    ShouldCancel = HandleMouseGestures(New MouseGestureEventArgs(recordedGesture, first, last))
 
                     Debug.WriteLine("Mouse gestures event handled: " & CType(ShouldCancel, String))
                 End If
